@@ -1,0 +1,53 @@
+Partial Class Form1
+    Inherits System.Windows.Forms.Form
+
+    Friend WithEvents MainMenu As MenuStrip
+    Friend WithEvents MenuFiles As ToolStripMenuItem
+    Friend WithEvents MenuOperations As ToolStripMenuItem
+    Friend WithEvents MenuSubAddFiles As ToolStripMenuItem
+    Friend WithEvents MenuSubReadFiles As ToolStripMenuItem
+    Friend WithEvents MenuSubInputDir As ToolStripMenuItem
+    Friend WithEvents MenuSubOutputDir As ToolStripMenuItem
+    Friend WithEvents MenuSubCloseReturn As ToolStripMenuItem
+    Friend WithEvents TOutputDir As TextBox
+    Friend WithEvents ToolTip1 As ToolTip
+    Friend WithEvents TInputDir As TextBox
+    Friend WithEvents Label1 As Label
+    Friend WithEvents CmbFunction As ComboBox
+    Friend WithEvents LFilesList As Label
+    Friend WithEvents PageGrid As DataGridView
+    Friend WithEvents FO As FolderBrowserDialog
+    Friend WithEvents FileOpen As OpenFileDialog
+    Friend WithEvents PrintProgressBar As ProgressBar
+    Friend WithEvents ChSubFolder As CheckBox
+    Friend WithEvents MenuStop As ToolStripMenuItem
+    Friend WithEvents MenuOpRun As ToolStripMenuItem
+    Friend WithEvents MenuOpSavePages As ToolStripMenuItem
+    Friend WithEvents MenuOpAddPagesInfo As ToolStripMenuItem
+    Friend WithEvents SaveFileDG As SaveFileDialog
+    Friend WithEvents MenuSubFilesClear As ToolStripMenuItem
+    Friend WithEvents Grp1 As GroupBox
+    Friend WithEvents CmbPdfMergeMode As ComboBox
+    Friend WithEvents Label2 As Label
+    Friend WithEvents CmbAPdfList As ComboBox
+    Friend WithEvents CmdAPdf As Button
+    Friend WithEvents CmdBPdf As Button
+    Friend WithEvents CmbBPdfList As ComboBox
+    Friend WithEvents Label3 As Label
+    Friend WithEvents CmdCPdf As Button
+    Friend WithEvents CmbCPdfList As ComboBox
+    Friend WithEvents ChCPdfList As CheckBox
+    Friend WithEvents ChPdfMergeFromPics As CheckBox
+    Friend WithEvents ChEachPicToPdf As CheckBox
+    Friend WithEvents ChSaveAs As CheckBox
+    Friend WithEvents ChKeepDir As CheckBox
+    Friend WithEvents Label4 As Label
+    Friend WithEvents ChSaveInsitu As CheckBox
+    Friend WithEvents ChDelAfterMergeOrConvert As CheckBox
+    Friend WithEvents TMergePdfName As TextBox
+    Friend WithEvents CmbPdfRenameRule As ComboBox
+    Friend WithEvents Label5 As Label
+    Friend WithEvents CmdPdfMerge As Button
+    Friend WithEvents ChToPdfAndMerge As CheckBox
+    Friend WithEvents Grp2 As GroupBox
+End Class

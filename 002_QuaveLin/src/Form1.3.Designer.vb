@@ -1,0 +1,57 @@
+Partial Class Form1
+    Inherits System.Windows.Forms.Form
+
+    Friend WithEvents ChDrawPics As System.Windows.Forms.CheckBox
+    Friend WithEvents ChDrawVideos As System.Windows.Forms.CheckBox
+    Friend WithEvents ChDrawAudios As System.Windows.Forms.CheckBox
+    Friend WithEvents ChSaveInSameFold As System.Windows.Forms.CheckBox
+    Friend WithEvents ChMergeAfter As System.Windows.Forms.CheckBox
+    Friend WithEvents ChInsertMute As System.Windows.Forms.CheckBox
+    Friend WithEvents CmbMuteTime As System.Windows.Forms.ComboBox
+    Friend WithEvents ChMergeAndDel As System.Windows.Forms.CheckBox
+    Friend WithEvents CmbDrawAsImgType As System.Windows.Forms.ComboBox
+    Friend WithEvents ChFilterSmallmg As System.Windows.Forms.CheckBox
+    Friend WithEvents ChFilterQRCode As System.Windows.Forms.CheckBox
+    Friend WithEvents CmbDrawRenameMode As System.Windows.Forms.ComboBox
+    Friend WithEvents ChMamalDrawByAdobe As System.Windows.Forms.CheckBox
+    Friend WithEvents Label6 As System.Windows.Forms.Label
+    Friend WithEvents ListBox1 As System.Windows.Forms.ListBox
+    Friend WithEvents ChDrawAndMergeAll As System.Windows.Forms.CheckBox
+    Friend WithEvents MenuOpMergerMedia As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents CmdDrawMedia As System.Windows.Forms.Button
+    Friend WithEvents MenuNextFile As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents MenuDel As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ChDrawData As System.Windows.Forms.CheckBox
+    Friend WithEvents Label7 As System.Windows.Forms.Label
+    Friend WithEvents CmbPageData As System.Windows.Forms.ComboBox
+    Friend WithEvents ChEachPage As System.Windows.Forms.CheckBox
+    Friend WithEvents TDrawDataPattern As System.Windows.Forms.TextBox
+    Friend WithEvents CmbDataPattern As System.Windows.Forms.ComboBox
+    Friend WithEvents Grp3 As System.Windows.Forms.GroupBox
+    Friend WithEvents CmbPageHandle As System.Windows.Forms.ComboBox
+    Friend WithEvents TPdfToImagesRange As System.Windows.Forms.TextBox
+    Friend WithEvents ChPdfToImagesAll As System.Windows.Forms.CheckBox
+    Friend WithEvents NPdfToImageDPI As System.Windows.Forms.NumericUpDown
+    Friend WithEvents CmbPdfToImageType As System.Windows.Forms.ComboBox
+    Friend WithEvents CmdPagesHandle As System.Windows.Forms.Button
+    Friend WithEvents ChDrawDataFirstValue As System.Windows.Forms.CheckBox
+    Friend WithEvents Label8 As System.Windows.Forms.Label
+    Friend WithEvents NTableNo As System.Windows.Forms.NumericUpDown
+    Friend WithEvents NTableRowNo As System.Windows.Forms.NumericUpDown
+    Friend WithEvents NTableColNo As System.Windows.Forms.NumericUpDown
+    Friend WithEvents NBrackets As System.Windows.Forms.NumericUpDown
+    Friend WithEvents ChSaveAsXls As System.Windows.Forms.CheckBox
+    Friend WithEvents ChPdfImage As System.Windows.Forms.CheckBox
+    Friend WithEvents NQuality As System.Windows.Forms.NumericUpDown
+    Friend WithEvents TPdfMemo As System.Windows.Forms.TextBox
+    Friend WithEvents Label9 As System.Windows.Forms.Label
+    Friend WithEvents ChDrawAllToOne As System.Windows.Forms.CheckBox
+    Friend WithEvents CmbDrawSpecial As System.Windows.Forms.ComboBox
+    Friend WithEvents CmbSplitPdf As System.Windows.Forms.ComboBox
+    Friend WithEvents NPdfSplitN As System.Windows.Forms.NumericUpDown
+    Friend WithEvents CmbPdfInsert As ComboBox
+    Friend WithEvents LScrPdfFrom As Label
+    Friend WithEvents Label10 As Label
+    Friend WithEvents NPdfInsertStart As NumericUpDown
+    Friend WithEvents NPdfInsertEnd As NumericUpDown
+End Class

@@ -1,0 +1,55 @@
+Partial Class Form1
+    Inherits System.Windows.Forms.Form
+
+    Friend WithEvents CmbPdfWaters As System.Windows.Forms.ComboBox
+    Friend WithEvents CmbPdfWaterPos As System.Windows.Forms.ComboBox
+    Friend WithEvents CmbPdfWaterPages As System.Windows.Forms.ComboBox
+    Friend WithEvents Label20 As System.Windows.Forms.Label
+    Friend WithEvents CmbPdfPairedWater As System.Windows.Forms.ComboBox
+    Friend WithEvents NPdfWaterPage As System.Windows.Forms.NumericUpDown
+    Friend WithEvents MenuOpsDelFiles As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents CmbWaterText As System.Windows.Forms.ComboBox
+    Friend WithEvents NWaterPosY As System.Windows.Forms.NumericUpDown
+    Friend WithEvents NWaterPosX As System.Windows.Forms.NumericUpDown
+    Friend WithEvents Label21 As System.Windows.Forms.Label
+    Friend WithEvents GrpImgPdf As System.Windows.Forms.GroupBox
+    Friend WithEvents Label22 As System.Windows.Forms.Label
+    Friend WithEvents NImgCoupleCol As System.Windows.Forms.NumericUpDown
+    Friend WithEvents NImgCoupleRow As System.Windows.Forms.NumericUpDown
+    Friend WithEvents ChAddSpace As System.Windows.Forms.CheckBox
+    Friend WithEvents CmdWaterAdd As System.Windows.Forms.Button
+    Friend WithEvents ChWaterRotate As System.Windows.Forms.CheckBox
+    Friend WithEvents ChWaterOpacity As System.Windows.Forms.CheckBox
+    Friend WithEvents CmbDelWater As System.Windows.Forms.ComboBox
+    Friend WithEvents CmdRotatePre As System.Windows.Forms.Button
+    Friend WithEvents PicPre As System.Windows.Forms.PictureBox
+    Friend WithEvents LHidePre As System.Windows.Forms.Label
+    Friend WithEvents CmdAddWater As System.Windows.Forms.Button
+    Friend WithEvents NWaterFontSize As System.Windows.Forms.NumericUpDown
+    Friend WithEvents CmbWaterFontname As System.Windows.Forms.ComboBox
+    Friend WithEvents LWater As System.Windows.Forms.Label
+    Friend WithEvents ChB As System.Windows.Forms.CheckBox
+    Friend WithEvents PicWaterColor As System.Windows.Forms.PictureBox
+    Friend WithEvents CmbDPdfList As System.Windows.Forms.ComboBox
+    Friend WithEvents ChDPdfList As System.Windows.Forms.CheckBox
+    Friend WithEvents CmdDPdf As System.Windows.Forms.Button
+    Friend WithEvents CmdWaterPre As System.Windows.Forms.Button
+    Friend WithEvents PicFor As System.Windows.Forms.PictureBox
+    Friend WithEvents LWaterPre As System.Windows.Forms.Label
+    Friend WithEvents NWaterPosY2 As System.Windows.Forms.NumericUpDown
+    Friend WithEvents NWaterPosX2 As System.Windows.Forms.NumericUpDown
+    Friend WithEvents CmbPdfWaterPos2 As System.Windows.Forms.ComboBox
+    Friend WithEvents Label23 As System.Windows.Forms.Label
+    Friend WithEvents LPicSY As System.Windows.Forms.Label
+    Friend WithEvents NPrePage As System.Windows.Forms.NumericUpDown
+    Friend WithEvents CmdPickImg As System.Windows.Forms.Button
+    Friend WithEvents TDelWaterText As System.Windows.Forms.TextBox
+    Friend WithEvents CmbDelPicIndex As System.Windows.Forms.ComboBox
+    Friend WithEvents NRotateAngle As System.Windows.Forms.NumericUpDown
+    Friend WithEvents NSYOpacity As System.Windows.Forms.NumericUpDown
+    Friend WithEvents PCavas As System.Windows.Forms.PictureBox
+    Friend WithEvents ChSYTextOnly As System.Windows.Forms.CheckBox
+    Friend WithEvents Label24 As System.Windows.Forms.Label
+    Friend WithEvents ChInsertUpdateDatetime As System.Windows.Forms.CheckBox
+    Friend WithEvents LInSert As System.Windows.Forms.Label
+End Class
