@@ -824,6 +824,55 @@ Public Class Form1
         End If
     End Function '自定义形状剪切
 
+    ''' <summary>
+    ''' Cuts the rectangle CropX, CropY, CropW × CropH of InputFile to a rounded rectangle (corners from
+    ''' RoundedRect) on a transparent PNG, as CircleOvalCropImage does for the ellipse.
+    ''' </summary>
+    Private Function RoundConnerCropImage(ByVal InputFile As String, ByVal CropX As Integer, ByVal CropY As Integer, ByVal CropW As Integer,
+                                          ByVal CropH As Integer, ByVal LicenseFile As String, Optional ByVal SavetoFile As String = "", Optional ByVal Opacity As Integer = 255, Optional ByRef NoTip As Boolean = False, Optional ByVal Radius As Integer = 20, Optional OverWr As Boolean = False) As Boolean
+        If AppPath = "" Then AppPath = Directory.GetCurrentDirectory()
+        Dim IamgeSource As String = AppPath & "/CustomShapeCut.bmp", Region As New Rectangle(CropX, CropY, CropW, CropH)
+        Dim OldBitmap As Bitmap = Image.FromFile(InputFile)
+        Dim Newbitmap As Bitmap = New Bitmap(Region.Width, Region.Height)
+        Dim graph As Graphics = Graphics.FromImage(Newbitmap)
+        graph.DrawImage(OldBitmap, New Rectangle(0, 0, Region.Width, Region.Height), Region, GraphicsUnit.Pixel)
+        On Error Resume Next
+        OldBitmap.Dispose()
+        OldBitmap = Nothing
+        If Opacity < 255 Then Newbitmap = SetOpacity("", Newbitmap, Opacity)
+        Newbitmap.Save(IamgeSource)
+        Newbitmap.Dispose() : Newbitmap = Nothing
+        Dim license As Aspose.Imaging.License = New Aspose.Imaging.License()
+        license.SetLicense(LicenseFile)
+        Dim tosaveImage As Aspose.Imaging.Image = Aspose.Imaging.Image.Load(IamgeSource)
+        Dim cutImage As Aspose.Imaging.FileFormats.Png.PngImage = New Aspose.Imaging.FileFormats.Png.PngImage(CropW, CropH, Aspose.Imaging.FileFormats.Png.PngColorType.TruecolorWithAlpha),
+            graph1 As Aspose.Imaging.Graphics = New Aspose.Imaging.Graphics(cutImage)
+        graph1.Clear(Aspose.Imaging.Color.Transparent)
+        graph1.Clip = New Aspose.Imaging.Region(RoundedRect(0, 0, CropW, CropH, Radius))
+        graph1.DrawImage(tosaveImage, New Aspose.Imaging.Point(0, 0))
+        Dim options As Aspose.Imaging.ImageOptions.PngOptions = New Aspose.Imaging.ImageOptions.PngOptions
+        options.ColorType = Aspose.Imaging.FileFormats.Png.PngColorType.TruecolorWithAlpha
+        If OverWr Then IamgeSource = AppPath & "/Tmp.png"
+        Do
+            If OverWr Then
+                On Error Resume Next
+                cutImage.Save(IamgeSource, options)
+            Else
+                On Error Resume Next
+                cutImage.Save(SavetoFile, options)
+            End If
+            If Err.Number = 61 And Not NoTip Then
+                If ShowDiskFullReport(SavetoFile.Substring(0, 1), NoTip) Then Exit Do
+            End If
+        Loop While Err.Number = 61 And Not NoTip
+        tosaveImage.Dispose()
+        tosaveImage = Nothing
+        If OverWr Then
+            On Error Resume Next
+            FileCopy(IamgeSource, SavetoFile)
+        End If
+    End Function '圆角剪切
+
     Private Function ShowDiskFullReport(DiskPath As String, ByRef NoTip As Boolean) As Boolean
         ' Opens the drive root in Explorer so space can be freed before answering. DiskPath must
         ' be a single drive letter.
