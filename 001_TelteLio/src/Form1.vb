@@ -71,6 +71,8 @@ Public Class Form1
         ' with End, so the form is never shown.
         Dim sc As String = Command()
         If sc = "" Then End
+        ' Mono wraps an argument that holds a space in quotes.
+        If sc.Length > 1 AndAlso sc.StartsWith("""") AndAlso sc.EndsWith("""") Then sc = sc.Substring(1, sc.Length - 2)
         Dim mars() As String = sc.Split(ControlChars.Tab)
         ' Fields convert implicitly, so a non-numeric mode raises an error here.
         Dim Mode As Integer = mars(0)
@@ -981,7 +983,7 @@ Public Class Form1
         FileNameNoExt = GetFileNameWithoutExtension(sFile)
         ' Unless NoNewFold is set, output goes to a subfolder named after the source file.
         If Not NoNewFold Then
-            OutPath &= "\" & FileNameNoExt
+            OutPath &= "/" & FileNameNoExt
             CreateDirectory(OutPath)
         End If
 
@@ -1036,9 +1038,9 @@ Public Class Form1
                     LogoHeight As Integer = Logo.Height
 
                 ' OverlayPicsByOpacity disposes both images it is given and returns a new bitmap,
-                ' so ImageZone must take the result. Here the logo is stretched over the top-left
-                ' w-by-w area at 0.02 opacity.
-                ImageZone = OverlayPicsByOpacity("", "", 0, 0, w, w, 0, 0, LogoWidth, LogoHeight, BackImg:=ImageZone, ForImg:=Logo,
+                ' so ImageZone must take the result. Here the logo is stretched over the whole
+                ' w-by-h picture at 0.02 opacity.
+                ImageZone = OverlayPicsByOpacity("", "", 0, 0, w, h, 0, 0, LogoWidth, LogoHeight, BackImg:=ImageZone, ForImg:=Logo,
                                      Opacity:=0.02F)
 
                 Logo.Dispose()
@@ -1059,6 +1061,7 @@ Public Class Form1
                     Dim w3 As Integer = CInt(TextSize.Width), h3 As Integer = CInt(TextSize.Height)
                     Dim Lines As Integer = CInt(Math.Round((h / h3 * (w / w3)) + 0.5, 0))
 
+                    y = 0
                     For j As Integer = 0 To CInt(h / h3)
                         x = 0
                         For i As Integer = 0 To CInt(w / w3) '横
@@ -1107,12 +1110,12 @@ Public Class Form1
             ' With NoNewFold, one file named after the source is written and the loop runs once.
             ' Otherwise files get suffixes -1 to -GenerateCount.
             If NoNewFold Then
-                SaveImageToFile(ImageZone, OutPath & "\" & FileNameNoExt & "." & SaveExt,
+                SaveImageToFile(ImageZone, OutPath & "/" & FileNameNoExt & "." & SaveExt,
                                                           Quality,
                                                           NoTip, ToGray:=False, DisposeImageObj:=True)
             Else
                 Generated += 1
-                SaveImageToFile(ImageZone, OutPath & "\" & FileNameNoExt & "-" & Generated & "." & SaveExt,
+                SaveImageToFile(ImageZone, OutPath & "/" & FileNameNoExt & "-" & Generated & "." & SaveExt,
                                                           Quality,
                                                           NoTip, ToGray:=False, DisposeImageObj:=True)
             End If
@@ -1122,7 +1125,7 @@ Public Class Form1
             ImageZone = Nothing
             Application.DoEvents()
 
-            If NoNewFold Then Console.WriteLine(Generated & "/" & GenerateCount) Else Console.WriteLine("Ok!")
+            If NoNewFold Then Console.WriteLine("Ok!") Else Console.WriteLine(Generated & "/" & GenerateCount)
         Loop While Generated < GenerateCount And Not NoNewFold
 
 
@@ -1190,6 +1193,8 @@ Public Class Form1
         Else
             fzBitmap = ForImg
         End If
+        ' libgdiplus blends a 24-bit picture over black when its alpha is scaled: draw a 32-bit ARGB copy.
+        If fzBitmap.PixelFormat <> PixelFormat.Format32bppArgb Then fzBitmap = New Bitmap(fzBitmap)
 
         Dim c As Integer
 
