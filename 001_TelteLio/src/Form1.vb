@@ -21,33 +21,14 @@ Public Class Form1
         Abort As Boolean, Lic As String, InFile As String, OutFile As String, Quality As Integer,
         Opacity As Single, BatMode As Integer
     '调用DLL
-    Private Declare Function ZoomPic Lib "ImageHandle.dll" (ByVal PicFileName As String,
-                                                            ByVal OutPicFile As String, ByVal NewWidth As Integer,
-                                                            ByVal NewHight As Integer) As Boolean '缩放图片
-    ''' <summary>
-    ''' Callers pass the same path as source and destination to turn a saved file grey in place.
-    ''' </summary>
-    Private Declare Function BmpToJpg Lib "ImageHandle.dll" (ByVal sourcename As String, ByVal destname As String,
-                                                             Optional ByVal Quality As Integer = 88, Optional ByVal toGray As Boolean = False) As Integer '图片类型转换
     '取图片宽高
     Private Declare Function GetWidHeight Lib "ImageHandle.dll" (ByVal PicFileName As String, ByRef Width As Integer,
                                                                  ByRef Hight As Integer) As Boolean
-    '水印叠加（前景到背景，x,y是叠加位置）
-    Private Declare Function PicsOverLayer Lib "ImageHandle.dll" (ByVal BackPicFilename As String,
-                                                                  ByVal ForPicFilename As String,
-                                                                  ByVal OutPicFilename As String, ByVal Left As Integer,
-                                                                  ByVal Top As Integer, Optional Alpha As Integer = 0,
-                                                                  Optional Transperance As Integer = 100) As Boolean
     '旋转图片
     Private Declare Function RotatePicture Lib "ImageHandle.dll" (ByVal PicFileName As String,
                                                                   ByVal OutFileName As String, ByVal Angle As Integer,
                                                                   ByVal R As Integer, ByVal g As Integer, ByVal b As Integer,
                                                                   Optional Quality As Integer = 80) As Boolean
-    '画框
-    Private Declare Function DrawPicZone Lib "ImageHandle.dll" (ByVal PicFileName As String,
-                                                                ByVal OutFileName As String, ByVal x As Integer,
-                                                                ByVal y As Integer, ByVal Width As Integer, ByVal Height As Integer,
-                                                                Optional Quality As Integer = 80) As Boolean
     '遮照贴图
     Private Declare Function MaskCopy Lib "ImageHandle.dll" (ByVal mask As String, ByVal dst As String, ByVal x As Integer,
                                                              ByVal y As Integer, Optional R As Integer = 0,
@@ -610,7 +591,7 @@ Public Class Form1
         If FontUnderline <> 0 Then Fnt = Fnt Or FontStyle.Underline
         Dim font As System.Drawing.Font = New System.Drawing.Font(Fontname, Fontsize, Fnt)
         Dim TextSize As SizeF = oGraphics.MeasureString(CutOutText, font)
-        Fontsize = Fontsize * Math.Pow(TextSize.Width / TextW, 2)
+        Fontsize = Fontsize * TextW / TextSize.Width
         font = New System.Drawing.Font(Fontname, Fontsize, Fnt)
         TextSize = oGraphics.MeasureString(CutOutText, font)
         oGraphics.Dispose()
@@ -748,7 +729,7 @@ Public Class Form1
         '将指定文件图像的区域裁剪成圆或椭圆，Cropx/cropy左上角坐标，w,h裁剪后的宽高，可设透明度
         If AppPath = "" Then AppPath = Directory.GetCurrentDirectory()
         '首先裁出区域，然后创建一个具有相同大小的图像作为剪切层
-        Dim IamgeSource As String = AppPath & "\CustomShapeCut.bmp", Region As New Rectangle(CropX, CropY, CropW, CropH)
+        Dim IamgeSource As String = AppPath & "/CustomShapeCut.bmp", Region As New Rectangle(CropX, CropY, CropW, CropH)
         Dim OldBitmap As Bitmap = Image.FromFile(InputFile)
         ' A new Bitmap is 32bpp ARGB and starts transparent, so source pixels outside the image
         ' stay transparent.
@@ -801,7 +782,7 @@ Public Class Form1
 
         ' When input and output share a file name, the PNG is written to Tmp.png and copied over
         ' SavetoFile at the end.
-        If OverWr Then IamgeSource = AppPath & "\Tmp.png"
+        If OverWr Then IamgeSource = AppPath & "/Tmp.png"
         Do
             If OverWr Then
                 On Error Resume Next
