@@ -93,33 +93,6 @@ Namespace Global.Aspose.Imaging
         ''' <summary>The pixels are always in memory.</summary>
         Public Sub CacheData()
         End Sub
-
-        ''' <summary>Writes one ARGB value a pixel, row by row, into the rectangle.</summary>
-        Public Sub SaveArgb32Pixels(rectangle As Rectangle, pixels As Integer())
-            Dim k As Integer = 0
-            For y As Integer = rectangle.Y To rectangle.Y + rectangle.Height - 1
-                For x As Integer = rectangle.X To rectangle.X + rectangle.Width - 1
-                    Bitmap.SetPixel(x, y, Gdi.Color.FromArgb(pixels(k)))
-                    k += 1
-                Next
-            Next
-        End Sub
-
-        Public Sub Filter(rectangle As Rectangle, options As ImageFilters.FilterOptions.FilterOptionsBase)
-            Throw New NotImplementedException()
-        End Sub
-
-        Public Sub AdjustBrightness(brightness As Integer)
-            Throw New NotImplementedException()
-        End Sub
-
-        Public Sub AdjustContrast(contrast As Single)
-            Throw New NotImplementedException()
-        End Sub
-
-        Public Sub AdjustGamma(gammaRed As Single, gammaGreen As Single, gammaBlue As Single)
-            Throw New NotImplementedException()
-        End Sub
     End Class
 
     Partial Public MustInherit Class ImageOptionsBase
