@@ -10,6 +10,12 @@ Namespace Global.Gif.Components
         Public Sub SetRepeat(iter As Integer)
             Throw New NotImplementedException()
         End Sub
+        Public Sub SetQuality(quality As Integer)
+            Throw New NotImplementedException()
+        End Sub
+        Public Sub SetTransparent(c As System.Drawing.Color)
+            Throw New NotImplementedException()
+        End Sub
         Public Function AddFrame(im As System.Drawing.Image) As Boolean
             Throw New NotImplementedException()
         End Function
