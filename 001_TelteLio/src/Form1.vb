@@ -349,7 +349,7 @@ Public Class Form1
             If InfilesForArray = "" Then
                 InFiles = GetFiles(InputFold, kI, ExtType, False)
             Else
-                InFiles = InfilesForArray.Split(ControlChars.CrLf)
+                InFiles = Split(InfilesForArray, ControlChars.CrLf)
             End If
             kI = InFiles.Length
             Dim Imgz(kI - 1) As Image
@@ -371,6 +371,7 @@ Public Class Form1
             kI = LoadedCount
 
             Dim tmpZone As Image
+            backImage = Image.FromFile(BackCanvas)
             backImage = ZoomImg("", MaxW, MaxH, Img:=backImage)
 
             For k As Long = 0 To kI - 1
@@ -559,6 +560,8 @@ Public Class Form1
         Else
             Files = Directory.GetFiles(InputPath, Types, SearchOption.TopDirectoryOnly) '仅搜索顶层目录
         End If
+        ' Directory.GetFiles gives no order on Linux; sorted by name as on NTFS, the frames follow the names.
+        Array.Sort(Files, StringComparer.OrdinalIgnoreCase)
 
         ExtType = ExtType.ToLower()
         If Contains Then
