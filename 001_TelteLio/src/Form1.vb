@@ -116,12 +116,13 @@ Public Class Form1
                         ' CreateGif finish and write the file in this call.
                         SaveMe = mInputFold Or InputFold <> "" Or InfilesForArray <> ""
                         CreateGif(sOutGifFile, BackCanvas, 9999, Delay, InfilesForArray, InputFile, InputFold, ExtType, bitmap, AddI, IsVLD, SaveMe, NoTip, MultiImages, GifMaxW, GifMaxH, GifImages, False, Suc, SaveMe)
-                        Call SaveSetting("JaltaTo", "Default", "GifMake", "ok")
+                        If Not SaveMe Then Call SaveSetting("JaltaTo", "Default", "GifMake", "ok")
                     End If
                 End If
             Loop While MyValue <> "over" And MyValue <> "abort" And Not SaveMe
-            ' Resets GifMake so the next run starts from an empty value.
-            Call SaveSetting("JaltaTo", "Default", "GifMake", "")
+            ' Resets GifMake after an abort; the "over" that CreateGif wrote stays for the caller (the next run
+            ' clears it).
+            If Not SaveMe Then Call SaveSetting("JaltaTo", "Default", "GifMake", "")
         ElseIf Mode = 3 Then '图片拆碎，生成多张
             Dim SaveExt As String = mars(3),
                 GenerateCount As Integer = mars(4),

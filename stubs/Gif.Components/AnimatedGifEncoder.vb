@@ -10,7 +10,7 @@ Namespace Global.Gif.Components
     Public Class AnimatedGifEncoder
         Private output As FileStream, frames As Sharp.Image(Of Bgra32)
         Private width As Integer, height As Integer
-        Private delay As Integer, repeat As Integer = -1, quality As Integer = 10
+        Private delay As Integer, repeat As Integer = -1
         Private transparent As Color = Color.Empty
 
         ''' <summary>Creates the GIF file; False when it can't be written.</summary>
@@ -31,14 +31,13 @@ Namespace Global.Gif.Components
             delay = CInt(Math.Round(ms / 10.0))
         End Sub
 
-        ''' <summary>-1 plays once (no loop block), 0 loops forever, n loops n times.</summary>
+        ''' <summary>-1 plays once (no loop block), 0 loops forever, n loops n times (ImageSharp leaves the block out for 1).</summary>
         Public Sub SetRepeat(iter As Integer)
             repeat = iter
         End Sub
 
-        ''' <summary>Kept as given: the quantiser reads every pixel, so no sampling setting lowers the quality.</summary>
+        ''' <summary>The sampling step of the outside encoder's quantiser; here every pixel is read, the best it offers.</summary>
         Public Sub SetQuality(quality As Integer)
-            Me.quality = Math.Max(1, quality)
         End Sub
 
         ''' <summary>Pixels of this colour (RGB) become transparent in the frames added from now on.</summary>
