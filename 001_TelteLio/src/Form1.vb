@@ -99,12 +99,13 @@ Public Class Form1
                         ' CreateGif finish and write the file in this call.
                         SaveMe = mInputFold Or InputFold <> "" Or InfilesForArray <> ""
                         CreateGif(sOutGifFile, BackCanvas, 9999, Delay, InfilesForArray, InputFile, InputFold, ExtType, bitmap, AddI, IsVLD, SaveMe, NoTip, MultiImages, GifMaxW, GifMaxH, GifImages, False, Suc, SaveMe)
-                        Call SaveSetting("JaltaTo", "Default", "GifMake", "ok")
+                        If Not SaveMe Then Call SaveSetting("JaltaTo", "Default", "GifMake", "ok")
                     End If
                 End If
             Loop While MyValue <> "over" And MyValue <> "abort" And Not SaveMe
-            ' Resets GifMake so the next run starts from an empty value.
-            Call SaveSetting("JaltaTo", "Default", "GifMake", "")
+            ' Resets GifMake after an abort; the "over" that CreateGif wrote stays for the caller (the next run
+            ' clears it).
+            If Not SaveMe Then Call SaveSetting("JaltaTo", "Default", "GifMake", "")
         ElseIf Mode = 3 Then '图片拆碎，生成多张
             Dim SaveExt As String = mars(3),
                 GenerateCount As Integer = mars(4),
@@ -332,7 +333,7 @@ Public Class Form1
             If InfilesForArray = "" Then
                 InFiles = GetFiles(InputFold, kI, ExtType, False)
             Else
-                InFiles = InfilesForArray.Split(ControlChars.CrLf)
+                InFiles = Split(InfilesForArray, ControlChars.CrLf)
             End If
             kI = InFiles.Length
             Dim Imgz(kI - 1) As Image
@@ -354,6 +355,7 @@ Public Class Form1
             kI = LoadedCount
 
             Dim tmpZone As Image
+            backImage = Image.FromFile(BackCanvas)
             backImage = ZoomImg("", MaxW, MaxH, Img:=backImage)
 
             For k As Long = 0 To kI - 1
@@ -542,6 +544,8 @@ Public Class Form1
         Else
             Files = Directory.GetFiles(InputPath, Types, SearchOption.TopDirectoryOnly) '仅搜索顶层目录
         End If
+        ' Directory.GetFiles gives no order on Linux; sorted by name as on NTFS, the frames follow the names.
+        Array.Sort(Files, StringComparer.OrdinalIgnoreCase)
 
         ExtType = ExtType.ToLower()
         If Contains Then
