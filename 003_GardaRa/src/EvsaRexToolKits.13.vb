@@ -502,11 +502,11 @@ Partial Public Class EvsaRexToolKits
         Clipboard.SetImage(Image)
     End Sub
     Public Function WebStringToHanzi(ByVal WebString As String) As String
-        Dim r As New Text.RegularExpressions.Regex("\\u([\w]{4})")
+        Dim r As New System.Text.RegularExpressions.Regex("\\u([\w]{4})")
         Dim mc As System.Text.RegularExpressions.MatchCollection
         mc = r.Matches(WebString)
         If Not mc Is Nothing Then
-            For Each sm As Text.RegularExpressions.Match In mc
+            For Each sm As System.Text.RegularExpressions.Match In mc
                 Dim s1 As String, s2 As String
                 Dim b As Byte(), i1 As Integer
                 Dim b2 As Byte

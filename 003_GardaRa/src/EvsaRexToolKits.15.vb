@@ -5,6 +5,7 @@ Imports System.Drawing.Drawing2D
 Imports System.Math
 Imports System.Drawing.Text
 Imports System.Text
+Imports Encoder = System.Drawing.Imaging.Encoder
 Imports System.Windows.Forms
 Imports Gif.Components
 Imports System.Drawing.Printing

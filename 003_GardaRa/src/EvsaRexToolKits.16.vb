@@ -6,7 +6,6 @@ Imports System.Windows.Forms
 
 Partial Public Class EvsaRexToolKits
 
-    Private Declare Function DrawPicZone Lib "ImageHandle.dll" (ByRef PicFileName As String, ByRef OutFileName As String, ByVal x As Integer, ByVal y As Integer, ByVal Width As Integer, ByVal Height As Integer, Optional ByVal Quality As Integer = 80) As Boolean
 
     Public Function SetOpacity(ByVal sFile As String, Optional ByRef SrcImg As Bitmap = Nothing, Optional ByVal Opacity As Single = 255, Optional ByVal SavePath As String = "", Optional ByVal ResaveAsNonPngFile As String = "", Optional ByRef NoTip As Boolean = True, Optional ByVal OpacityValue As String = "0-255") As Bitmap
         Dim sourceBitmap As Bitmap

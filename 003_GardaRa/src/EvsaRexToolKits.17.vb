@@ -83,6 +83,22 @@ Partial Public Class EvsaRexToolKits
 
 
 
+    '数据类型：EXIF 标准的数据格式编码（即 PropertyItem.Type）
+    Public Enum EXIF_DATA_FORMAT
+        UNSIGNED_BYTE = 1
+        ASCII_STRINGS = 2
+        UNSIGNED_SHORT = 3
+        UNSIGNED_LONG = 4
+        UNSIGNED_RATIONAL = 5
+        SIGNED_BYTE = 6
+        UNDEFINED = 7
+        SIGNED_SHORT = 8
+        SIGNED_LONG = 9
+        SIGNED_RATIONAL = 10
+        SINGLE_FLOAT = 11
+        DOUBLE_FLOAT = 12
+    End Enum
+
     Structure LOGFont
         Dim lfHeight, lfWidth, lfEscapement, lfOrientation, lfWeight As Integer
         ''' <summary>

@@ -281,7 +281,7 @@ Partial Public Class EvsaRexToolKits
         Dim OPt As Imaging.PropertyItem
         Dim pts() As String
         For Each strs As String In ExifList
-            pts = strs.Split(Convert.ToChar(vbTab))
+            pts = strs.Split(System.Convert.ToChar(vbTab))
             ' The value is everything after the third tab, so a value may itself contain tabs.
             ' The Len field from the input line is ignored and recalculated below.
             pts(3) = strs.Replace(pts(0) & vbTab & pts(1) & vbTab & pts(2) & vbTab, "")

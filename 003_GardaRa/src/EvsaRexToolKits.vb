@@ -102,7 +102,6 @@ Partial Public Class EvsaRexToolKits
     Public ProgInfos As String
     Public Tiff As System.Drawing.Image
     Public Gif As System.Drawing.Image
-    Private Const PI As Single = 3.14159F
     Public MulDosResult As String
     Private ThreadFile As String
     Private ThreadSavepath As String
