@@ -1,4 +1,4 @@
-' Stand-in for Aspose.BarCode (a paid library that can't be had): only the types and members the parts call.
+' Stand-in for Aspose.BarCode (a paid library that can't be had): only the types and members the parts call; reading hands on to ZXing.Net.
 Namespace Global.Aspose.BarCode
     Partial Public Class License
         ''' <summary>No licence is accepted: this always refuses.</summary>
@@ -30,18 +30,24 @@ Namespace Global.Aspose.BarCode.BarCodeRecognition
 
     Partial Public Class BarCodeReader
         Private ReadOnly fileName As String
-        Private ReadOnly decodeType As DecodeType
 
         Public Property QualitySettings As QualitySettings = New QualitySettings()
 
         Public Sub New(fileName As String, decodeType As DecodeType)
             Me.fileName = fileName
-            Me.decodeType = decodeType
         End Sub
 
         ''' <summary>Finds the codes in the file, each with its text.</summary>
         Public Function ReadBarCodes() As BarCodeResult()
-            Throw New NotImplementedException()
+            Dim reader As New ZXing.BarcodeReader()
+            reader.Options.PossibleFormats = New List(Of ZXing.BarcodeFormat) From {ZXing.BarcodeFormat.QR_CODE}
+            reader.Options.TryHarder = QualitySettings.TryHarder
+            Dim found As ZXing.Result()
+            Using image As New System.Drawing.Bitmap(fileName)
+                found = reader.DecodeMultiple(image)
+            End Using
+            If found Is Nothing Then Return New BarCodeResult() {}
+            Return found.Select(Function(r) New BarCodeResult With {.CodeText = r.Text}).ToArray()
         End Function
     End Class
 End Namespace
