@@ -1,0 +1,27 @@
+' Does the COM host's part: creates EvsaRexToolKits and calls the public member named on the command line.
+' Usage: GardaRa.Example MEMBER [ARG ...]   e.g. GardaRa.Example GetTextSize "" Hello "DejaVu Sans" 20 False False False False 0 0
+Module Program
+    Function Main(args As String()) As Integer
+        If args.Length = 0 Then Console.Error.WriteLine("usage: GardaRa.Example MEMBER [ARG ...]") : Return 2
+        Dim tk As New GardaRa.EvsaRexToolKits()
+        Dim given As String() = args.Skip(1).ToArray()
+        ' The first public member of that name whose parameter count fits the arguments given.
+        Dim m = GetType(GardaRa.EvsaRexToolKits).GetMethods().FirstOrDefault(
+            Function(x) String.Equals(x.Name, args(0), StringComparison.OrdinalIgnoreCase) AndAlso
+                given.Length <= x.GetParameters().Length AndAlso
+                given.Length >= x.GetParameters().Count(Function(p) Not p.IsOptional))
+        If m Is Nothing Then Console.Error.WriteLine("no public member " & args(0) & " taking " & given.Length & " arguments") : Return 2
+        Dim ps = m.GetParameters()
+        Dim values(ps.Length - 1) As Object
+        For i = 0 To ps.Length - 1
+            Dim t As Type = If(ps(i).ParameterType.IsByRef, ps(i).ParameterType.GetElementType(), ps(i).ParameterType)
+            values(i) = If(i < given.Length, If(t Is GetType(Object), given(i), TypeDescriptor.GetConverter(t).ConvertFromInvariantString(given(i))), ps(i).DefaultValue)
+        Next
+        Dim result = m.Invoke(tk, values)
+        Console.WriteLine(If(result, "(Nothing)"))
+        For i = 0 To ps.Length - 1
+            If ps(i).ParameterType.IsByRef Then Console.WriteLine(ps(i).Name & " = " & If(values(i), "(Nothing)"))
+        Next
+        Return 0
+    End Function
+End Module
