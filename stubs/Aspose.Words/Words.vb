@@ -18,7 +18,17 @@ Namespace Global.Aspose.Words
         Public Function GetPageInfo(pageIndex As Integer) As Rendering.PageInfo
             Throw New NotImplementedException()
         End Function
+        Public Sub Save(fileName As String, format As SaveFormat)
+            Throw New NotImplementedException()
+        End Sub
     End Class
+
+    Public Enum SaveFormat
+        Doc
+        Docx
+        Text
+        Pdf
+    End Enum
 End Namespace
 
 Namespace Global.Aspose.Words.Rendering
@@ -26,4 +36,10 @@ Namespace Global.Aspose.Words.Rendering
         Public Property WidthInPoints As Single
         Public Property HeightInPoints As Single
     End Class
+End Namespace
+
+Namespace Global.Aspose.Words.Replacing
+    Public Enum ReplaceAction
+        Replace
+    End Enum
 End Namespace
