@@ -102,8 +102,8 @@ Partial Public Class EvsaRexToolKits
                         On Error Resume Next
                         BmpToJpg(SavePath, SavePath, JpgQuality, ToGray)
                     End If
-                    ' A caller that keeps the image gets it reloaded from the saved file.
-                    If Not DisposeImageObj Then Image = New Bitmap(SavePath)
+                    ' The caller keeps the image: it gets it reloaded from the saved file.
+                    Image = New Bitmap(SavePath)
                 Else
                     On Error Resume Next
                     Image.Save(SavePath)
@@ -122,15 +122,12 @@ Partial Public Class EvsaRexToolKits
         ' Suc is False only when the last error is 61 (disk full); any other error still reports
         ' success.
         Suc = Err.Number = 0 Or Not (Err.Number = 61)
-        ' MyImg is disposed along with the image.
+        ' DisposeImageObj disposes the MyImg field only: GardaRa's callers (CropImage, RotateImageForCrop,
+        ' MySetGetImgBit) go on using the image they passed.
         If DisposeImageObj Then
             On Error Resume Next
             MyImg.Dispose()
             MyImg = Nothing
-
-            On Error Resume Next
-            Image.Dispose()
-            Image = Nothing
         End If
         Return Suc
     End Function
