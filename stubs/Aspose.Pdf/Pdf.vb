@@ -1,4 +1,8 @@
 ' Stand-in for Aspose.Pdf (a paid library that can't be had): only the members the parts call; it hands on to PDFsharp, PdfPig and poppler-utils' pdftoppm.
+Imports PdfSharp.Drawing
+Imports PdfSharp.Pdf
+Imports PdfSharp.Pdf.IO
+
 Namespace Global.Aspose.Pdf
     Public Class License
         Public Sub SetLicense(licenseName As String)
@@ -26,23 +30,105 @@ Namespace Global.Aspose.Pdf
 
     Partial Public Class Document
         Implements IDisposable
+        Private _pdf As PdfDocument
+        Private _bytes As Byte()      ' the document's bytes while it is unchanged since they were made
+        Private _import As PdfDocument
+        Private _pageObjects As New Dictionary(Of PdfPage, Page)
+        Private _pages As PageCollection
+        Private _fileName As String
+        Private _form As Forms.Form
+
         Public Sub New()
-            Throw New NotImplementedException()
+            _pdf = New PdfDocument()
         End Sub
         Public Sub New(filename As String)
-            Throw New NotImplementedException()
+            _fileName = filename
+            Load(File.ReadAllBytes(filename))
         End Sub
         Public Sub New(input As Stream)
-            Throw New NotImplementedException()
+            Dim ms As New MemoryStream()
+            input.CopyTo(ms)
+            Load(ms.ToArray())
         End Sub
+        Private Sub Load(bytes As Byte())
+            _pdf = PdfReader.Open(New MemoryStream(bytes), PdfDocumentOpenMode.Modify)
+            _bytes = bytes
+        End Sub
+
+        ''' <summary>The document for reading.</summary>
+        Friend ReadOnly Property Pdf As PdfDocument
+            Get
+                Return _pdf
+            End Get
+        End Property
+
+        ''' <summary>The document, ready for a change.</summary>
+        Friend Function Live() As PdfDocument
+            _bytes = Nothing
+            _import = Nothing
+            Return _pdf
+        End Function
+
+        ''' <summary>The document as PDF bytes, as it stands now. PDFsharp saves a document only once, so the
+        ''' saved bytes are opened again and the Page objects handed out are moved onto the reopened pages.</summary>
+        Friend Function Snapshot() As Byte()
+            If _bytes Is Nothing Then
+                Dim order As New List(Of PdfPage)
+                For i As Integer = 0 To _pdf.PageCount - 1
+                    order.Add(_pdf.Pages(i))
+                Next
+                Dim ms As New MemoryStream()
+                _pdf.Save(ms, False)
+                _bytes = ms.ToArray()
+                _pdf = PdfReader.Open(New MemoryStream(_bytes), PdfDocumentOpenMode.Modify)
+                Dim moved As New Dictionary(Of PdfPage, Page)
+                For i As Integer = 0 To order.Count - 1
+                    Dim p As Page = Nothing
+                    If _pageObjects.TryGetValue(order(i), p) Then
+                        p.PdfPage = _pdf.Pages(i)
+                        moved(p.PdfPage) = p
+                    End If
+                Next
+                _pageObjects = moved
+            End If
+            Return _bytes
+        End Function
+
+        ''' <summary>A copy opened for import, which PDFsharp needs to copy pages into another document.</summary>
+        Friend Function ImportSource() As PdfDocument
+            If _import Is Nothing Then _import = PdfReader.Open(New MemoryStream(Snapshot()), PdfDocumentOpenMode.Import)
+            Return _import
+        End Function
+
+        Friend Function PageObject(pp As PdfPage) As Page
+            Dim p As Page = Nothing
+            If Not _pageObjects.TryGetValue(pp, p) Then
+                p = New Page(Me, pp)
+                _pageObjects(pp) = p
+            End If
+            Return p
+        End Function
+
+        Friend Sub Forget(pp As PdfPage)
+            _pageObjects.Remove(pp)
+        End Sub
+
+        Friend Function IndexOf(pp As PdfPage) As Integer
+            For i As Integer = 0 To _pdf.PageCount - 1
+                If _pdf.Pages(i) Is pp Then Return i
+            Next
+            Return -1
+        End Function
+
         Public ReadOnly Property Pages As PageCollection
             Get
-                Throw New NotImplementedException()
+                If _pages Is Nothing Then _pages = New PageCollection(Me)
+                Return _pages
             End Get
         End Property
         Public ReadOnly Property FileName As String
             Get
-                Throw New NotImplementedException()
+                Return _fileName
             End Get
         End Property
         Public ReadOnly Property EmbeddedFiles As EmbeddedFileCollection
@@ -61,96 +147,154 @@ Namespace Global.Aspose.Pdf
             End Get
         End Property
         Public Property OpenAction As Object
+
+        ''' <summary>Removes the document's encryption, so that it is saved without it.</summary>
         Public Sub Decrypt()
-            Throw New NotImplementedException()
+            If _pdf.SecuritySettings.IsEncrypted Then Live().SecurityHandler.SetEncryptionToNoneAndResetPasswords()
         End Sub
         Public Sub Save(outputFileName As String)
-            Throw New NotImplementedException()
+            File.WriteAllBytes(outputFileName, Snapshot())
         End Sub
         Public Sub Save(outputFileName As String, format As SaveFormat)
-            Throw New NotImplementedException()
+            Save(outputFileName)
         End Sub
         Public Sub Save(output As Stream)
-            Throw New NotImplementedException()
+            Dim b As Byte() = Snapshot()
+            output.Write(b, 0, b.Length)
         End Sub
         Public Sub Dispose() Implements IDisposable.Dispose
+            _pageObjects.Clear()
+            _import = Nothing
+            _bytes = Nothing
         End Sub
     End Class
 
     Partial Public Class PageCollection
         Implements IEnumerable
+        Private ReadOnly _doc As Document
+        Friend Sub New(doc As Document)
+            _doc = doc
+        End Sub
         Public ReadOnly Property Count As Integer
             Get
-                Throw New NotImplementedException()
+                Return _doc.Pdf.PageCount
             End Get
         End Property
         Default Public ReadOnly Property Item(index As Integer) As Page
             Get
-                Throw New NotImplementedException()
+                If index < 1 OrElse index > Count Then Throw New IndexOutOfRangeException("Page " & index & " is not in 1.." & Count & ".")
+                Return _doc.PageObject(_doc.Pdf.Pages(index - 1))
             End Get
         End Property
+        ''' <summary>Adds an empty A4 page at the end.</summary>
         Public Function Add() As Page
-            Throw New NotImplementedException()
+            Dim pp As PdfPage = _doc.Live().AddPage()
+            pp.MediaBox = New PdfRectangle(New XPoint(0, 0), New XPoint(595, 842))
+            Return _doc.PageObject(pp)
         End Function
         Public Function Add(entity As Page) As Page
-            Throw New NotImplementedException()
+            Return Insert(Count + 1, entity)
         End Function
         Public Sub Add(pages As PageCollection)
-            Throw New NotImplementedException()
+            Insert(Count + 1, pages)
         End Sub
+        ''' <summary>Inserts a copy of a page (of this or another document) so that it becomes page pageNumber.</summary>
         Public Function Insert(pageNumber As Integer, entity As Page) As Page
-            Throw New NotImplementedException()
+            Dim source As PdfPage = entity.Doc.ImportSource().Pages(entity.Index)
+            Return _doc.PageObject(_doc.Live().Pages.Insert(pageNumber - 1, source))
         End Function
+        ''' <summary>Inserts copies of all pages of a document, the first becoming page pageNumber.</summary>
         Public Sub Insert(pageNumber As Integer, pages As PageCollection)
-            Throw New NotImplementedException()
+            Dim source As PdfDocument = pages._doc.ImportSource()
+            Dim target As PdfDocument = _doc.Live()
+            For i As Integer = 0 To source.PageCount - 1
+                target.Pages.Insert(pageNumber - 1 + i, source.Pages(i))
+            Next
         End Sub
         Public Sub Delete(index As Integer)
-            Throw New NotImplementedException()
+            If index < 1 OrElse index > Count Then Throw New IndexOutOfRangeException("Page " & index & " is not in 1.." & Count & ".")
+            Dim live As PdfDocument = _doc.Live()
+            _doc.Forget(live.Pages(index - 1))
+            live.Pages.RemoveAt(index - 1)
         End Sub
         Public Sub Remove(entity As Page)
-            Throw New NotImplementedException()
+            Delete(entity.Index + 1)
         End Sub
         Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-            Throw New NotImplementedException()
+            Dim list As New List(Of Page)
+            For i As Integer = 1 To Count
+                list.Add(Item(i))
+            Next
+            Return list.GetEnumerator()
         End Function
     End Class
 
     Partial Public Class Page
-        Public ReadOnly Property PageInfo As PageInfo
+        Friend ReadOnly Doc As Document
+        Friend PdfPage As PdfPage
+        Friend Sub New(doc As Document, pp As PdfPage)
+            Me.Doc = doc : PdfPage = pp
+        End Sub
+        ''' <summary>0-based place of the page in its document.</summary>
+        Friend ReadOnly Property Index As Integer
             Get
-                Throw New NotImplementedException()
+                Return Doc.IndexOf(PdfPage)
             End Get
         End Property
+        ''' <summary>The page, ready for a change.</summary>
+        Friend Function Live() As PdfPage
+            Doc.Live()
+            Return PdfPage
+        End Function
+
+        Friend Shared Function ToRect(r As PdfRectangle) As Rectangle
+            Return New Rectangle(r.X1, r.Y1, r.X2, r.Y2)
+        End Function
+        Friend Shared Function ToPdfRect(r As Rectangle) As PdfRectangle
+            Return New PdfRectangle(New XPoint(r.LLX, r.LLY), New XPoint(r.URX, r.URY))
+        End Function
+
+        Public ReadOnly Property PageInfo As PageInfo
+            Get
+                Return New PageInfo(Me)
+            End Get
+        End Property
+        ''' <summary>The visible part of the page; the media box when the page has no crop box.</summary>
         Public Property CropBox As Rectangle
             Get
-                Throw New NotImplementedException()
+                Return ToRect(If(PdfPage.HasCropBox, PdfPage.CropBox, PdfPage.MediaBox))
             End Get
             Set(value As Rectangle)
-                Throw New NotImplementedException()
+                Live().CropBox = ToPdfRect(value)
             End Set
         End Property
         Public Property MediaBox As Rectangle
             Get
-                Throw New NotImplementedException()
+                Return ToRect(PdfPage.MediaBox)
             End Get
             Set(value As Rectangle)
-                Throw New NotImplementedException()
+                Live().MediaBox = ToPdfRect(value)
             End Set
         End Property
+        ''' <summary>The page's crop box, turned for a page shown at 90 or 270 degrees.</summary>
         Public Property Rect As Rectangle
             Get
-                Throw New NotImplementedException()
+                Dim r As Rectangle = CropBox
+                If Rotate = Rotation.on90 OrElse Rotate = Rotation.on270 Then Return New Rectangle(r.LLY, r.LLX, r.URY, r.URX)
+                Return r
             End Get
             Set(value As Rectangle)
-                Throw New NotImplementedException()
+                Dim pp As PdfPage = Live()
+                pp.MediaBox = ToPdfRect(value)
+                pp.Elements.Remove("/CropBox")
             End Set
         End Property
         Public Property Rotate As Rotation
             Get
-                Throw New NotImplementedException()
+                Return CType(((PdfPage.Rotate Mod 360 + 360) Mod 360) \ 90, Rotation)
             End Get
             Set(value As Rotation)
-                Throw New NotImplementedException()
+                Live().Rotate = CInt(value) * 90
             End Set
         End Property
         Public ReadOnly Property ColorType As ColorType
@@ -173,32 +317,56 @@ Namespace Global.Aspose.Pdf
                 Throw New NotImplementedException()
             End Get
         End Property
+        ''' <summary>Sets the media box to width x height points from the origin, dropping any crop box.</summary>
         Public Sub SetPageSize(width As Double, height As Double)
-            Throw New NotImplementedException()
+            Dim pp As PdfPage = Live()
+            pp.MediaBox = New PdfRectangle(New XPoint(0, 0), New XPoint(width, height))
+            pp.Elements.Remove("/CropBox")
         End Sub
         Public Sub AddStamp(stamp As Stamp)
-            Throw New NotImplementedException()
+            stamp.Draw(Me)
         End Sub
         Public Function IsBlank(fillThresholdFactor As Double) As Boolean
             Throw New NotImplementedException()
         End Function
         Public Sub Accept(visitor As ImagePlacementAbsorber)
-            Throw New NotImplementedException()
+            visitor.Visit(Me)
         End Sub
         Public Sub Accept(visitor As Text.TextFragmentAbsorber)
-            Throw New NotImplementedException()
+            visitor.Visit(Me)
         End Sub
         Public Sub Accept(visitor As Text.ParagraphAbsorber)
-            Throw New NotImplementedException()
+            visitor.Visit(Me)
         End Sub
         Public Sub Accept(visitor As Text.TableAbsorber)
-            Throw New NotImplementedException()
+            visitor.Visit(Me)
         End Sub
     End Class
 
+    ''' <summary>The size of a page in points, read from and written to its media box.</summary>
     Partial Public Class PageInfo
+        Private ReadOnly _page As Page
+        Friend Sub New(page As Page)
+            _page = page
+        End Sub
         Public Property Width As Double
+            Get
+                Return _page.PdfPage.MediaBox.Width
+            End Get
+            Set(value As Double)
+                Dim r As PdfRectangle = _page.PdfPage.MediaBox
+                _page.Live().MediaBox = New PdfRectangle(New XPoint(r.X1, r.Y1), New XPoint(r.X1 + value, r.Y2))
+            End Set
+        End Property
         Public Property Height As Double
+            Get
+                Return _page.PdfPage.MediaBox.Height
+            End Get
+            Set(value As Double)
+                Dim r As PdfRectangle = _page.PdfPage.MediaBox
+                _page.Live().MediaBox = New PdfRectangle(New XPoint(r.X1, r.Y1), New XPoint(r.X2, r.Y1 + value))
+            End Set
+        End Property
     End Class
 
     Partial Public Class Rectangle
@@ -244,38 +412,6 @@ Namespace Global.Aspose.Pdf
         Public Shared ReadOnly Property Red As Color
             Get
                 Return FromRgb(System.Drawing.Color.Red)
-            End Get
-        End Property
-    End Class
-
-    Partial Public MustInherit Class Stamp
-        Public Property XIndent As Double
-        Public Property YIndent As Double
-        Public Property Width As Double
-        Public Property Height As Double
-        Public Property Background As Boolean
-        Public Property Opacity As Double = 1
-        Public Property RotateAngle As Double
-    End Class
-
-    Partial Public Class ImageStamp
-        Inherits Stamp
-        Public Sub New(imageFile As String)
-            Throw New NotImplementedException()
-        End Sub
-    End Class
-
-    Partial Public Class TextStamp
-        Inherits Stamp
-        Public Sub New(value As String)
-            Throw New NotImplementedException()
-        End Sub
-        Public Sub New(value As String, textState As Text.TextState)
-            Throw New NotImplementedException()
-        End Sub
-        Public ReadOnly Property TextState As Text.TextState
-            Get
-                Throw New NotImplementedException()
             End Get
         End Property
     End Class
