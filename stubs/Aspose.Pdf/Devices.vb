@@ -27,11 +27,17 @@ Namespace Global.Aspose.Pdf.Devices
         Public Property Height As Integer
         Public Property Resolution As Resolution
         Public Property Quality As Integer
+        ''' <summary>Writes the page (its crop box) as a Width x Height JPEG of the given quality.</summary>
         Public Sub Process(page As Page, output As Stream)
-            Throw New NotImplementedException()
+            Dim options As String = "-jpeg -jpegopt quality=" & Math.Max(0, Math.Min(100, Quality)) & " -rx " & Resolution.X & " -ry " & Resolution.Y
+            If Width > 0 AndAlso Height > 0 Then options &= " -scale-to-x " & Width & " -scale-to-y " & Height
+            Dim picture As Byte() = RenderPage(page.Doc.Snapshot(), page.Index + 1, options)
+            output.Write(picture, 0, picture.Length)
         End Sub
         Public Sub Process(page As Page, outputFileName As String)
-            Throw New NotImplementedException()
+            Using fs As New FileStream(outputFileName, FileMode.Create)
+                Process(page, fs)
+            End Using
         End Sub
     End Class
 End Namespace

@@ -1,8 +1,22 @@
-' Stand-in for Aspose.Pdf (a paid library that can't be had): the Facades classes, handed on to PDFsharp and pdftoppm.
+' Stand-in for Aspose.Pdf (a paid library that can't be had): the Facades classes, handed on to PDFsharp, pdftoppm and LibTiff.NET.
+Imports BitMiracle.LibTiff.Classic
+Imports PdfSharp.Pdf
+Imports PdfSharp.Pdf.IO
+
 Namespace Global.Aspose.Pdf.Facades
     Partial Public Class PdfFileEditor
+        ' Writes pages startPage..endPage (1-based) of inputFile into outputFile; a range outside the document raises.
         Public Function Extract(inputFile As String, startPage As Integer, endPage As Integer, outputFile As String) As Boolean
-            Throw New NotImplementedException()
+            Dim source As PdfDocument = PdfReader.Open(New MemoryStream(File.ReadAllBytes(inputFile)), PdfDocumentOpenMode.Import)
+            If startPage < 1 OrElse endPage > source.PageCount OrElse startPage > endPage Then
+                Throw New ArgumentOutOfRangeException(NameOf(endPage), "Pages " & startPage & "-" & endPage & " are not in 1-" & source.PageCount & ".")
+            End If
+            Dim target As New PdfDocument()
+            For i As Integer = startPage To endPage
+                target.AddPage(source.Pages(i - 1))
+            Next
+            target.Save(outputFile)
+            Return True
         End Function
     End Class
 
@@ -57,23 +71,108 @@ Namespace Global.Aspose.Pdf.Facades
         End Sub
     End Class
 
+    ' Renders pages StartPage..EndPage (1-based; 0 means the first or the last page) with pdftoppm, and
+    ' writes them as one multi-page TIFF.
     Partial Public Class PdfConverter
         Implements IDisposable
+        Private _doc As Document
+        Private ReadOnly _pages As New List(Of Byte())   ' each page as a binary PPM (P6)
         Public Property Password As String
         Public Property StartPage As Integer
         Public Property EndPage As Integer
+        Public Property Resolution As Integer = 150
         Public Sub BindPdf(srcDoc As Document)
-            Throw New NotImplementedException()
+            _doc = srcDoc
         End Sub
         Public Sub BindPdf(srcFile As String)
-            Throw New NotImplementedException()
+            _doc = New Document(srcFile)
         End Sub
         Public Sub DoConvert()
-            Throw New NotImplementedException()
+            _pages.Clear()
+            Dim first As Integer = If(StartPage < 1, 1, StartPage)
+            Dim last As Integer = If(EndPage < 1 OrElse EndPage > _doc.Pages.Count, _doc.Pages.Count, EndPage)
+            Dim pdf As Byte() = _doc.Snapshot()
+            For i As Integer = first To last
+                _pages.Add(RenderPage(pdf, i, "-r " & Resolution))
+            Next
         End Sub
+        ' None, LZW and RLE (PackBits) keep the colours; CCITT3 and CCITT4 are black and white.
         Public Sub SaveAsTIFF(outputFile As String, compressionType As Devices.CompressionType)
-            Throw New NotImplementedException()
+            If _pages.Count = 0 Then DoConvert()
+            Dim bilevel As Boolean = compressionType = Devices.CompressionType.CCITT3 OrElse compressionType = Devices.CompressionType.CCITT4
+            Using tif As Tiff = Tiff.Open(outputFile, "w")
+                If tif Is Nothing Then Throw New IOException("Cannot write " & outputFile)
+                For n As Integer = 0 To _pages.Count - 1
+                    Dim w, h As Integer
+                    Dim rgb As Byte() = ReadPpm(_pages(n), w, h)
+                    tif.SetField(TiffTag.IMAGEWIDTH, w)
+                    tif.SetField(TiffTag.IMAGELENGTH, h)
+                    tif.SetField(TiffTag.XRESOLUTION, CSng(Resolution))
+                    tif.SetField(TiffTag.YRESOLUTION, CSng(Resolution))
+                    tif.SetField(TiffTag.RESOLUTIONUNIT, ResUnit.INCH)
+                    tif.SetField(TiffTag.SUBFILETYPE, FileType.PAGE)
+                    tif.SetField(TiffTag.PAGENUMBER, n, _pages.Count)
+                    tif.SetField(TiffTag.PLANARCONFIG, PlanarConfig.CONTIG)
+                    tif.SetField(TiffTag.ROWSPERSTRIP, h)
+                    If bilevel Then
+                        tif.SetField(TiffTag.BITSPERSAMPLE, 1)
+                        tif.SetField(TiffTag.SAMPLESPERPIXEL, 1)
+                        tif.SetField(TiffTag.PHOTOMETRIC, Photometric.MINISWHITE)
+                        tif.SetField(TiffTag.COMPRESSION, If(compressionType = Devices.CompressionType.CCITT3, Compression.CCITTFAX3, Compression.CCITTFAX4))
+                        Dim line((w + 7) \ 8 - 1) As Byte
+                        For y As Integer = 0 To h - 1
+                            Array.Clear(line, 0, line.Length)
+                            For x As Integer = 0 To w - 1
+                                Dim k As Integer = (y * w + x) * 3
+                                If CInt(rgb(k)) * 299 + CInt(rgb(k + 1)) * 587 + CInt(rgb(k + 2)) * 114 < 128000 Then line(x \ 8) = line(x \ 8) Or CByte(&H80 >> (x Mod 8))
+                            Next
+                            tif.WriteScanline(line, y)
+                        Next
+                    Else
+                        tif.SetField(TiffTag.BITSPERSAMPLE, 8)
+                        tif.SetField(TiffTag.SAMPLESPERPIXEL, 3)
+                        tif.SetField(TiffTag.PHOTOMETRIC, Photometric.RGB)
+                        Select Case compressionType
+                            Case Devices.CompressionType.LZW : tif.SetField(TiffTag.COMPRESSION, Compression.LZW)
+                            Case Devices.CompressionType.RLE : tif.SetField(TiffTag.COMPRESSION, Compression.PACKBITS)
+                            Case Else : tif.SetField(TiffTag.COMPRESSION, Compression.NONE)
+                        End Select
+                        Dim line(w * 3 - 1) As Byte
+                        For y As Integer = 0 To h - 1
+                            Buffer.BlockCopy(rgb, y * w * 3, line, 0, line.Length)
+                            tif.WriteScanline(line, y)
+                        Next
+                    End If
+                    tif.WriteDirectory()
+                Next
+            End Using
         End Sub
+        ' The pixels (RGB, 8 bits each) of a binary PPM as pdftoppm writes it.
+        Private Shared Function ReadPpm(ppm As Byte(), ByRef width As Integer, ByRef height As Integer) As Byte()
+            Dim fields As New List(Of String)
+            Dim pos As Integer = 0
+            While fields.Count < 4
+                While Char.IsWhiteSpace(ChrW(ppm(pos)))
+                    pos += 1
+                End While
+                If ppm(pos) = AscW("#"c) Then
+                    While ppm(pos) <> 10
+                        pos += 1
+                    End While
+                    Continue While
+                End If
+                Dim start As Integer = pos
+                While Not Char.IsWhiteSpace(ChrW(ppm(pos)))
+                    pos += 1
+                End While
+                fields.Add(System.Text.Encoding.ASCII.GetString(ppm, start, pos - start))
+            End While
+            If fields(0) <> "P6" Then Throw New InvalidDataException("pdftoppm did not write a colour PPM.")
+            width = CInt(fields(1)) : height = CInt(fields(2))
+            Dim pixels(width * height * 3 - 1) As Byte
+            Buffer.BlockCopy(ppm, pos + 1, pixels, 0, pixels.Length)
+            Return pixels
+        End Function
         Public Sub Dispose() Implements IDisposable.Dispose
         End Sub
     End Class
