@@ -731,7 +731,7 @@ Partial Public Class Form1
 
         If ChDrawData.Checked Then
             ' A full-width colon is used because ":" is not allowed in Windows file names.
-            F1 = Year(Now) & "-" & Month(Now) & "-" & Day(Now) & " " & Hour(Now) & "：" & Minute(Now)
+            F1 = Year(Now) & "-" & Month(Now) & "-" & DateAndTime.Day(Now) & " " & Hour(Now) & "：" & Minute(Now)
 
             数据输出目录 = TOutputDir.Text & "\我的提取(" & F1 & ").xlsx"
 

@@ -16,11 +16,6 @@ Partial Public Class Form1
     Private JobsDesc(127) As GetPrintingInfos.JOB_INFO_1
     Private OpPause As Boolean = False
     Private OpResume As Boolean = False
-    ''' <summary>
-    ''' The default queue is read once when the form is built. A later change of the Windows default
-    ''' is not seen.
-    ''' </summary>
-    Private PrinterName As String = (New System.Printing.LocalPrintServer()).DefaultPrintQueue.Name
     Private PrintPdfViewer As New Aspose.Pdf.Facades.PdfViewer()
 
     Public Sub New()

@@ -6,12 +6,6 @@ Imports System.IO
 Partial Public Class Form1
     Inherits System.Windows.Forms.Form
 
-    ''' <summary>
-    ''' Native function from ImageHandle.dll. The DLL must be on the search path when ZoomPic is
-    ''' first called.
-    ''' </summary>
-    Private Declare Function ZoomPic Lib "ImageHandle.dll" (ByVal PicFileName As String, ByVal OutPicFile As String, ByVal NewWidth As Int32, ByVal NewHight As Int32) As Boolean
-
     Private Function SetOpacity(ByRef SrcImg As Bitmap, Optional ByVal Opacity As Single = 255) As Bitmap
         Dim TempBmp As Bitmap = SrcImg.Clone
         Opacity = Opacity / 255

@@ -167,6 +167,7 @@ Partial Public Class Form1
         End If
 
         LRefreshPrinters_Click(sender, e)
+        On Error Resume Next
         Dim AdobeKey As Microsoft.Win32.RegistryKey = Registry.ClassesRoot.OpenSubKey("acrobat").OpenSubKey("shell").OpenSubKey("open").OpenSubKey("command")
         AdobeAppPath = AdobeKey.GetValue("")
         ResultCode = InStrRev(AdobeAppPath, "\") ' "C:\Program Files\Adobe\Reader 9.0\Reader\Acrord32.exe" "%1"
@@ -174,7 +175,6 @@ Partial Public Class Form1
         AdobeAppPath = Mid(AdobeAppPath, 2)
         TmpPath = Environ("temp")
         VLDAdobe = GetSetting("TordeLinTools", "Default", "VLDAdobe", 0) = "1"
-        On Error Resume Next
         SaveSetting("TordeLinTools", "Default", "AppOver", 0)
         IsValidated = Cmd = "1" Or LCase(Cmd) = "true" Or 0
         AppPath = Path.GetDirectoryName(Application.ExecutablePath)

@@ -6,8 +6,6 @@ Imports System.Diagnostics
 Partial Public Class Form1
     Inherits System.Windows.Forms.Form
 
-    Public Declare Sub Sleep Lib "kernel32" Alias "Sleep" (ByVal dwMilliseconds As Int32)
-
     Private Sub CmbFunction_SelectedIndexChanged(sender As Object, e As EventArgs) Handles CmbFunction.SelectedIndexChanged
         ' Task 8 hides this form and shows Form2, then polls every 500 ms until FormUnloaded is
         ' True. Nothing in this handler sets it back, so Form2's side must do it, or this loop

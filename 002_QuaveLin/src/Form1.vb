@@ -212,9 +212,6 @@ Partial Public Class Form1
     ''' back into the variable after the call. This applies to every ImageHandle import below, so
     ''' file names are limited to the system code page.
     ''' </summary>
-    <DllImport("ImageHandle.dll", CharSet:=CharSet.Ansi, ExactSpelling:=True, SetLastError:=True)>
-    Private Shared Function ZoomPic(<MarshalAs(UnmanagedType.VBByRefStr)> ByRef PicFileName As String, <MarshalAs(UnmanagedType.VBByRefStr)> ByRef OutPicFile As String, ByVal NewWidth As Integer, ByVal NewHight As Integer) As Boolean
-    End Function
     ''' <summary>
     ''' Optional parameters on imports are filled in at each call site. Callers that omit them pass
     ''' 88 and False, and the native function always receives all four arguments.
@@ -265,8 +262,8 @@ Partial Public Class Form1
     ''' Sleep blocks the calling thread for the whole interval. On the UI thread the form stops
     ''' repainting and responding, so a value of 2000 freezes it for two seconds.
     ''' </summary>
-    <DllImport("kernel32", CharSet:=CharSet.Ansi, ExactSpelling:=True, SetLastError:=True)>
     Public Shared Sub Sleep(ByVal dwMilliseconds As Integer)
+        System.Threading.Thread.Sleep(dwMilliseconds)
     End Sub
 
     ''' <summary>

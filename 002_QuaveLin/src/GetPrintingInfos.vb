@@ -150,6 +150,34 @@ Module GetPrintingInfos
         Public Submitted As SYSTEMTIME
     End Structure
 
+    ''' <summary>
+    ''' The level-2 record that GetPrinter (ANSI) writes; only Status is read.
+    ''' </summary>
+    <StructLayout(LayoutKind.Sequential, CharSet:=CharSet.Ansi)>
+    Public Structure PRINTER_INFO_2
+        Public pServerName As String
+        Public pPrinterName As String
+        Public pShareName As String
+        Public pPortName As String
+        Public pDriverName As String
+        Public pComment As String
+        Public pLocation As String
+        Public pDevMode As IntPtr
+        Public pSepFile As String
+        Public pPrintProcessor As String
+        Public pDatatype As String
+        Public pParameters As String
+        Public pSecurityDescriptor As IntPtr
+        Public Attributes As Integer
+        Public Priority As Integer
+        Public DefaultPriority As Integer
+        Public StartTime As Integer
+        Public UntilTime As Integer
+        Public Status As Integer
+        Public cJobs As Integer
+        Public AveragePPM As Integer
+    End Structure
+
     Public Structure PRINTER_DEFAULTS
         Public pDatatype As String
         Public pDevMode As DEVMODE
