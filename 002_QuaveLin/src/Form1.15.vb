@@ -452,7 +452,7 @@ Partial Public Class Form1
             PageGrid.Columns(6).Visible = True
         Else
             ' Hidden custom counts are reset to 1, so they cannot carry over into a normal print.
-            PageGrid.Columns(6).Width = 0
+            PageGrid.Columns(6).Width = PageGrid.Columns(6).MinimumWidth
             PageGrid.Columns(6).Visible = False
             For i = 0 To PageGrid.Rows.Count - 1
                 PageGrid.Rows(i).Cells(6).Value = 1

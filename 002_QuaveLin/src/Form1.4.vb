@@ -37,8 +37,8 @@ Partial Public Class Form1
         PicPre.Visible = False
         LHidePre.Visible = False
         PageGrid.Columns(6).HeaderText = "视频数"
-        ' Width 0 hides column 6. Only task 4 renames its header.
-        PageGrid.Columns(6).Width = 0
+        ' The narrowest width (what .NET makes of 0; Mono throws for it) hides column 6. Only task 4 renames its header.
+        PageGrid.Columns(6).Width = PageGrid.Columns(6).MinimumWidth
         MenuSubAddFiles.Text = MenuSubAddFiles.Tag
         MenuSubReadFiles.Text = MenuSubReadFiles.Tag
         ChPdfImage.Checked = False
