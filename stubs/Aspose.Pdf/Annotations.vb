@@ -48,6 +48,12 @@ Namespace Global.Aspose.Pdf.Annotations
             Me.Script = javaScript
         End Sub
         Public Property Script As String
+        Friend Function ToPdf(pdf As PdfSharp.Pdf.PdfDocument) As PdfSharp.Pdf.PdfDictionary
+            Dim action As New PdfSharp.Pdf.PdfDictionary(pdf)
+            action.Elements.SetName("/S", "/JavaScript")
+            action.Elements.SetString("/JS", Script)
+            Return action
+        End Function
     End Class
 
     Partial Public Class MediaClipData

@@ -51,8 +51,17 @@ Namespace Global.Aspose.Pdf
             Load(ms.ToArray())
         End Sub
         Private Sub Load(bytes As Byte())
-            _pdf = PdfReader.Open(New MemoryStream(bytes), PdfDocumentOpenMode.Modify)
-            _bytes = bytes
+            Try
+                _pdf = PdfReader.Open(New MemoryStream(bytes), PdfDocumentOpenMode.Modify)
+                _bytes = bytes
+            Catch ex As PdfReaderException When ex.Message.Contains("owner password")
+                ' PDFsharp changes a document locked by an owner password only through a copy of its pages.
+                Dim locked As PdfDocument = PdfReader.Open(New MemoryStream(bytes), PdfDocumentOpenMode.Import)
+                _pdf = New PdfDocument()
+                For i As Integer = 0 To locked.PageCount - 1
+                    _pdf.AddPage(locked.Pages(i))
+                Next
+            End Try
         End Sub
 
         ''' <summary>The document for reading.</summary>
@@ -138,15 +147,29 @@ Namespace Global.Aspose.Pdf
         End Property
         Public ReadOnly Property Outlines As OutlineCollection
             Get
-                Throw New NotImplementedException()
+                Return New OutlineCollection(Me)
             End Get
         End Property
         Public ReadOnly Property Form As Forms.Form
             Get
-                Throw New NotImplementedException()
+                If _form Is Nothing Then _form = New Forms.Form(Me)
+                Return _form
             End Get
         End Property
+        ' A JavascriptAction set here runs when the document opens.
         Public Property OpenAction As Object
+            Get
+                Return _openAction
+            End Get
+            Set(value As Object)
+                _openAction = value
+                Dim catalog As PdfDictionary = Live().Internals.Catalog
+                catalog.Elements.Remove("/OpenAction")
+                Dim js As Annotations.JavascriptAction = TryCast(value, Annotations.JavascriptAction)
+                If js IsNot Nothing Then catalog.Elements("/OpenAction") = js.ToPdf(_pdf)
+            End Set
+        End Property
+        Private _openAction As Object
 
         ''' <summary>Removes the document's encryption, so that it is saved without it.</summary>
         Public Sub Decrypt()
@@ -297,9 +320,22 @@ Namespace Global.Aspose.Pdf
                 Live().Rotate = CInt(value) * 90
             End Set
         End Property
+        ' The page drawn at 36 dpi, as RGB pixels.
+        Private Function Pixels() As Byte()
+            Dim w, h As Integer
+            Return ReadPpm(RenderPage(Doc.Snapshot(), Index + 1, "-r 36"), w, h)
+        End Function
+        ' Rgb when a drawn pixel has colour, BlackAndWhite when all are black or white, else Grayscale.
         Public ReadOnly Property ColorType As ColorType
             Get
-                Throw New NotImplementedException()
+                Dim rgb As Byte() = Pixels()
+                Dim result As ColorType = ColorType.BlackAndWhite
+                For k As Integer = 0 To rgb.Length - 3 Step 3
+                    Dim r As Integer = rgb(k), g As Integer = rgb(k + 1), b As Integer = rgb(k + 2)
+                    If Math.Max(r, Math.Max(g, b)) - Math.Min(r, Math.Min(g, b)) > 16 Then Return ColorType.Rgb
+                    If r > 16 AndAlso r < 240 Then result = ColorType.Grayscale
+                Next
+                Return result
             End Get
         End Property
         Public ReadOnly Property Annotations As Annotations.AnnotationCollection
@@ -326,8 +362,14 @@ Namespace Global.Aspose.Pdf
         Public Sub AddStamp(stamp As Stamp)
             stamp.Draw(Me)
         End Sub
+        ' True when the share of the page's pixels that are not white is at most fillThresholdFactor (0..1).
         Public Function IsBlank(fillThresholdFactor As Double) As Boolean
-            Throw New NotImplementedException()
+            Dim rgb As Byte() = Pixels()
+            Dim filled As Integer = 0
+            For k As Integer = 0 To rgb.Length - 3 Step 3
+                If rgb(k) < 240 OrElse rgb(k + 1) < 240 OrElse rgb(k + 2) < 240 Then filled += 1
+            Next
+            Return filled <= fillThresholdFactor * (rgb.Length \ 3)
         End Function
         Public Sub Accept(visitor As ImagePlacementAbsorber)
             visitor.Visit(Me)
@@ -500,8 +542,15 @@ Namespace Global.Aspose.Pdf
     End Class
 
     Partial Public Class OutlineCollection
+        Private ReadOnly _doc As Document
+        Friend Sub New(doc As Document)
+            _doc = doc
+        End Sub
+        ' Removes all bookmarks.
         Public Sub Delete()
-            Throw New NotImplementedException()
+            Dim pdf As PdfDocument = _doc.Live()
+            pdf.Internals.Catalog.Elements.Remove("/Outlines")
+            pdf.Outlines.Clear()
         End Sub
     End Class
 

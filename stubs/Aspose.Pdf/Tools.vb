@@ -38,5 +38,32 @@ Namespace Global.Aspose.Pdf
                 Directory.Delete(dir, True)
             End Try
         End Function
+
+        ' The pixels (RGB, 8 bits each) of a binary PPM as pdftoppm writes it.
+        Friend Function ReadPpm(ppm As Byte(), ByRef width As Integer, ByRef height As Integer) As Byte()
+            Dim fields As New List(Of String)
+            Dim pos As Integer = 0
+            While fields.Count < 4
+                While Char.IsWhiteSpace(ChrW(ppm(pos)))
+                    pos += 1
+                End While
+                If ppm(pos) = AscW("#"c) Then
+                    While ppm(pos) <> 10
+                        pos += 1
+                    End While
+                    Continue While
+                End If
+                Dim start As Integer = pos
+                While Not Char.IsWhiteSpace(ChrW(ppm(pos)))
+                    pos += 1
+                End While
+                fields.Add(System.Text.Encoding.ASCII.GetString(ppm, start, pos - start))
+            End While
+            If fields(0) <> "P6" Then Throw New InvalidDataException("pdftoppm did not write a colour PPM.")
+            width = CInt(fields(1)) : height = CInt(fields(2))
+            Dim pixels(width * height * 3 - 1) As Byte
+            Buffer.BlockCopy(ppm, pos + 1, pixels, 0, pixels.Length)
+            Return pixels
+        End Function
     End Module
 End Namespace
