@@ -97,8 +97,23 @@ Namespace Global.Aspose.Pdf
             End Get
         End Property
 
+        ' The text in TextState's font, size and colour, its box's lower-left corner at XIndent, YIndent.
         Friend Overrides Sub Draw(page As Page)
-            Throw New NotImplementedException()
+            Dim font As XFont = Text.FcFontResolver.FontFor(If(_textState.Font Is Nothing, Nothing, _textState.Font.FontName), _textState.FontSize, _value)
+            Dim c As Color = If(_textState.ForegroundColor, Color.Black)
+            Dim brush As New XSolidBrush(XColor.FromArgb(CInt(255 * Math.Max(0, Math.Min(1, Opacity))), c.R, c.G, c.B))
+            Dim size As XSize
+            Using measure As XGraphics = XGraphics.CreateMeasureContext(New XSize(1000, 1000), XGraphicsUnit.Point, XPageDirection.Downwards)
+                size = measure.MeasureString(_value, font)
+            End Using
+            Dim x, yTop As Double
+            Using gfx As XGraphics = Open(page, size.Width, size.Height, x, yTop)
+                If _textState.BackgroundColor IsNot Nothing Then
+                    Dim b As Color = _textState.BackgroundColor
+                    gfx.DrawRectangle(New XSolidBrush(XColor.FromArgb(b.R, b.G, b.B)), x, yTop, size.Width, size.Height)
+                End If
+                gfx.DrawString(_value, font, brush, New XRect(x, yTop, size.Width, size.Height), XStringFormats.TopLeft)
+            End Using
         End Sub
     End Class
 End Namespace
