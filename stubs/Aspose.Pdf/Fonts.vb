@@ -16,6 +16,7 @@ Namespace Global.Aspose.Pdf.Text
                 If GlobalFontSettings.FontResolver Is Nothing Then GlobalFontSettings.FontResolver = New FcFontResolver()
             End SyncLock
             If String.IsNullOrEmpty(family) Then family = "Arial"
+            family = System.Text.RegularExpressions.Regex.Replace(family, "^[A-Z]{6}\+", "")
             If text.Any(Function(c) AscW(c) >= &H2E80) Then family &= "|cjk"
             Return New XFont(family, If(size > 0, size, 12), XFontStyleEx.Regular, New XPdfFontOptions(PdfSharp.Pdf.PdfFontEncoding.Unicode))
         End Function

@@ -37,6 +37,7 @@ Namespace Global.Aspose.Pdf
         Private _pages As PageCollection
         Private _fileName As String
         Private _form As Forms.Form
+        Friend ReadOnly TextEdits As New List(Of Text.TextFragment)   ' fragments read from the pages, drawn again if changed
 
         Public Sub New()
             _pdf = New PdfDocument()
@@ -81,6 +82,9 @@ Namespace Global.Aspose.Pdf
         ''' <summary>The document as PDF bytes, as it stands now. PDFsharp saves a document only once, so the
         ''' saved bytes are opened again and the Page objects handed out are moved onto the reopened pages.</summary>
         Friend Function Snapshot() As Byte()
+            For Each fragment As Text.TextFragment In TextEdits.ToArray()
+                fragment.Apply()
+            Next
             If _bytes Is Nothing Then
                 Dim order As New List(Of PdfPage)
                 For i As Integer = 0 To _pdf.PageCount - 1
