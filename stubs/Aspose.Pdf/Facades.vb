@@ -29,22 +29,70 @@ Namespace Global.Aspose.Pdf.Facades
         Public Property Rectangle As Rectangle
     End Class
 
+    ' Finds and deletes the stamps this stand-in drew: each is a content stream of its page, marked with its id, text and box.
     Partial Public Class PdfContentEditor
         Implements IDisposable
+        Friend Const StampKey As String = "/StampInfo"
+        Private _doc As Document
+
         Public Sub BindPdf(srcDoc As Document)
-            Throw New NotImplementedException()
+            _doc = srcDoc
         End Sub
         Public Sub BindPdf(srcFile As String)
-            Throw New NotImplementedException()
+            _doc = New Document(srcFile)
         End Sub
-        Public Function GetStamps(pageNumber As Integer) As StampInfo()
-            Throw New NotImplementedException()
+
+        ' The stamp marks of a page's content streams, by their place in /Contents.
+        Friend Shared Function Marks(pp As PdfPage) As List(Of KeyValuePair(Of Integer, PdfDictionary))
+            Dim result As New List(Of KeyValuePair(Of Integer, PdfDictionary))
+            For i As Integer = 0 To pp.Contents.Elements.Count - 1
+                Dim stream As PdfDictionary = TryCast(pp.Contents.Elements.GetObject(i), PdfDictionary)
+                Dim info As PdfDictionary = If(stream Is Nothing, Nothing, TryCast(stream.Elements.GetObject(StampKey), PdfDictionary))
+                If info IsNot Nothing Then result.Add(New KeyValuePair(Of Integer, PdfDictionary)(i, info))
+            Next
+            Return result
         End Function
+
+        Friend Shared Function NextStampId(pdf As PdfDocument) As Integer
+            Dim last As Integer = 0
+            For Each pp As PdfPage In pdf.Pages
+                For Each m In Marks(pp)
+                    last = Math.Max(last, m.Value.Elements.GetInteger("/Id"))
+                Next
+            Next
+            Return last + 1
+        End Function
+
+        Public Function GetStamps(pageNumber As Integer) As StampInfo()
+            Dim result As New List(Of StampInfo)
+            For Each m In Marks(_doc.Pages(pageNumber).PdfPage)
+                Dim r As PdfRectangle = m.Value.Elements.GetRectangle("/Rect")
+                result.Add(New StampInfo With {.StampId = m.Value.Elements.GetInteger("/Id"), .Text = m.Value.Elements.GetString("/Text"),
+                                               .Rectangle = New Rectangle(r.X1, r.Y1, r.X2, r.Y2)})
+            Next
+            Return result.ToArray()
+        End Function
+
+        ' Deletes the stamps with this id from every page. A stamp's stream is emptied but for the q and Q that PDFsharp put
+        ' around earlier content, so the page's graphics states stay balanced.
         Public Sub DeleteStampById(stampId As Integer)
-            Throw New NotImplementedException()
+            Dim pdf As PdfDocument = _doc.Live()
+            For Each pp As PdfPage In pdf.Pages
+                For Each m In Marks(pp)
+                    If m.Value.Elements.GetInteger("/Id") <> stampId Then Continue For
+                    Dim stream As PdfDictionary = CType(pp.Contents.Elements.GetObject(m.Key), PdfDictionary)
+                    Dim ops As String = System.Text.Encoding.ASCII.GetString(stream.Stream.UnfilteredValue)
+                    Dim balance As Integer = System.Text.RegularExpressions.Regex.Matches(ops, "(?<![^\s])q(?![^\s])").Count -
+                                             System.Text.RegularExpressions.Regex.Matches(ops, "(?<![^\s])Q(?![^\s])").Count
+                    stream.Elements.Remove("/Filter")
+                    stream.Elements.Remove(StampKey)
+                    stream.Stream.Value = System.Text.Encoding.ASCII.GetBytes(String.Concat(Enumerable.Repeat(If(balance > 0, "q ", "Q "), Math.Abs(balance))))
+                Next
+            Next
         End Sub
+
         Public Sub Save(destFile As String)
-            Throw New NotImplementedException()
+            _doc.Save(destFile)
         End Sub
         Public Sub Dispose() Implements IDisposable.Dispose
         End Sub

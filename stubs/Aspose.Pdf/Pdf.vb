@@ -146,7 +146,7 @@ Namespace Global.Aspose.Pdf
         End Property
         Public ReadOnly Property EmbeddedFiles As EmbeddedFileCollection
             Get
-                Throw New NotImplementedException()
+                Return New EmbeddedFileCollection(Me)
             End Get
         End Property
         Public ReadOnly Property Outlines As OutlineCollection
@@ -344,7 +344,7 @@ Namespace Global.Aspose.Pdf
         End Property
         Public ReadOnly Property Annotations As Annotations.AnnotationCollection
             Get
-                Throw New NotImplementedException()
+                Return New Annotations.AnnotationCollection(Me)
             End Get
         End Property
         Public ReadOnly Property Contents As OperatorCollection
@@ -567,19 +567,60 @@ Namespace Global.Aspose.Pdf
         End Sub
     End Class
 
+    ''' <summary>The files attached to the document (/Names /EmbeddedFiles).</summary>
     Partial Public Class EmbeddedFileCollection
         Implements IEnumerable
+        Private ReadOnly _doc As Document
+        Friend Sub New(doc As Document)
+            _doc = doc
+        End Sub
         Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-            Throw New NotImplementedException()
+            Dim result As New List(Of FileSpecification)
+            Dim names As PdfDictionary = _doc.Pdf.Internals.Catalog.Elements.GetDictionary("/Names")
+            Dim files As PdfDictionary = If(names Is Nothing, Nothing, names.Elements.GetDictionary("/EmbeddedFiles"))
+            If files IsNot Nothing Then Collect(files, result)
+            Return result.GetEnumerator()
         End Function
+        ' Walks a name tree: /Names holds name, file specification pairs; /Kids holds subtrees.
+        Private Shared Sub Collect(node As PdfDictionary, result As List(Of FileSpecification))
+            Dim pairs As PdfArray = TryCast(node.Elements.GetObject("/Names"), PdfArray)
+            If pairs IsNot Nothing Then
+                For i As Integer = 1 To pairs.Elements.Count - 1 Step 2
+                    Dim spec As FileSpecification = FileSpecification.Read(TryCast(pairs.Elements.GetObject(i), PdfDictionary))
+                    If spec IsNot Nothing Then result.Add(spec)
+                Next
+            End If
+            Dim kids As PdfArray = TryCast(node.Elements.GetObject("/Kids"), PdfArray)
+            If kids IsNot Nothing Then
+                For i As Integer = 0 To kids.Elements.Count - 1
+                    Collect(TryCast(kids.Elements.GetObject(i), PdfDictionary), result)
+                Next
+            End If
+        End Sub
     End Class
 
+    ''' <summary>A file specification with its embedded file (/EF) read out.</summary>
     Partial Public Class FileSpecification
         Public Property Name As String
         Public Property Description As String
         Public Property MIMEType As String
         Public Property Contents As Stream
         Public Property Params As FileParams
+        Friend Shared Function Read(spec As PdfDictionary) As FileSpecification
+            If spec Is Nothing Then Return Nothing
+            Dim result As New FileSpecification With {
+                .Name = If(spec.Elements.ContainsKey("/UF"), spec.Elements.GetString("/UF"), spec.Elements.GetString("/F")),
+                .Description = spec.Elements.GetString("/Desc")}
+            Dim ef As PdfDictionary = spec.Elements.GetDictionary("/EF")
+            Dim file As PdfDictionary = If(ef Is Nothing, Nothing, TryCast(If(ef.Elements.GetObject("/F"), ef.Elements.GetObject("/UF")), PdfDictionary))
+            If file IsNot Nothing AndAlso file.Stream IsNot Nothing Then
+                result.Contents = New MemoryStream(file.Stream.UnfilteredValue)
+                If file.Elements.ContainsKey("/Subtype") Then result.MIMEType = file.Elements.GetName("/Subtype").TrimStart("/"c).Replace("#2F", "/").Replace("#2f", "/")
+                Dim params As PdfDictionary = file.Elements.GetDictionary("/Params")
+                If params IsNot Nothing Then result.Params = New FileParams With {.Size = params.Elements.GetInteger("/Size")}
+            End If
+            Return result
+        End Function
     End Class
 
     Partial Public Class FileParams

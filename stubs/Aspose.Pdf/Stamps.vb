@@ -17,6 +17,18 @@ Namespace Global.Aspose.Pdf
 
         Friend MustOverride Sub Draw(page As Page)
 
+        ''' <summary>Marks the content stream that the last drawing added (first when behind, else last) as a stamp, with a new id, its
+        ''' text and its box, so that PdfContentEditor finds and deletes it.</summary>
+        Friend Sub Mark(page As Page, text As String, w As Double, h As Double)
+            Dim pp As PdfPage = page.PdfPage
+            Dim stream As PdfDictionary = CType(pp.Contents.Elements.GetObject(If(Background, 0, pp.Contents.Elements.Count - 1)), PdfDictionary)
+            Dim info As New PdfDictionary(page.Doc.Pdf)
+            info.Elements.SetInteger("/Id", Facades.PdfContentEditor.NextStampId(page.Doc.Pdf))
+            info.Elements("/Text") = New PdfString(text, PdfStringEncoding.Unicode)
+            info.Elements("/Rect") = New PdfRectangle(New XPoint(XIndent, YIndent), New XPoint(XIndent + w, YIndent + h))
+            stream.Elements(Facades.PdfContentEditor.StampKey) = info
+        End Sub
+
         ''' <summary>Opens XGraphics on the page, turned by RotateAngle about the centre of the box (x, yTop, w, h) in XGraphics' top-down coordinates.</summary>
         Friend Function Open(page As Page, w As Double, h As Double, ByRef x As Double, ByRef yTop As Double) As XGraphics
             Dim pp As PdfPage = page.Live()
@@ -71,6 +83,7 @@ Namespace Global.Aspose.Pdf
                 Dim picture As PdfSharp.Drawing.XImage = PdfSharp.Drawing.XImage.FromStream(PictureStream())
                 gfx.DrawImage(picture, x, yTop, Width, Height)
             End Using
+            Mark(page, "", Width, Height)
         End Sub
     End Class
 
@@ -114,6 +127,7 @@ Namespace Global.Aspose.Pdf
                 End If
                 gfx.DrawString(_value, font, brush, New XRect(x, yTop, size.Width, size.Height), XStringFormats.TopLeft)
             End Using
+            Mark(page, _value, size.Width, size.Height)
         End Sub
     End Class
 End Namespace
