@@ -466,70 +466,117 @@ Namespace Global.Aspose.Pdf
         Public Property ImageStream As Stream
     End Class
 
+    ''' <summary>The size in pixels of a picture placed on a page.</summary>
     Partial Public Class XImage
-        Public ReadOnly Property Width As Integer
-            Get
-                Throw New NotImplementedException()
-            End Get
-        End Property
-        Public ReadOnly Property Height As Integer
-            Get
-                Throw New NotImplementedException()
-            End Get
-        End Property
+        Public Property Width As Integer
+        Public Property Height As Integer
     End Class
 
+    ''' <summary>Finds the pictures placed on pages, through PdfPig.</summary>
     Partial Public Class ImagePlacementAbsorber
-        Public ReadOnly Property ImagePlacements As ImagePlacementCollection
-            Get
-                Throw New NotImplementedException()
-            End Get
-        End Property
+        Public ReadOnly Property ImagePlacements As New ImagePlacementCollection
         Public Sub Visit(page As Page)
-            Throw New NotImplementedException()
+            Dim number As Integer = page.Index + 1
+            Using pig As UglyToad.PdfPig.PdfDocument = UglyToad.PdfPig.PdfDocument.Open(page.Doc.Snapshot())
+                Dim sameSize As New Dictionary(Of String, Integer)
+                For Each picture As UglyToad.PdfPig.Content.IPdfImage In pig.GetPage(number).GetImages()
+                    Dim size As String = picture.WidthInSamples & "x" & picture.HeightInSamples
+                    Dim n As Integer = 0
+                    sameSize.TryGetValue(size, n)
+                    sameSize(size) = n + 1
+                    Dim bytes As Byte() = picture.RawMemory.ToArray()
+                    Dim png As Byte() = Nothing
+                    If Not (bytes.Length > 2 AndAlso bytes(0) = &HFF AndAlso bytes(1) = &HD8) Then
+                        If Not picture.TryGetPng(png) Then png = Nothing
+                        bytes = Nothing
+                    End If
+                    ImagePlacements.Add(New ImagePlacement(page, picture.WidthInSamples, picture.HeightInSamples, n,
+                        New Rectangle(picture.Bounds.Left, picture.Bounds.Bottom, picture.Bounds.Right, picture.Bounds.Top), bytes, png))
+                Next
+            End Using
         End Sub
         Public Sub Visit(pdf As Document)
-            Throw New NotImplementedException()
+            For Each page As Page In pdf.Pages
+                Visit(page)
+            Next
         End Sub
     End Class
 
     Partial Public Class ImagePlacementCollection
-        Implements IEnumerable
-        Public ReadOnly Property Count As Integer
+        Inherits List(Of ImagePlacement)
+        Default Public Shadows ReadOnly Property Item(index As Integer) As ImagePlacement
             Get
-                Throw New NotImplementedException()
+                Return MyBase.Item(index - 1)
             End Get
         End Property
-        Default Public ReadOnly Property Item(index As Integer) As ImagePlacement
-            Get
-                Throw New NotImplementedException()
-            End Get
-        End Property
-        Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-            Throw New NotImplementedException()
-        End Function
     End Class
 
+    ''' <summary>A picture on a page: its size in pixels, its place in points, its bytes (JPEG as stored, else PNG).</summary>
     Partial Public Class ImagePlacement
+        Private ReadOnly _page As Page
+        Private ReadOnly _nth As Integer          ' how many pictures of the same size come before it on the page
+        Private ReadOnly _jpeg, _png As Byte()
+
+        Friend Sub New(page As Page, width As Integer, height As Integer, nth As Integer, rect As Rectangle, jpeg As Byte(), png As Byte())
+            _page = page : _nth = nth : _jpeg = jpeg : _png = png
+            Image = New XImage With {.Width = width, .Height = height}
+            Rectangle = rect
+        End Sub
         Public ReadOnly Property Image As XImage
-            Get
-                Throw New NotImplementedException()
-            End Get
-        End Property
         Public ReadOnly Property Rectangle As Rectangle
-            Get
-                Throw New NotImplementedException()
-            End Get
-        End Property
+
+        ''' <summary>Writes the picture as a JPEG.</summary>
         Public Sub Save(output As Stream)
-            Throw New NotImplementedException()
+            Save(output, System.Drawing.Imaging.ImageFormat.Jpeg)
         End Sub
         Public Sub Save(output As Stream, format As System.Drawing.Imaging.ImageFormat)
-            Throw New NotImplementedException()
+            If _jpeg IsNot Nothing AndAlso format.Equals(System.Drawing.Imaging.ImageFormat.Jpeg) Then
+                output.Write(_jpeg, 0, _jpeg.Length)
+                Return
+            End If
+            If _jpeg Is Nothing AndAlso _png Is Nothing Then Throw New NotSupportedException("PdfPig cannot decode this picture.")
+            Using picture As System.Drawing.Image = System.Drawing.Image.FromStream(New MemoryStream(If(_jpeg, _png)))
+                picture.Save(output, format)
+            End Using
         End Sub
+
+        ''' <summary>Hides the picture: the page's resource name for it now names an empty drawing (other pages keep theirs).</summary>
         Public Sub Hide()
-            Throw New NotImplementedException()
+            Dim pp As PdfPage = _page.Live()
+            Dim pdf As PdfDocument = _page.Doc.Pdf
+            Dim oldResources As PdfDictionary = pp.Elements.GetDictionary("/Resources")
+            If oldResources Is Nothing Then Return
+            Dim oldXObjects As PdfDictionary = oldResources.Elements.GetDictionary("/XObject")
+            If oldXObjects Is Nothing Then Return
+            Dim resources As PdfDictionary = CopyOf(pdf, oldResources), xobjects As PdfDictionary = CopyOf(pdf, oldXObjects)
+            resources.Elements("/XObject") = xobjects
+            pp.Elements("/Resources") = resources
+            Dim n As Integer = 0
+            For Each key As String In xobjects.Elements.Keys.ToArray()
+                Dim x As PdfDictionary = TryCast(xobjects.Elements.GetObject(key), PdfDictionary)
+                If x Is Nothing OrElse x.Elements.GetName("/Subtype") <> "/Image" Then Continue For
+                If x.Elements.GetInteger("/Width") <> Image.Width OrElse x.Elements.GetInteger("/Height") <> Image.Height Then Continue For
+                If n = _nth Then
+                    Dim empty As New PdfDictionary(pdf)
+                    empty.Elements.SetName("/Type", "/XObject")
+                    empty.Elements.SetName("/Subtype", "/Form")
+                    empty.Elements("/BBox") = New PdfRectangle(New XPoint(0, 0), New XPoint(1, 1))
+                    empty.CreateStream(New Byte() {})
+                    pdf.Internals.AddObject(empty)
+                    xobjects.Elements(key) = empty.Reference
+                    Return
+                End If
+                n += 1
+            Next
         End Sub
+
+        Private Shared Function CopyOf(pdf As PdfDocument, source As PdfDictionary) As PdfDictionary
+            Dim result As New PdfDictionary(pdf)
+            For Each key As String In source.Elements.Keys
+                result.Elements(key) = source.Elements(key)
+            Next
+            Return result
+        End Function
     End Class
 
     Partial Public MustInherit Class [Operator]
