@@ -98,24 +98,40 @@ Namespace Global.Aspose.Pdf.Facades
         End Sub
     End Class
 
+    ' Prints through CUPS: the document goes to lp with the printer, copies and page range of the settings.
     Partial Public Class PdfViewer
         Implements IDisposable
+        Private _doc As Document
         Public Property AutoResize As Boolean
         Public Sub BindPdf(srcDoc As Document)
-            Throw New NotImplementedException()
+            _doc = srcDoc
         End Sub
         Public Sub BindPdf(srcFile As String)
-            Throw New NotImplementedException()
+            _doc = New Document(srcFile)
         End Sub
         Public Sub PrintDocumentWithSettings(printerSettings As System.Drawing.Printing.PrinterSettings)
-            Throw New NotImplementedException()
+            PrintDocumentWithSettings(Nothing, printerSettings)
         End Sub
         Public Sub PrintDocumentWithSettings(pageSettings As System.Drawing.Printing.PageSettings, printerSettings As System.Drawing.Printing.PrinterSettings)
-            Throw New NotImplementedException()
+            Dim args As String = ""
+            If Not String.IsNullOrEmpty(printerSettings.PrinterName) Then args &= " -d " & Quote(printerSettings.PrinterName)
+            args &= " -n " & Math.Max(1, CInt(printerSettings.Copies))
+            If printerSettings.PrintRange = System.Drawing.Printing.PrintRange.SomePages Then args &= " -P " & printerSettings.FromPage & "-" & printerSettings.ToPage
+            If AutoResize Then args &= " -o fit-to-page"
+            Dim dir As String = NewTempDir()
+            Try
+                Dim file As String = Path.Combine(dir, "print.pdf")
+                System.IO.File.WriteAllBytes(file, _doc.Snapshot())
+                Run("lp", args & " " & Quote(file))
+            Finally
+                Directory.Delete(dir, True)
+            End Try
         End Sub
         Public Sub Close()
+            _doc = Nothing
         End Sub
         Public Sub Dispose() Implements IDisposable.Dispose
+            Close()
         End Sub
     End Class
 

@@ -38,6 +38,7 @@ Namespace Global.Aspose.Pdf
         Private _fileName As String
         Private _form As Forms.Form
         Friend ReadOnly TextEdits As New List(Of Text.TextFragment)   ' fragments read from the pages, drawn again if changed
+        Friend ReadOnly Pending As New List(Of Action)                ' drawings to make before the document is next read or saved
 
         Public Sub New()
             _pdf = New PdfDocument()
@@ -85,6 +86,10 @@ Namespace Global.Aspose.Pdf
             For Each fragment As Text.TextFragment In TextEdits.ToArray()
                 fragment.Apply()
             Next
+            For Each draw As Action In Pending.ToArray()
+                draw()
+            Next
+            Pending.Clear()
             If _bytes Is Nothing Then
                 Dim order As New List(Of PdfPage)
                 For i As Integer = 0 To _pdf.PageCount - 1
@@ -349,19 +354,17 @@ Namespace Global.Aspose.Pdf
         End Property
         Public ReadOnly Property Contents As OperatorCollection
             Get
-                Throw New NotImplementedException()
+                Return New OperatorCollection(Me)
             End Get
         End Property
         Public ReadOnly Property Paragraphs As Paragraphs
             Get
-                Throw New NotImplementedException()
+                Return New Paragraphs(Me)
             End Get
         End Property
-        ''' <summary>Sets the media box to width x height points from the origin, dropping any crop box.</summary>
+        ''' <summary>Sets the media box to width x height points from the origin; a crop box stays.</summary>
         Public Sub SetPageSize(width As Double, height As Double)
-            Dim pp As PdfPage = Live()
-            pp.MediaBox = New PdfRectangle(New XPoint(0, 0), New XPoint(width, height))
-            pp.Elements.Remove("/CropBox")
+            Live().MediaBox = New PdfRectangle(New XPoint(0, 0), New XPoint(width, height))
         End Sub
         Public Sub AddStamp(stamp As Stamp)
             stamp.Draw(Me)
@@ -579,16 +582,31 @@ Namespace Global.Aspose.Pdf
         End Function
     End Class
 
-    Partial Public MustInherit Class [Operator]
+    ''' <summary>The content of a page, taken whole: PDFsharp copies it with its resources, in the page's own coordinates.</summary>
+    Partial Public Class [Operator]
+        Friend ReadOnly Source As Page
+        Friend Sub New(source As Page)
+            Me.Source = source
+        End Sub
     End Class
 
     Partial Public Class OperatorCollection
         Implements IEnumerable
+        Private ReadOnly _page As Page
+        Friend Sub New(page As Page)
+            _page = page
+        End Sub
+        ''' <summary>Puts the content (and resources) of the operator's page on this page, in place of what it had.</summary>
         Public Sub Add(op As [Operator])
-            Throw New NotImplementedException()
+            Dim copy As PdfPage = op.Source.Doc.ImportSource().Pages(op.Source.Index)
+            Dim pdf As PdfDocument = _page.Doc.Live()
+            Dim carrier As PdfPage = pdf.AddPage(copy)
+            _page.PdfPage.Elements("/Resources") = carrier.Elements("/Resources")
+            _page.PdfPage.Elements("/Contents") = carrier.Elements("/Contents")
+            pdf.Pages.Remove(carrier)
         End Sub
         Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-            Throw New NotImplementedException()
+            Return New List(Of [Operator]) From {New [Operator](_page)}.GetEnumerator()
         End Function
     End Class
 
@@ -608,9 +626,17 @@ Namespace Global.Aspose.Pdf
     Partial Public MustInherit Class BaseParagraph
     End Class
 
+    ''' <summary>Paragraphs put on a page; a Graph is drawn when the document is saved, its lower-left corner at the crop box's.</summary>
     Partial Public Class Paragraphs
+        Private ReadOnly _page As Page
+        Friend Sub New(page As Page)
+            _page = page
+        End Sub
         Public Sub Add(paragraph As BaseParagraph)
-            Throw New NotImplementedException()
+            Dim graph As Drawing.Graph = TryCast(paragraph, Drawing.Graph)
+            If graph Is Nothing Then Throw New NotSupportedException("Only a Graph can be added to a page here.")
+            Dim page As Page = _page
+            _page.Doc.Pending.Add(Sub() graph.Draw(page))
         End Sub
     End Class
 
