@@ -30,7 +30,9 @@ Namespace Global.Aspose.Pdf.Devices
         ''' <summary>Writes the page (its crop box) as a Width x Height JPEG of the given quality.</summary>
         Public Sub Process(page As Page, output As Stream)
             Dim options As String = "-jpeg -jpegopt quality=" & Math.Max(0, Math.Min(100, Quality)) & " -rx " & Resolution.X & " -ry " & Resolution.Y
-            If Width > 0 AndAlso Height > 0 Then options &= " -scale-to-x " & Width & " -scale-to-y " & Height
+            ' pdftoppm scales the page as shown, turned by its rotation; the picture is still Width x Height.
+            Dim turned As Boolean = page.Rotate = Rotation.on90 OrElse page.Rotate = Rotation.on270
+            If Width > 0 AndAlso Height > 0 Then options &= " -scale-to-x " & If(turned, Height, Width) & " -scale-to-y " & If(turned, Width, Height)
             Dim picture As Byte() = RenderPage(page.Doc.Snapshot(), page.Index + 1, options)
             output.Write(picture, 0, picture.Length)
         End Sub
