@@ -37,6 +37,8 @@ Namespace Global.Aspose.Pdf
         Private _pages As PageCollection
         Private _fileName As String
         Private _form As Forms.Form
+        Friend ReadOnly TextEdits As New List(Of Text.TextFragment)   ' fragments read from the pages, drawn again if changed
+        Friend ReadOnly Pending As New List(Of Action)                ' drawings to make before the document is next read or saved
 
         Public Sub New()
             _pdf = New PdfDocument()
@@ -51,8 +53,17 @@ Namespace Global.Aspose.Pdf
             Load(ms.ToArray())
         End Sub
         Private Sub Load(bytes As Byte())
-            _pdf = PdfReader.Open(New MemoryStream(bytes), PdfDocumentOpenMode.Modify)
-            _bytes = bytes
+            Try
+                _pdf = PdfReader.Open(New MemoryStream(bytes), PdfDocumentOpenMode.Modify)
+                _bytes = bytes
+            Catch ex As PdfReaderException When ex.Message.Contains("owner password")
+                ' PDFsharp changes a document locked by an owner password only through a copy of its pages.
+                Dim locked As PdfDocument = PdfReader.Open(New MemoryStream(bytes), PdfDocumentOpenMode.Import)
+                _pdf = New PdfDocument()
+                For i As Integer = 0 To locked.PageCount - 1
+                    _pdf.AddPage(locked.Pages(i))
+                Next
+            End Try
         End Sub
 
         ''' <summary>The document for reading.</summary>
@@ -72,6 +83,13 @@ Namespace Global.Aspose.Pdf
         ''' <summary>The document as PDF bytes, as it stands now. PDFsharp saves a document only once, so the
         ''' saved bytes are opened again and the Page objects handed out are moved onto the reopened pages.</summary>
         Friend Function Snapshot() As Byte()
+            For Each fragment As Text.TextFragment In TextEdits.ToArray()
+                fragment.Apply()
+            Next
+            For Each draw As Action In Pending.ToArray()
+                draw()
+            Next
+            Pending.Clear()
             If _bytes Is Nothing Then
                 Dim order As New List(Of PdfPage)
                 For i As Integer = 0 To _pdf.PageCount - 1
@@ -133,20 +151,34 @@ Namespace Global.Aspose.Pdf
         End Property
         Public ReadOnly Property EmbeddedFiles As EmbeddedFileCollection
             Get
-                Throw New NotImplementedException()
+                Return New EmbeddedFileCollection(Me)
             End Get
         End Property
         Public ReadOnly Property Outlines As OutlineCollection
             Get
-                Throw New NotImplementedException()
+                Return New OutlineCollection(Me)
             End Get
         End Property
         Public ReadOnly Property Form As Forms.Form
             Get
-                Throw New NotImplementedException()
+                If _form Is Nothing Then _form = New Forms.Form(Me)
+                Return _form
             End Get
         End Property
+        ' A JavascriptAction set here runs when the document opens.
         Public Property OpenAction As Object
+            Get
+                Return _openAction
+            End Get
+            Set(value As Object)
+                _openAction = value
+                Dim catalog As PdfDictionary = Live().Internals.Catalog
+                catalog.Elements.Remove("/OpenAction")
+                Dim js As Annotations.JavascriptAction = TryCast(value, Annotations.JavascriptAction)
+                If js IsNot Nothing Then catalog.Elements("/OpenAction") = js.ToPdf(_pdf)
+            End Set
+        End Property
+        Private _openAction As Object
 
         ''' <summary>Removes the document's encryption, so that it is saved without it.</summary>
         Public Sub Decrypt()
@@ -297,37 +329,54 @@ Namespace Global.Aspose.Pdf
                 Live().Rotate = CInt(value) * 90
             End Set
         End Property
+        ' The page drawn at 36 dpi, as RGB pixels.
+        Private Function Pixels() As Byte()
+            Dim w, h As Integer
+            Return ReadPpm(RenderPage(Doc.Snapshot(), Index + 1, "-r 36"), w, h)
+        End Function
+        ' Rgb when a drawn pixel has colour, BlackAndWhite when all are black or white, else Grayscale.
         Public ReadOnly Property ColorType As ColorType
             Get
-                Throw New NotImplementedException()
+                Dim rgb As Byte() = Pixels()
+                Dim result As ColorType = ColorType.BlackAndWhite
+                For k As Integer = 0 To rgb.Length - 3 Step 3
+                    Dim r As Integer = rgb(k), g As Integer = rgb(k + 1), b As Integer = rgb(k + 2)
+                    If Math.Max(r, Math.Max(g, b)) - Math.Min(r, Math.Min(g, b)) > 16 Then Return ColorType.Rgb
+                    If r > 16 AndAlso r < 240 Then result = ColorType.Grayscale
+                Next
+                Return result
             End Get
         End Property
         Public ReadOnly Property Annotations As Annotations.AnnotationCollection
             Get
-                Throw New NotImplementedException()
+                Return New Annotations.AnnotationCollection(Me)
             End Get
         End Property
         Public ReadOnly Property Contents As OperatorCollection
             Get
-                Throw New NotImplementedException()
+                Return New OperatorCollection(Me)
             End Get
         End Property
         Public ReadOnly Property Paragraphs As Paragraphs
             Get
-                Throw New NotImplementedException()
+                Return New Paragraphs(Me)
             End Get
         End Property
-        ''' <summary>Sets the media box to width x height points from the origin, dropping any crop box.</summary>
+        ''' <summary>Sets the media box to width x height points from the origin; a crop box stays.</summary>
         Public Sub SetPageSize(width As Double, height As Double)
-            Dim pp As PdfPage = Live()
-            pp.MediaBox = New PdfRectangle(New XPoint(0, 0), New XPoint(width, height))
-            pp.Elements.Remove("/CropBox")
+            Live().MediaBox = New PdfRectangle(New XPoint(0, 0), New XPoint(width, height))
         End Sub
         Public Sub AddStamp(stamp As Stamp)
             stamp.Draw(Me)
         End Sub
+        ' True when the share of the page's pixels that are not white is at most fillThresholdFactor (0..1).
         Public Function IsBlank(fillThresholdFactor As Double) As Boolean
-            Throw New NotImplementedException()
+            Dim rgb As Byte() = Pixels()
+            Dim filled As Integer = 0
+            For k As Integer = 0 To rgb.Length - 3 Step 3
+                If rgb(k) < 240 OrElse rgb(k + 1) < 240 OrElse rgb(k + 2) < 240 Then filled += 1
+            Next
+            Return filled <= fillThresholdFactor * (rgb.Length \ 3)
         End Function
         Public Sub Accept(visitor As ImagePlacementAbsorber)
             visitor.Visit(Me)
@@ -420,113 +469,231 @@ Namespace Global.Aspose.Pdf
         Public Property ImageStream As Stream
     End Class
 
+    ''' <summary>The size in pixels of a picture placed on a page.</summary>
     Partial Public Class XImage
-        Public ReadOnly Property Width As Integer
-            Get
-                Throw New NotImplementedException()
-            End Get
-        End Property
-        Public ReadOnly Property Height As Integer
-            Get
-                Throw New NotImplementedException()
-            End Get
-        End Property
+        Public Property Width As Integer
+        Public Property Height As Integer
     End Class
 
+    ''' <summary>Finds the pictures placed on pages, through PdfPig.</summary>
     Partial Public Class ImagePlacementAbsorber
-        Public ReadOnly Property ImagePlacements As ImagePlacementCollection
-            Get
-                Throw New NotImplementedException()
-            End Get
-        End Property
+        Public ReadOnly Property ImagePlacements As New ImagePlacementCollection
         Public Sub Visit(page As Page)
-            Throw New NotImplementedException()
+            Dim number As Integer = page.Index + 1
+            Using pig As UglyToad.PdfPig.PdfDocument = UglyToad.PdfPig.PdfDocument.Open(page.Doc.Snapshot())
+                Dim sameSize As New Dictionary(Of String, Integer)
+                For Each picture As UglyToad.PdfPig.Content.IPdfImage In pig.GetPage(number).GetImages()
+                    Dim size As String = picture.WidthInSamples & "x" & picture.HeightInSamples
+                    Dim n As Integer = 0
+                    sameSize.TryGetValue(size, n)
+                    sameSize(size) = n + 1
+                    Dim bytes As Byte() = picture.RawMemory.ToArray()
+                    Dim png As Byte() = Nothing
+                    If Not (bytes.Length > 2 AndAlso bytes(0) = &HFF AndAlso bytes(1) = &HD8) Then
+                        If Not picture.TryGetPng(png) Then png = Nothing
+                        bytes = Nothing
+                    End If
+                    ImagePlacements.Add(New ImagePlacement(page, picture.WidthInSamples, picture.HeightInSamples, n,
+                        New Rectangle(picture.Bounds.Left, picture.Bounds.Bottom, picture.Bounds.Right, picture.Bounds.Top), bytes, png))
+                Next
+            End Using
         End Sub
         Public Sub Visit(pdf As Document)
-            Throw New NotImplementedException()
+            For Each page As Page In pdf.Pages
+                Visit(page)
+            Next
         End Sub
     End Class
 
     Partial Public Class ImagePlacementCollection
-        Implements IEnumerable
-        Public ReadOnly Property Count As Integer
+        Inherits List(Of ImagePlacement)
+        Default Public Shadows ReadOnly Property Item(index As Integer) As ImagePlacement
             Get
-                Throw New NotImplementedException()
+                Return MyBase.Item(index - 1)
             End Get
         End Property
-        Default Public ReadOnly Property Item(index As Integer) As ImagePlacement
-            Get
-                Throw New NotImplementedException()
-            End Get
-        End Property
-        Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-            Throw New NotImplementedException()
+    End Class
+
+    ''' <summary>A picture on a page: its size in pixels, its place in points, its bytes (JPEG as stored, else PNG).</summary>
+    Partial Public Class ImagePlacement
+        Private ReadOnly _page As Page
+        Private ReadOnly _nth As Integer          ' how many pictures of the same size come before it on the page
+        Private ReadOnly _jpeg, _png As Byte()
+
+        Friend Sub New(page As Page, width As Integer, height As Integer, nth As Integer, rect As Rectangle, jpeg As Byte(), png As Byte())
+            _page = page : _nth = nth : _jpeg = jpeg : _png = png
+            Image = New XImage With {.Width = width, .Height = height}
+            Rectangle = rect
+        End Sub
+        Public ReadOnly Property Image As XImage
+        Public ReadOnly Property Rectangle As Rectangle
+
+        ''' <summary>Writes the picture as a JPEG.</summary>
+        Public Sub Save(output As Stream)
+            Save(output, System.Drawing.Imaging.ImageFormat.Jpeg)
+        End Sub
+        Public Sub Save(output As Stream, format As System.Drawing.Imaging.ImageFormat)
+            If _jpeg IsNot Nothing AndAlso format.Equals(System.Drawing.Imaging.ImageFormat.Jpeg) Then
+                output.Write(_jpeg, 0, _jpeg.Length)
+                Return
+            End If
+            If _jpeg Is Nothing AndAlso _png Is Nothing Then Throw New NotSupportedException("PdfPig cannot decode this picture.")
+            Using picture As System.Drawing.Image = System.Drawing.Image.FromStream(New MemoryStream(If(_jpeg, _png)))
+                picture.Save(output, format)
+            End Using
+        End Sub
+
+        ''' <summary>Hides the picture: the page's resource name for it now names an empty drawing (other pages keep theirs).</summary>
+        Public Sub Hide()
+            Dim pp As PdfPage = _page.Live()
+            Dim pdf As PdfDocument = _page.Doc.Pdf
+            Dim oldResources As PdfDictionary = pp.Elements.GetDictionary("/Resources")
+            If oldResources Is Nothing Then Return
+            Dim oldXObjects As PdfDictionary = oldResources.Elements.GetDictionary("/XObject")
+            If oldXObjects Is Nothing Then Return
+            Dim resources As PdfDictionary = CopyOf(pdf, oldResources), xobjects As PdfDictionary = CopyOf(pdf, oldXObjects)
+            resources.Elements("/XObject") = xobjects
+            pp.Elements("/Resources") = resources
+            Dim n As Integer = 0
+            For Each key As String In xobjects.Elements.Keys.ToArray()
+                Dim x As PdfDictionary = TryCast(xobjects.Elements.GetObject(key), PdfDictionary)
+                If x Is Nothing OrElse x.Elements.GetName("/Subtype") <> "/Image" Then Continue For
+                If x.Elements.GetInteger("/Width") <> Image.Width OrElse x.Elements.GetInteger("/Height") <> Image.Height Then Continue For
+                If n = _nth Then
+                    Dim empty As New PdfDictionary(pdf)
+                    empty.Elements.SetName("/Type", "/XObject")
+                    empty.Elements.SetName("/Subtype", "/Form")
+                    empty.Elements("/BBox") = New PdfRectangle(New XPoint(0, 0), New XPoint(1, 1))
+                    empty.CreateStream(New Byte() {})
+                    pdf.Internals.AddObject(empty)
+                    xobjects.Elements(key) = empty.Reference
+                    Return
+                End If
+                n += 1
+            Next
+        End Sub
+
+        Private Shared Function CopyOf(pdf As PdfDocument, source As PdfDictionary) As PdfDictionary
+            Dim result As New PdfDictionary(pdf)
+            For Each key As String In source.Elements.Keys
+                result.Elements(key) = source.Elements(key)
+            Next
+            Return result
         End Function
     End Class
 
-    Partial Public Class ImagePlacement
-        Public ReadOnly Property Image As XImage
-            Get
-                Throw New NotImplementedException()
-            End Get
-        End Property
-        Public ReadOnly Property Rectangle As Rectangle
-            Get
-                Throw New NotImplementedException()
-            End Get
-        End Property
-        Public Sub Save(output As Stream)
-            Throw New NotImplementedException()
+    ''' <summary>The content of a page, taken whole: PDFsharp copies it with its resources, in the page's own coordinates.</summary>
+    Partial Public Class [Operator]
+        Friend ReadOnly Source As Page
+        Friend Sub New(source As Page)
+            Me.Source = source
         End Sub
-        Public Sub Save(output As Stream, format As System.Drawing.Imaging.ImageFormat)
-            Throw New NotImplementedException()
-        End Sub
-        Public Sub Hide()
-            Throw New NotImplementedException()
-        End Sub
-    End Class
-
-    Partial Public MustInherit Class [Operator]
     End Class
 
     Partial Public Class OperatorCollection
         Implements IEnumerable
+        Private ReadOnly _page As Page
+        Friend Sub New(page As Page)
+            _page = page
+        End Sub
+        ''' <summary>Puts the content (and resources) of the operator's page on this page, in place of what it had.</summary>
         Public Sub Add(op As [Operator])
-            Throw New NotImplementedException()
+            Dim copy As PdfPage = op.Source.Doc.ImportSource().Pages(op.Source.Index)
+            Dim pdf As PdfDocument = _page.Doc.Live()
+            Dim carrier As PdfPage = pdf.AddPage(copy)
+            _page.PdfPage.Elements("/Resources") = carrier.Elements("/Resources")
+            _page.PdfPage.Elements("/Contents") = carrier.Elements("/Contents")
+            pdf.Pages.Remove(carrier)
         End Sub
         Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-            Throw New NotImplementedException()
+            Return New List(Of [Operator]) From {New [Operator](_page)}.GetEnumerator()
         End Function
     End Class
 
     Partial Public Class OutlineCollection
+        Private ReadOnly _doc As Document
+        Friend Sub New(doc As Document)
+            _doc = doc
+        End Sub
+        ' Removes all bookmarks.
         Public Sub Delete()
-            Throw New NotImplementedException()
+            Dim pdf As PdfDocument = _doc.Live()
+            pdf.Internals.Catalog.Elements.Remove("/Outlines")
+            pdf.Outlines.Clear()
         End Sub
     End Class
 
     Partial Public MustInherit Class BaseParagraph
     End Class
 
+    ''' <summary>Paragraphs put on a page; a Graph is drawn when the document is saved, its lower-left corner at the crop box's.</summary>
     Partial Public Class Paragraphs
+        Private ReadOnly _page As Page
+        Friend Sub New(page As Page)
+            _page = page
+        End Sub
         Public Sub Add(paragraph As BaseParagraph)
-            Throw New NotImplementedException()
+            Dim graph As Drawing.Graph = TryCast(paragraph, Drawing.Graph)
+            If graph Is Nothing Then Throw New NotSupportedException("Only a Graph can be added to a page here.")
+            Dim page As Page = _page
+            _page.Doc.Pending.Add(Sub() graph.Draw(page))
         End Sub
     End Class
 
+    ''' <summary>The files attached to the document (/Names /EmbeddedFiles).</summary>
     Partial Public Class EmbeddedFileCollection
         Implements IEnumerable
+        Private ReadOnly _doc As Document
+        Friend Sub New(doc As Document)
+            _doc = doc
+        End Sub
         Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-            Throw New NotImplementedException()
+            Dim result As New List(Of FileSpecification)
+            Dim names As PdfDictionary = _doc.Pdf.Internals.Catalog.Elements.GetDictionary("/Names")
+            Dim files As PdfDictionary = If(names Is Nothing, Nothing, names.Elements.GetDictionary("/EmbeddedFiles"))
+            If files IsNot Nothing Then Collect(files, result)
+            Return result.GetEnumerator()
         End Function
+        ' Walks a name tree: /Names holds name, file specification pairs; /Kids holds subtrees.
+        Private Shared Sub Collect(node As PdfDictionary, result As List(Of FileSpecification))
+            Dim pairs As PdfArray = TryCast(node.Elements.GetObject("/Names"), PdfArray)
+            If pairs IsNot Nothing Then
+                For i As Integer = 1 To pairs.Elements.Count - 1 Step 2
+                    Dim spec As FileSpecification = FileSpecification.Read(TryCast(pairs.Elements.GetObject(i), PdfDictionary))
+                    If spec IsNot Nothing Then result.Add(spec)
+                Next
+            End If
+            Dim kids As PdfArray = TryCast(node.Elements.GetObject("/Kids"), PdfArray)
+            If kids IsNot Nothing Then
+                For i As Integer = 0 To kids.Elements.Count - 1
+                    Collect(TryCast(kids.Elements.GetObject(i), PdfDictionary), result)
+                Next
+            End If
+        End Sub
     End Class
 
+    ''' <summary>A file specification with its embedded file (/EF) read out.</summary>
     Partial Public Class FileSpecification
         Public Property Name As String
         Public Property Description As String
         Public Property MIMEType As String
         Public Property Contents As Stream
         Public Property Params As FileParams
+        Friend Shared Function Read(spec As PdfDictionary) As FileSpecification
+            If spec Is Nothing Then Return Nothing
+            Dim result As New FileSpecification With {
+                .Name = If(spec.Elements.ContainsKey("/UF"), spec.Elements.GetString("/UF"), spec.Elements.GetString("/F")),
+                .Description = spec.Elements.GetString("/Desc")}
+            Dim ef As PdfDictionary = spec.Elements.GetDictionary("/EF")
+            Dim file As PdfDictionary = If(ef Is Nothing, Nothing, TryCast(If(ef.Elements.GetObject("/F"), ef.Elements.GetObject("/UF")), PdfDictionary))
+            If file IsNot Nothing AndAlso file.Stream IsNot Nothing Then
+                result.Contents = New MemoryStream(file.Stream.UnfilteredValue)
+                If file.Elements.ContainsKey("/Subtype") Then result.MIMEType = file.Elements.GetName("/Subtype").TrimStart("/"c).Replace("#2F", "/").Replace("#2f", "/")
+                Dim params As PdfDictionary = file.Elements.GetDictionary("/Params")
+                If params IsNot Nothing Then result.Params = New FileParams With {.Size = params.Elements.GetInteger("/Size")}
+            End If
+            Return result
+        End Function
     End Class
 
     Partial Public Class FileParams
