@@ -153,7 +153,7 @@ Namespace Global.Aspose.PSD
 
         ''' <summary>A 16-bit BMP (5 bits each of red, green and blue, bottom row first), which libgdiplus does not write.</summary>
         Friend Sub SaveBmp16(argb As Integer(), width As Integer, height As Integer, filePath As String)
-            Dim stride As Integer = (width * 2 + 3) \ 4 * 4
+            Dim stride As Integer = ((width * 2 + 3) \ 4) * 4
             Using w As New BinaryWriter(File.Create(filePath))
                 w.Write(CByte(AscW("B"c))) : w.Write(CByte(AscW("M"c)))
                 w.Write(54 + stride * height) : w.Write(0) : w.Write(54)
