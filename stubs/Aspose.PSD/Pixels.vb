@@ -27,17 +27,57 @@ Namespace Global.Aspose.PSD
             Return b
         End Function
 
-        ''' <summary>A new bitmap of the given size, resampled bicubically; the edges are not faded.</summary>
+        ''' <summary>A new bitmap of the given size, resampled with a tent filter over premultiplied alpha: linear between pixels when
+        ''' enlarging, an average over the pixels covered when shrinking. Edge pixels are repeated outward, so edges keep their alpha.</summary>
         Friend Function Scale(b As Gdi.Bitmap, width As Integer, height As Integer) As Gdi.Bitmap
-            Dim scaled As New Gdi.Bitmap(width, height, GdiImaging.PixelFormat.Format32bppArgb)
-            Using g As Gdi.Graphics = Gdi.Graphics.FromImage(scaled), tile As New GdiImaging.ImageAttributes()
-                g.CompositingMode = Gdi2D.CompositingMode.SourceCopy
-                g.InterpolationMode = Gdi2D.InterpolationMode.HighQualityBicubic
-                g.PixelOffsetMode = Gdi2D.PixelOffsetMode.HighQuality
-                tile.SetWrapMode(Gdi2D.WrapMode.TileFlipXY)
-                g.DrawImage(b, New Gdi.Rectangle(0, 0, width, height), 0, 0, b.Width, b.Height, Gdi.GraphicsUnit.Pixel, tile)
-            End Using
-            Return scaled
+            Dim src As Integer() = Read(b)
+            Dim p(src.Length * 4 - 1) As Single
+            For i As Integer = 0 To src.Length - 1
+                Dim a As Single = ((src(i) >> 24) And 255) / 255.0F
+                p(4 * i) = a
+                For c As Integer = 1 To 3
+                    p(4 * i + c) = ((src(i) >> (24 - 8 * c)) And 255) * a
+                Next
+            Next
+            Dim across As Single() = Pass(p, b.Width, b.Height, width, True)
+            Dim down As Single() = Pass(across, width, b.Height, height, False)
+            Dim argb(width * height - 1) As Integer
+            For i As Integer = 0 To argb.Length - 1
+                Dim a As Single = down(4 * i)
+                Dim v As Integer = CInt(Math.Min(255, Math.Max(0, Math.Floor(a * 255 + 0.5)))) << 24
+                For c As Integer = 1 To 3
+                    If a > 0 Then v = v Or (CInt(Math.Min(255, Math.Max(0, Math.Floor(down(4 * i + c) / a + 0.5)))) << (24 - 8 * c))
+                Next
+                argb(i) = v
+            Next
+            Return ToBitmap(argb, width, height)
+        End Function
+
+        ''' <summary>Resamples w x h premultiplied pixels (4 values each) to n along x (alongX) or along y.</summary>
+        Private Function Pass(p As Single(), w As Integer, h As Integer, n As Integer, alongX As Boolean) As Single()
+            Dim length As Integer = If(alongX, w, h), lines As Integer = If(alongX, h, w), outW As Integer = If(alongX, n, w)
+            Dim o(If(alongX, n * h, w * n) * 4 - 1) As Single
+            Dim ratio As Double = length / n, r As Double = Math.Max(1.0, ratio)
+            For k As Integer = 0 To n - 1
+                Dim centre As Double = (k + 0.5) * ratio - 0.5
+                Dim taps As New List(Of Integer), weights As New List(Of Double)
+                For i As Integer = CInt(Math.Ceiling(centre - r)) To CInt(Math.Floor(centre + r))
+                    Dim weight As Double = 1 - Math.Abs(i - centre) / r
+                    If weight > 0 Then taps.Add(Math.Min(length - 1, Math.Max(0, i))) : weights.Add(weight)
+                Next
+                Dim total As Double = weights.Sum()
+                For line As Integer = 0 To lines - 1
+                    Dim d As Integer = 4 * If(alongX, line * outW + k, k * outW + line)
+                    For j As Integer = 0 To taps.Count - 1
+                        Dim s As Integer = 4 * If(alongX, line * w + taps(j), taps(j) * w + line)
+                        Dim f As Single = CSng(weights(j) / total)
+                        For c As Integer = 0 To 3
+                            o(d + c) += p(s + c) * f
+                        Next
+                    Next
+                Next
+            Next
+            Return o
         End Function
 
         ''' <summary>Each pixel as a grey of its luminosity (0.299 R + 0.587 G + 0.114 B), alpha kept.</summary>
