@@ -1,4 +1,6 @@
-' Stand-in for Aspose.Slides (a paid library that can't be had): only the types and members the parts call.
+' Stand-in for Aspose.Slides (a paid library that can't be had): only the types and members the parts call; Debian's LibreOffice lays out the presentations.
+Imports System.Drawing
+
 Namespace Global.Aspose.Slides
     Public Class License
         Public Sub SetLicense(licenseName As String)
@@ -6,28 +8,30 @@ Namespace Global.Aspose.Slides
         End Sub
     End Class
 
+    ''' <summary>A ppt, pptx or other Impress presentation; its slides are the pages of the PDF that LibreOffice makes of it, hidden slides included.</summary>
     Partial Public Class Presentation
         Public Sub New(fileName As String)
-            Throw New NotImplementedException()
+            Dim source As String = LibreOffice.CopyIn(fileName, "presentation")
+            Dim pages As List(Of SizeF) = LibreOffice.PdfPageSizes(LibreOffice.Convert(source, "pdf:impress_pdf_Export:{""ExportHiddenSlides"":{""type"":""boolean"",""value"":""true""}}"))
+            Slides = New SlideCollection(pages.Count)
+            SlideSize = New SlideSize(pages(0))
         End Sub
         Public ReadOnly Property Slides As SlideCollection
-            Get
-                Throw New NotImplementedException()
-            End Get
-        End Property
         Public ReadOnly Property SlideSize As SlideSize
-            Get
-                Throw New NotImplementedException()
-            End Get
-        End Property
     End Class
 
     Partial Public Class SlideCollection
-        Public Property Count As Integer
+        Friend Sub New(count As Integer)
+            Me.Count = count
+        End Sub
+        Public ReadOnly Property Count As Integer
     End Class
 
     Partial Public Class SlideSize
+        Friend Sub New(size As SizeF)
+            Me.Size = size
+        End Sub
         ' The slide size in points.
-        Public Property Size As System.Drawing.SizeF
+        Public ReadOnly Property Size As SizeF
     End Class
 End Namespace
