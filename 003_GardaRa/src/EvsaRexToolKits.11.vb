@@ -337,8 +337,8 @@ Partial Public Class EvsaRexToolKits
             i = docx.PageCount
             ' An Index outside 1 to the page count selects the last page.
             If Index <= 0 Or Index > i Then Index = i
-            PdfW = docx.GetPageInfo(Index).WidthInPoints
-            PdfH = docx.GetPageInfo(Index).HeightInPoints
+            PdfW = docx.GetPageInfo(Index - 1).WidthInPoints
+            PdfH = docx.GetPageInfo(Index - 1).HeightInPoints
             docx = Nothing
         Else
             If Index <= 0 Or Index > pdfd.Pages.Count Then Index = pdfd.Pages.Count

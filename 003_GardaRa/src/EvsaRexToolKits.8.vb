@@ -421,8 +421,8 @@ Partial Public Class EvsaRexToolKits
             ' PageIndex is local and does not reach the caller.
             If PageIndex < 1 Or PageIndex > PagesCount Then PageIndex = PagesCount
             ' Fractional point sizes are rounded when stored in the Integer outputs.
-            Width = oDoc.GetPageInfo(PageIndex).WidthInPoints
-            Height = oDoc.GetPageInfo(PageIndex).HeightInPoints
+            Width = oDoc.GetPageInfo(PageIndex - 1).WidthInPoints
+            Height = oDoc.GetPageInfo(PageIndex - 1).HeightInPoints
             oDoc = Nothing
         ElseIf etx.Contains(".gif") Or etx.Contains(".tif") Then
             ' The file is read into memory first so the image does not keep it locked.
@@ -448,12 +448,12 @@ Partial Public Class EvsaRexToolKits
 
                 ' Zoom is set to 100 before rendering so that the page count and size are
                 ' measured at full scale.
-                book.Worksheets(PageIndex).PageSetup.Zoom = 100
-                Dim sr As New Aspose.Cells.Rendering.SheetRender(book.Worksheets(PageIndex), Opts)
+                book.Worksheets(PageIndex - 1).PageSetup.Zoom = 100
+                Dim sr As New Aspose.Cells.Rendering.SheetRender(book.Worksheets(PageIndex - 1), Opts)
 
                 PagesCount = sr.PageCount
-                Width = sr.GetPageSize(PageIndex).Width
-                Height = sr.GetPageSize(PageIndex).Height
+                Width = sr.GetPageSize(0).Width
+                Height = sr.GetPageSize(0).Height
             Else 'All sheets pages
                 ' A negative PageIndex sums the page counts of all sheets. Width and Height
                 ' are overwritten on each pass, so the last sheet's values are kept.
@@ -461,8 +461,8 @@ Partial Public Class EvsaRexToolKits
                     sht.PageSetup.Zoom = 100
                     Dim sr As New Aspose.Cells.Rendering.SheetRender(sht, Opts)
                     PagesCount += sr.PageCount
-                    Width = sr.GetPageSize(PageIndex).Width
-                    Height = sr.GetPageSize(PageIndex).Height
+                    Width = sr.GetPageSize(0).Width
+                    Height = sr.GetPageSize(0).Height
                 Next sht
             End If
 
