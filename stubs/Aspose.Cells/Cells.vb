@@ -40,7 +40,11 @@ Namespace Global.Aspose.Cells
                 If File.Exists(decrypted) AndAlso New FileInfo(decrypted).Length > 0 Then source = decrypted
             End If
             ' An encrypted file without its right password cannot be loaded and throws here.
-            Xlsx = LibreOffice.Convert(source, "xlsx:Calc MS Excel 2007 XML")
+            Try
+                Xlsx = LibreOffice.Convert(source, "xlsx:Calc MS Excel 2007 XML")
+            Finally
+                Directory.Delete(Path.GetDirectoryName(source), True)
+            End Try
             Dim sheets As New List(Of Worksheet)
             Using zip As ZipArchive = ZipFile.OpenRead(Xlsx)
                 Dim names As MatchCollection = Regex.Matches(ReadEntry(zip, "xl/workbook.xml"), "<sheet\s")
@@ -68,9 +72,11 @@ Namespace Global.Aspose.Cells
                     written = LibreOffice.Convert(Xlsx, "txt:Text - txt - csv (StarCalc):9,34,76")
             End Select
             File.Copy(written, fileName, True)
+            If written IsNot Xlsx Then Directory.Delete(Path.GetDirectoryName(written), True)
         End Sub
 
         Public Sub Dispose() Implements IDisposable.Dispose
+            If Directory.Exists(Path.GetDirectoryName(Xlsx)) Then Directory.Delete(Path.GetDirectoryName(Xlsx), True)
         End Sub
 
         ' LibreOffice writes the sheets' parts in sheet order.
@@ -171,7 +177,11 @@ Namespace Global.Aspose.Cells.Rendering
                 pdf = LibreOffice.Convert(copy, "pdf:calc_pdf_Export")
             Catch ex As IOException
             End Try
-            If pdf IsNot Nothing Then Pages = LibreOffice.PdfPageSizes(pdf)
+            If pdf IsNot Nothing Then
+                Pages = LibreOffice.PdfPageSizes(pdf)
+                Directory.Delete(Path.GetDirectoryName(pdf), True)
+            End If
+            Directory.Delete(Path.GetDirectoryName(copy), True)
         End Sub
 
         Public ReadOnly Property PageCount As Integer

@@ -12,7 +12,10 @@ Namespace Global.Aspose.Slides
     Partial Public Class Presentation
         Public Sub New(fileName As String)
             Dim source As String = LibreOffice.CopyIn(fileName, "presentation")
-            Dim pages As List(Of SizeF) = LibreOffice.PdfPageSizes(LibreOffice.Convert(source, "pdf:impress_pdf_Export:{""ExportHiddenSlides"":{""type"":""boolean"",""value"":""true""}}"))
+            Dim pdf As String = LibreOffice.Convert(source, "pdf:impress_pdf_Export:{""ExportHiddenSlides"":{""type"":""boolean"",""value"":""true""}}")
+            Dim pages As List(Of SizeF) = LibreOffice.PdfPageSizes(pdf)
+            Directory.Delete(Path.GetDirectoryName(pdf), True)
+            Directory.Delete(Path.GetDirectoryName(source), True)
             Slides = New SlideCollection(pages.Count)
             SlideSize = New SlideSize(pages(0))
         End Sub

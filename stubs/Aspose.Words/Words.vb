@@ -71,6 +71,7 @@ Namespace Global.Aspose.Words
                     written = LibreOffice.Convert(Source, "txt:Text (encoded):UTF8", TextFilter)
             End Select
             File.Copy(written, fileName, True)
+            If written IsNot Pdf Then Directory.Delete(Path.GetDirectoryName(written), True)
         End Sub
 
         Private Function PdfText() As String
