@@ -413,7 +413,7 @@ Partial Public Class EvsaRexToolKits
                     pdfDocument.Pages.Add(doc.Pages(i))
                     Do
                         On Error Resume Next
-                        pdfDocument.Save(SavePathOrPdfFile & "\" & FName & "_" & i & ".pdf", Aspose.Pdf.SaveFormat.Pdf)
+                        pdfDocument.Save(SavePathOrPdfFile & "/" & FName & "_" & i & ".pdf", Aspose.Pdf.SaveFormat.Pdf)
                         If Err.Number = 61 And (Not NoTip) Then
                             ' The first character of the path is taken as the drive letter.
                             If ShowDiskFullReport(SavePathOrPdfFile.Substring(0, 1), NoTip) Then Exit Do

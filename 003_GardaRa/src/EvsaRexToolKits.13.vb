@@ -302,9 +302,9 @@ Partial Public Class EvsaRexToolKits
         pdfDoc.Dispose()
         pdfDoc = Nothing
 
-        ' Returns -1 unless the last save ended in error 61, in which case the default 0 is
-        ' returned. An invalid range also returns -1.
-        If Err.Number <> 61 Then CropPdf = -1
+        ' Returns the number of pages cropped unless the last save ended in error 61, in which
+        ' case the default 0 is returned. An invalid range returns -1.
+        If Err.Number <> 61 Then CropPdf = CropTotal
     End Function
 
     Public Function PickFolder(ByVal Title As String, Optional ByVal SelPath As String = "", Optional ByVal NewFolder As Boolean = False) As String

@@ -130,28 +130,39 @@ Partial Public Class EvsaRexToolKits
             If SaveToImgFile <> "" Or EndPage >= StartPage Then
                 ' A multi-page range names files SaveName_n.ext and a single page gives
                 ' SaveName.ext. With ForPre the numbering starts at 0, so pages 2 to 4 give _1,
-                ' _2, _3, or _0, _1, _2 with ForPre. A name passed in SaveToImgFile is replaced
-                ' either way.
+                ' _2, _3, or _0, _1, _2 with ForPre. A name passed in SaveToImgFile is kept for a
+                ' single page.
                 If SaveToImgFile = "" Then
                     If StartPage <> EndPage Then
                         If ForPre Then
-                            SaveToImgFile = Savepath & "\" & SaveName & "_" & n - 1 & "." & SaveExt
+                            SaveToImgFile = Savepath & "/" & SaveName & "_" & n - 1 & "." & SaveExt
                         Else
-                            SaveToImgFile = Savepath & "\" & SaveName & "_" & n & "." & SaveExt
+                            SaveToImgFile = Savepath & "/" & SaveName & "_" & n & "." & SaveExt
                         End If
                     Else
-                        SaveToImgFile = Savepath & "\" & SaveName & "." & SaveExt
+                        SaveToImgFile = Savepath & "/" & SaveName & "." & SaveExt
                     End If
                 Else
                     If EndPage <> StartPage Then
                         If ForPre Then
-                            SaveToImgFile = Savepath & "\" & SaveName & "_" & n - 1 & "." & SaveExt
+                            SaveToImgFile = Savepath & "/" & SaveName & "_" & n - 1 & "." & SaveExt
                         Else
-                            SaveToImgFile = Savepath & "\" & SaveName & "_" & n & "." & SaveExt
+                            SaveToImgFile = Savepath & "/" & SaveName & "_" & n & "." & SaveExt
                         End If
-                    Else
-                        SaveToImgFile = Savepath & "\" & SaveName & "." & SaveExt
                     End If
+                End If
+                ' JpegDevice gives JPEG bytes; a picture named .png, .bmp, .gif or .tif is written in that format.
+                Dim fmt As System.Drawing.Imaging.ImageFormat = Nothing
+                Select Case IO.Path.GetExtension(SaveToImgFile).ToLower
+                    Case ".png" : fmt = System.Drawing.Imaging.ImageFormat.Png
+                    Case ".bmp" : fmt = System.Drawing.Imaging.ImageFormat.Bmp
+                    Case ".gif" : fmt = System.Drawing.Imaging.ImageFormat.Gif
+                    Case ".tif", ".tiff" : fmt = System.Drawing.Imaging.ImageFormat.Tiff
+                End Select
+                If fmt IsNot Nothing Then
+                    Dim pic As New System.Drawing.Bitmap(myImage.ImageStream)
+                    myImage.ImageStream = New MemoryStream() : pic.Save(myImage.ImageStream, fmt) : pic.Dispose()
+                    myImage.ImageStream.Seek(0, SeekOrigin.Begin)
                 End If
 
                 Dim vmFileOut As New FileStream(SaveToImgFile, FileMode.Create, FileAccess.Write)
