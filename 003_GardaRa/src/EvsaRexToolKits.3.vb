@@ -272,7 +272,7 @@ Partial Public Class EvsaRexToolKits
         r.Close()
         ' FE FF marks UTF-16 big endian and FF FE marks UTF-16 little endian. Any other lead byte
         ' of &HEF or more, as in the UTF-8 mark EF BB BF, is taken as UTF-8. Lower bytes mean the
-        ' system ANSI page.
+        ' ANSI page GB2312 (code page 936).
         If ssBytes(0) >= &HEF Then
             If ssBytes(0) = &HFE AndAlso ssBytes(1) = &HFF Then
                 Return System.Text.Encoding.BigEndianUnicode
@@ -284,7 +284,7 @@ Partial Public Class EvsaRexToolKits
                 End If
             End If
         Else
-            Return System.Text.Encoding.Default
+            Return System.Text.Encoding.GetEncoding("GB2312")
         End If
     End Function
 
@@ -307,9 +307,9 @@ Partial Public Class EvsaRexToolKits
         If DestFilename = "" Then DestFilename = TxtFilename
         DestCode = DestCode.ToLower
         FS2 = New FileStream(DestFilename, System.IO.FileMode.Create, System.IO.FileAccess.Write)
-        ' Tested in order: "ansi" or "gb2312" gives the system default page, then "utf", then
+        ' Tested in order: "ansi" or "gb2312" gives GB2312 (code page 936), then "utf", then
         ' "big". Every other value, including "unicode", gives UTF-16 little endian.
-        If DestCode.Contains("ansi") Or DestCode.Contains("gb2312") Then sw = New StreamWriter(FS2, System.Text.Encoding.Default) Else If DestCode.Contains("utf") Then sw = New StreamWriter(FS2, System.Text.Encoding.UTF8) Else If DestCode.Contains("big") Then sw = New StreamWriter(FS2, System.Text.Encoding.BigEndianUnicode) Else sw = New StreamWriter(FS2, System.Text.Encoding.Unicode)
+        If DestCode.Contains("ansi") Or DestCode.Contains("gb2312") Then sw = New StreamWriter(FS2, System.Text.Encoding.GetEncoding("GB2312")) Else If DestCode.Contains("utf") Then sw = New StreamWriter(FS2, System.Text.Encoding.UTF8) Else If DestCode.Contains("big") Then sw = New StreamWriter(FS2, System.Text.Encoding.BigEndianUnicode) Else sw = New StreamWriter(FS2, System.Text.Encoding.Unicode)
         Do
             On Error Resume Next
             sw.Write(s)
@@ -319,13 +319,13 @@ Partial Public Class EvsaRexToolKits
             ' loop repeats on an error only while prompting is on.
             If Err.Number = 61 And Not NoTip Then If ShowDiskFullReport(DestFilename.Substring(0, 1), NoTip) Then Exit Do
         Loop While Err.Number And Not NoTip
-        FS2.Close()
-        FS2.Dispose()
-        FS2 = Nothing
         sw.Close()
         sw.Dispose()
         sw.Close()
         sw = Nothing
+        FS2.Close()
+        FS2.Dispose()
+        FS2 = Nothing
         Return Err.Number = 0
     End Function
 #End Region

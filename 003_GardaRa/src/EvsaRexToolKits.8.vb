@@ -97,7 +97,7 @@ Partial Public Class EvsaRexToolKits
         ' as a template. An image with no property items fails at this index.
         Dim OPT As Imaging.PropertyItem = OImg.PropertyItems(0)
         OPT.Id = TagID
-        Dim myByteArray As Byte() = GetEncoding("GB2312").GetBytes(TagValue) 'to get byte stream
+        Dim myByteArray As Byte() = Encoding.GetEncoding("GB2312").GetBytes(TagValue) 'to get byte stream
         OPT.Type = TagType
         OPT.Value = myByteArray
         ' Len is the value's byte count plus the digit count of Id and Type joined as text.
@@ -376,7 +376,7 @@ Partial Public Class EvsaRexToolKits
     Public Function ConvertStrToByteArray(s As String) As Byte()
         ' GB2312 is the encoding used for every tag written in this class. Characters outside
         ' that code page become "?".
-        Return GetEncoding("GB2312").GetBytes(s)
+        Return Encoding.GetEncoding("GB2312").GetBytes(s)
     End Function
 
     ''' <summary>
