@@ -156,6 +156,7 @@ Partial Public Class EvsaRexToolKits
             Params.Param(0) = New System.Drawing.Imaging.EncoderParameter(Imaging.Encoder.Quality, CLng(Quality))
             If OverWrite Then
                 FromImage.Save(AppTmp, jpgEncoderInfo, Params)
+                WriteJpegExif(FromImage.PropertyItems, AppTmp)
                 FromImage.Dispose()
                 FromImage = Nothing
                 FileCopy(AppTmp, SavePath)
@@ -164,6 +165,7 @@ Partial Public Class EvsaRexToolKits
                 If Dir(AppTmp) <> Dir(SavePath) Then Kill(AppTmp)
             Else
                 FromImage.Save(SavePath, jpgEncoderInfo, Params)
+                WriteJpegExif(FromImage.PropertyItems, SavePath)
             End If
             If ToGray = True Then BmpToJpg(SavePath, SavePath, Quality, True)
             Suc = True

@@ -71,7 +71,7 @@ Partial Public Class EvsaRexToolKits
     End Function
 
 
-    Public Function GetSetExifTag(InputImagefile As String, ByRef TagID As EXIF_TAG, ByRef TagType As Integer, ByRef TagLen As Integer, TagValue As Object, Optional JpegQuality As Integer = 80, Optional ByRef SrcImg As Image = Nothing, Optional SetOutFile As String = "", Optional ByRef NoTip As Boolean = False, Optional ToGray As Boolean = False)
+    Public Function GetSetExifTag(InputImagefile As String, ByRef TagID As EXIF_TAG, ByRef TagType As Integer, ByRef TagLen As Integer, ByRef TagValue As Object, Optional JpegQuality As Integer = 80, Optional ByRef SrcImg As Image = Nothing, Optional SetOutFile As String = "", Optional ByRef NoTip As Boolean = False, Optional ToGray As Boolean = False)
         'from an image file get a tagid property info or set tagid to niw value into an image, and then convert the image to gray format here &at last save to set out file as jpeg
 
         If SrcImg Is Nothing Then SrcImg = Image.FromFile(InputImagefile)
@@ -100,11 +100,9 @@ Partial Public Class EvsaRexToolKits
         Dim myByteArray As Byte() = Encoding.GetEncoding("GB2312").GetBytes(TagValue) 'to get byte stream
         OPT.Type = TagType
         OPT.Value = myByteArray
-        ' Len is the value's byte count plus the digit count of Id and Type joined as text.
-        ' For example, Id 306, Type 2 and a 19-byte value give "3062", so Len is 19 + 4 = 23.
-        ' The same rule is repeated for every tag written in ModifyPhotoProperties and
+        ' Len is the value's byte count, as for every tag written in ModifyPhotoProperties and
         ' ModifyExifInfo.
-        OPT.Len = OPT.Value.Length + (OPT.Id & OPT.Type).Length
+        OPT.Len = OPT.Value.Length
         ' From here to the end of the method, On Error Resume Next stays in effect. A failed
         ' SetPropertyItem, save or Dispose is therefore skipped silently and MyImg is still
         ' returned.
@@ -189,55 +187,55 @@ Partial Public Class EvsaRexToolKits
             If (OPT.Id = &H9004 Or OPT.Id = &H9003 Or OPT.Id = &H132) And NewTakenDateTime <> "" Then
                 bt = Encoding.GetEncoding("GB2312").GetBytes(NewTakenDateTime)
                 OPT.Value = bt
-                OPT.Len = OPT.Value.Length + (OPT.Id & OPT.Type).Length
+                OPT.Len = OPT.Value.Length
                 On Error Resume Next
                 pic.SetPropertyItem(OPT)
             ElseIf OPT.Id = &H10F And NewMaker <> "" Then
                 bt = Encoding.GetEncoding("GB2312").GetBytes(NewMaker)
                 OPT.Value = bt
-                OPT.Len = OPT.Value.Length + (OPT.Id & OPT.Type).Length
+                OPT.Len = OPT.Value.Length
                 On Error Resume Next
                 pic.SetPropertyItem(OPT)
             ElseIf OPT.Id = &H110 And NewModel <> "" Then
                 bt = Encoding.GetEncoding("GB2312").GetBytes(NewModel)
                 OPT.Value = bt
-                OPT.Len = OPT.Value.Length + (OPT.Id & OPT.Type).Length
+                OPT.Len = OPT.Value.Length
                 On Error Resume Next
                 pic.SetPropertyItem(OPT)
             ElseIf OPT.Id = &H10E And Description <> "" Then
                 bt = Encoding.GetEncoding("GB2312").GetBytes(Description)
                 OPT.Value = bt
-                OPT.Len = OPT.Value.Length + (OPT.Id & OPT.Type).Length
+                OPT.Len = OPT.Value.Length
                 On Error Resume Next
                 pic.SetPropertyItem(OPT)
             ElseIf OPT.Id = &H131 And SoftwareApp <> "" Then
                 bt = Encoding.GetEncoding("GB2312").GetBytes(SoftwareApp)
                 OPT.Value = bt
-                OPT.Len = OPT.Value.Length + (OPT.Id & OPT.Type).Length
+                OPT.Len = OPT.Value.Length
                 On Error Resume Next
                 pic.SetPropertyItem(OPT)
             ElseIf OPT.Id = &H8298 And CopyRight <> "" Then
                 bt = Encoding.GetEncoding("GB2312").GetBytes(CopyRight)
                 OPT.Value = bt
-                OPT.Len = OPT.Value.Length + (OPT.Id & OPT.Type).Length
+                OPT.Len = OPT.Value.Length
                 On Error Resume Next
                 pic.SetPropertyItem(OPT)
             ElseIf OPT.Id = &H9000 And ExifVersion <> "" Then
                 bt = Encoding.GetEncoding("GB2312").GetBytes(ExifVersion)
                 OPT.Value = bt
-                OPT.Len = OPT.Value.Length + (OPT.Id & OPT.Type).Length
+                OPT.Len = OPT.Value.Length
                 On Error Resume Next
                 pic.SetPropertyItem(OPT)
             ElseIf OPT.Id = &H9286 And UserComment <> "" Then
                 bt = Encoding.GetEncoding("GB2312").GetBytes(UserComment)
                 OPT.Value = bt
-                OPT.Len = OPT.Value.Length + (OPT.Id & OPT.Type).Length
+                OPT.Len = OPT.Value.Length
                 On Error Resume Next
                 pic.SetPropertyItem(OPT)
             ElseIf OPT.Id = &H13B And Artist <> "" Then
                 bt = Encoding.GetEncoding("GB2312").GetBytes(Artist)
                 OPT.Value = bt
-                OPT.Len = OPT.Value.Length + (OPT.Id & OPT.Type).Length
+                OPT.Len = OPT.Value.Length
                 On Error Resume Next
                 pic.SetPropertyItem(OPT)
             End If
@@ -260,9 +258,11 @@ Partial Public Class EvsaRexToolKits
             ' loaded image was disposed after cloning, which released the file lock.
             pic.Save(InputFile)
         End If
+        If Err.Number = 0 Then WriteJpegExif(pic.PropertyItems, If(OutFile <> "", OutFile, InputFile))
 
         pic.Dispose()
         pic = Nothing
+        Return Err.Number = 0
     End Function
 
     Public Function ModifyExifInfo(InputFile As String, OutFile As String, Exifs As String, Optional PropValueSeparator As String = "%%%%", Optional JpgQuality As Integer = 80, Optional ShowErr As Boolean = False) As String
@@ -278,7 +278,7 @@ Partial Public Class EvsaRexToolKits
         MyImgs.Dispose()
         MyImgs = Nothing
 
-        Dim OPt As Imaging.PropertyItem
+        Dim OPt As Imaging.PropertyItem = Runtime.Serialization.FormatterServices.GetUninitializedObject(GetType(Imaging.PropertyItem))
         Dim pts() As String
         For Each strs As String In ExifList
             pts = strs.Split(System.Convert.ToChar(vbTab))
@@ -293,7 +293,7 @@ Partial Public Class EvsaRexToolKits
             OPt.Id = CInt(pts(0))
             OPt.Type = CShort(pts(1))
             OPt.Value = bt
-            OPt.Len = OPt.Value.Length + (OPt.Id & OPt.Type).Length
+            OPt.Len = OPt.Value.Length
             ' Once enabled, this also covers the following loop iterations, the save and the
             ' dispose. A malformed line or rejected tag is skipped without notice.
             On Error Resume Next

@@ -1,0 +1,73 @@
+Imports System.IO
+
+Partial Public Class EvsaRexToolKits
+
+    ' GDI+ on Windows writes an image's property items into the JPEG it saves; libgdiplus (Mono) drops
+    ' them. This puts them back into the saved file as an Exif APP1 segment: a little-endian TIFF block
+    ' with IFD0 and, through their pointer tags, the Exif IFD and the GPS IFD (tags 0-31). Pointer and
+    ' thumbnail tags are rebuilt or left out; each tag's count comes from the bytes of its value.
+    Private Shared Sub WriteJpegExif(ByVal Items As Imaging.PropertyItem(), ByVal JpegFile As String)
+        Dim jpg As Byte() = File.ReadAllBytes(JpegFile)
+        If Items Is Nothing OrElse Items.Length = 0 OrElse jpg.Length < 4 OrElse jpg(0) <> &HFF OrElse jpg(1) <> &HD8 Then Exit Sub
+        Dim TypeSize As Integer() = {1, 1, 1, 2, 4, 8, 1, 1, 2, 4, 8, 4, 8}
+        Dim ifd(2) As SortedList(Of Integer, KeyValuePair(Of Short, Byte())) ' IFD0, Exif IFD, GPS IFD
+        For k As Integer = 0 To 2
+            ifd(k) = New SortedList(Of Integer, KeyValuePair(Of Short, Byte()))
+        Next
+        For Each p As Imaging.PropertyItem In Items
+            Dim id As Integer = p.Id And &HFFFF
+            If id = &H8769 Or id = &H8825 Or id = &HA005 Or id = &H201 Or id = &H202 Or (id >= &H5000 And id < &H6000) Or p.Type < 1 Or p.Type > 12 Or p.Value Is Nothing Then Continue For
+            Dim k As Integer = If(id < 32, 2, If(id = &H829A Or id = &H829D Or (id >= &H8822 And id < &H8900) Or (id >= &H9000 And id < &HB000), 1, 0))
+            If Not ifd(k).ContainsKey(id) Then ifd(k).Add(id, New KeyValuePair(Of Short, Byte())(p.Type, p.Value))
+        Next
+        If ifd(1).Count > 0 Then ifd(0)(&H8769) = New KeyValuePair(Of Short, Byte())(4, New Byte(3) {})
+        If ifd(2).Count > 0 Then ifd(0)(&H8825) = New KeyValuePair(Of Short, Byte())(4, New Byte(3) {})
+        Dim at(3) As Integer
+        at(0) = 8
+        For k As Integer = 0 To 2
+            at(k + 1) = at(k) + If(ifd(k).Count = 0, 0, 6 + 12 * ifd(k).Count + ifd(k).Values.Sum(Function(e) If(e.Value.Length > 4, e.Value.Length + e.Value.Length Mod 2, 0)))
+        Next
+        If ifd(1).Count > 0 Then ifd(0)(&H8769) = New KeyValuePair(Of Short, Byte())(4, BitConverter.GetBytes(at(1)))
+        If ifd(2).Count > 0 Then ifd(0)(&H8825) = New KeyValuePair(Of Short, Byte())(4, BitConverter.GetBytes(at(2)))
+
+        Dim ms As New MemoryStream, w As New BinaryWriter(ms)
+        w.Write(New Byte() {&HFF, &HE1, 0, 0, &H45, &H78, &H69, &H66, 0, 0, &H49, &H49, 42, 0, 8, 0, 0, 0})
+        For k As Integer = 0 To 2
+            If ifd(k).Count = 0 Then Continue For
+            Dim data As Integer = at(k) + 6 + 12 * ifd(k).Count
+            w.Write(CShort(ifd(k).Count))
+            For Each e In ifd(k)
+                Dim v As Byte() = e.Value.Value
+                w.Write(CUShort(e.Key))
+                w.Write(e.Value.Key)
+                w.Write(v.Length \ TypeSize(e.Value.Key))
+                If v.Length > 4 Then
+                    w.Write(data)
+                    data += v.Length + v.Length Mod 2
+                Else
+                    w.Write(v)
+                    w.Write(New Byte(3 - v.Length) {})
+                End If
+            Next
+            w.Write(0)
+            For Each e In ifd(k)
+                If e.Value.Value.Length > 4 Then w.Write(e.Value.Value) : w.Write(New Byte(e.Value.Value.Length Mod 2 - 1) {})
+            Next
+        Next
+        Dim app1 As Byte() = ms.ToArray()
+        If app1.Length > &HFFFF Then Exit Sub
+        app1(2) = (app1.Length - 2) \ 256
+        app1(3) = (app1.Length - 2) Mod 256
+
+        ' The segment goes after SOI and a JFIF APP0; an Exif APP1 already there is replaced.
+        Dim pos As Integer = 2
+        If jpg(3) = &HE0 Then pos += 2 + jpg(4) * 256 + jpg(5)
+        Dim rest As Integer = pos
+        If jpg(rest + 1) = &HE1 AndAlso jpg(rest + 4) = &H45 AndAlso jpg(rest + 5) = &H78 Then rest += 2 + jpg(rest + 2) * 256 + jpg(rest + 3)
+        Using fs As New FileStream(JpegFile, FileMode.Create, FileAccess.Write)
+            fs.Write(jpg, 0, pos)
+            fs.Write(app1, 0, app1.Length)
+            fs.Write(jpg, rest, jpg.Length - rest)
+        End Using
+    End Sub
+End Class
