@@ -86,6 +86,11 @@ Partial Public Class EvsaRexToolKits
             On Error Resume Next
             FileCopy(sFile, OutFile)
         End If
+        ' The creation time goes first: Mono, which cannot set it, writes it to the access time.
+        If CreateDateTime <> "" Then
+            On Error Resume Next
+            IO.File.SetCreationTime(OutFile, CDate(CreateDateTime))
+        End If
         If LastAcessDateTime <> "" Then
             On Error Resume Next
             IO.File.SetLastAccessTime(OutFile, CDate(LastAcessDateTime))
@@ -93,10 +98,6 @@ Partial Public Class EvsaRexToolKits
         If ModDateTime <> "" Then
             On Error Resume Next
             IO.File.SetLastWriteTime(OutFile, CDate(ModDateTime))
-        End If
-        If CreateDateTime <> "" Then
-            On Error Resume Next
-            IO.File.SetCreationTime(OutFile, CDate(CreateDateTime))
         End If
         ' Every On Error statement clears Err, so this reflects only the steps after the last one
         ' executed.
