@@ -483,9 +483,9 @@ Partial Public Class EvsaRexToolKits
 
     '获取CUP核心数
     Public Function GetCUPNumber(Optional ByRef OsBit As Integer = 64) As Integer
-        ' The ProgramFiles(x86) variable exists only on 64-bit Windows, and a missing variable
-        ' compares equal to "". ProcessorCount counts logical processors.
-        If Environment.GetEnvironmentVariable("ProgramFiles(x86)") = "" Then OsBit = 32 Else OsBit = 64
+        ' The system's own word, not the Windows-only ProgramFiles(x86) variable (missing elsewhere, so
+        ' a 64-bit Linux read as 32). ProcessorCount counts logical processors.
+        If Not Environment.Is64BitOperatingSystem Then OsBit = 32 Else OsBit = 64
         Return Environment.ProcessorCount
     End Function
 
