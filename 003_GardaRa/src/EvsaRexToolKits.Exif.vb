@@ -3,13 +3,21 @@ Imports System.IO
 Partial Public Class EvsaRexToolKits
 
     ' GDI+ on Windows writes an image's property items into the JPEG it saves; libgdiplus (Mono) drops
-    ' them. This puts them back into the saved file as an Exif APP1 segment: a little-endian TIFF block
-    ' with IFD0 and, through their pointer tags, the Exif IFD and the GPS IFD (tags 0-31). Pointer and
-    ' thumbnail tags are rebuilt or left out; each tag's count comes from the bytes of its value.
+    ' them. This puts them back into the saved file as an Exif APP1 segment: a TIFF block with IFD0 and,
+    ' through their pointer tags, the Exif IFD and the GPS IFD (tags 0-31). Pointer and thumbnail tags
+    ' are rebuilt or left out; each tag's count comes from the bytes of its value. Its byte order is the
+    ' values' own: Intel as GDI+ gives them, Motorola where libgdiplus hands on a Motorola file's bytes
+    ' (seen in a SHORT orientation, resolution unit or YCbCr positioning with its high byte first).
     Private Shared Sub WriteJpegExif(ByVal Items As Imaging.PropertyItem(), ByVal JpegFile As String)
         Dim jpg As Byte() = File.ReadAllBytes(JpegFile)
         If Items Is Nothing OrElse Items.Length = 0 OrElse jpg.Length < 4 OrElse jpg(0) <> &HFF OrElse jpg(1) <> &HD8 Then Exit Sub
         Dim TypeSize As Integer() = {1, 1, 1, 2, 4, 8, 1, 1, 2, 4, 8, 4, 8}
+        Dim mm As Boolean = Items.Any(Function(p) (p.Id = &H112 Or p.Id = &H128 Or p.Id = &H213) AndAlso p.Type = 3 AndAlso p.Value IsNot Nothing AndAlso p.Value.Length >= 2 AndAlso p.Value(0) = 0 AndAlso p.Value(1) <> 0)
+        Dim Num As Func(Of Integer, Integer, Byte()) = Function(n, size)
+                                                          Dim b As Byte() = BitConverter.GetBytes(n).Take(size).ToArray()
+                                                          If mm Then Array.Reverse(b)
+                                                          Return b
+                                                      End Function
         Dim ifd(2) As SortedList(Of Integer, KeyValuePair(Of Short, Byte())) ' IFD0, Exif IFD, GPS IFD
         For k As Integer = 0 To 2
             ifd(k) = New SortedList(Of Integer, KeyValuePair(Of Short, Byte()))
@@ -27,29 +35,31 @@ Partial Public Class EvsaRexToolKits
         For k As Integer = 0 To 2
             at(k + 1) = at(k) + If(ifd(k).Count = 0, 0, 6 + 12 * ifd(k).Count + ifd(k).Values.Sum(Function(e) If(e.Value.Length > 4, e.Value.Length + e.Value.Length Mod 2, 0)))
         Next
-        If ifd(1).Count > 0 Then ifd(0)(&H8769) = New KeyValuePair(Of Short, Byte())(4, BitConverter.GetBytes(at(1)))
-        If ifd(2).Count > 0 Then ifd(0)(&H8825) = New KeyValuePair(Of Short, Byte())(4, BitConverter.GetBytes(at(2)))
+        If ifd(1).Count > 0 Then ifd(0)(&H8769) = New KeyValuePair(Of Short, Byte())(4, Num(at(1), 4))
+        If ifd(2).Count > 0 Then ifd(0)(&H8825) = New KeyValuePair(Of Short, Byte())(4, Num(at(2), 4))
 
         Dim ms As New MemoryStream, w As New BinaryWriter(ms)
-        w.Write(New Byte() {&HFF, &HE1, 0, 0, &H45, &H78, &H69, &H66, 0, 0, &H49, &H49, 42, 0, 8, 0, 0, 0})
+        w.Write(New Byte() {&HFF, &HE1, 0, 0, &H45, &H78, &H69, &H66, 0, 0, If(mm, &H4D, &H49), If(mm, &H4D, &H49)})
+        w.Write(Num(42, 2))
+        w.Write(Num(8, 4))
         For k As Integer = 0 To 2
             If ifd(k).Count = 0 Then Continue For
             Dim data As Integer = at(k) + 6 + 12 * ifd(k).Count
-            w.Write(CShort(ifd(k).Count))
+            w.Write(Num(ifd(k).Count, 2))
             For Each e In ifd(k)
                 Dim v As Byte() = e.Value.Value
-                w.Write(CUShort(e.Key))
-                w.Write(e.Value.Key)
-                w.Write(v.Length \ TypeSize(e.Value.Key))
+                w.Write(Num(e.Key, 2))
+                w.Write(Num(e.Value.Key, 2))
+                w.Write(Num(v.Length \ TypeSize(e.Value.Key), 4))
                 If v.Length > 4 Then
-                    w.Write(data)
+                    w.Write(Num(data, 4))
                     data += v.Length + v.Length Mod 2
                 Else
                     w.Write(v)
                     w.Write(New Byte(3 - v.Length) {})
                 End If
             Next
-            w.Write(0)
+            w.Write(Num(0, 4))
             For Each e In ifd(k)
                 If e.Value.Value.Length > 4 Then w.Write(e.Value.Value) : w.Write(New Byte(e.Value.Value.Length Mod 2 - 1) {})
             Next
