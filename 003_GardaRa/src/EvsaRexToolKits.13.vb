@@ -86,6 +86,11 @@ Partial Public Class EvsaRexToolKits
             On Error Resume Next
             FileCopy(sFile, OutFile)
         End If
+        ' The creation time goes first: Mono, which cannot set it, writes it to the access time.
+        If CreateDateTime <> "" Then
+            On Error Resume Next
+            IO.File.SetCreationTime(OutFile, CDate(CreateDateTime))
+        End If
         If LastAcessDateTime <> "" Then
             On Error Resume Next
             IO.File.SetLastAccessTime(OutFile, CDate(LastAcessDateTime))
@@ -93,10 +98,6 @@ Partial Public Class EvsaRexToolKits
         If ModDateTime <> "" Then
             On Error Resume Next
             IO.File.SetLastWriteTime(OutFile, CDate(ModDateTime))
-        End If
-        If CreateDateTime <> "" Then
-            On Error Resume Next
-            IO.File.SetCreationTime(OutFile, CDate(CreateDateTime))
         End If
         ' Every On Error statement clears Err, so this reflects only the steps after the last one
         ' executed.
@@ -482,9 +483,9 @@ Partial Public Class EvsaRexToolKits
 
     '获取CUP核心数
     Public Function GetCUPNumber(Optional ByRef OsBit As Integer = 64) As Integer
-        ' The ProgramFiles(x86) variable exists only on 64-bit Windows, and a missing variable
-        ' compares equal to "". ProcessorCount counts logical processors.
-        If Environment.GetEnvironmentVariable("ProgramFiles(x86)") = "" Then OsBit = 32 Else OsBit = 64
+        ' The system's own word, not the Windows-only ProgramFiles(x86) variable (missing elsewhere, so
+        ' a 64-bit Linux read as 32). ProcessorCount counts logical processors.
+        If Not Environment.Is64BitOperatingSystem Then OsBit = 32 Else OsBit = 64
         Return Environment.ProcessorCount
     End Function
 
