@@ -561,7 +561,7 @@ Partial Public Class EvsaRexToolKits
         Dim bitmapCrop As Bitmap = Nothing
 
         If AppPath = "" Then AppPath = Directory.GetCurrentDirectory()
-        Dim CropFileName As String = AppPath & "\CustomShapeCut.bmp"
+        Dim CropFileName As String = AppPath & "/CustomShapeCut.bmp"
         ' The region is first cut out by DrawPicZone into a fixed BMP file in AppPath, which
         ' Aspose then loads. Every call writes and reads this same file.
         DrawPicZone(InputFile, CropX, CropY, CropW, CropH, 98, bitmapCrop, 0, 0, CropFileName, NoTip, Opacity, ToGray, False, True, True, 0)

@@ -446,17 +446,17 @@ Partial Public Class EvsaRexToolKits
         ih = MyPic.Height
         iw = MyPic.Width
         g.Clear(Color.Transparent)
-        Dim re As Rectangle = New Rectangle(CropX, CropY, CropW, CropH)
+        Dim re As Rectangle = New Rectangle(0, 0, CropW, CropH)
         Dim pa As GraphicsPath = GetRoundedRectPath(re, Radius)
         pa.AddPath(pa, True)
         ' Only pixels inside the rounded rectangle can be painted; the area outside stays
         ' transparent.
         g.Clip = New Region(pa)
         g.Clear(Color.Transparent)
-        g.DrawImage(MyPic, New Point(CropX, CropY))
+        g.DrawImage(MyPic, New Rectangle(-CropX, -CropY, iw, ih))
         Do
             On Error Resume Next
-            MyPic.Save(SavetoFile, System.Drawing.Imaging.ImageFormat.Png)
+            bmp.Save(SavetoFile, System.Drawing.Imaging.ImageFormat.Png)
             If Err.Number = 61 And (Not NoTip) Then
                 If ShowDiskFullReport(SavetoFile.Substring(0, 1), NoTip) Then Exit Do
             End If
@@ -468,7 +468,7 @@ Partial Public Class EvsaRexToolKits
 
         MyPic.Dispose()
         MyPic = Nothing
-        Return MyPic
+        Return bmp
     End Function
 
     ''' <summary>

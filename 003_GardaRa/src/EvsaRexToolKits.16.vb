@@ -194,7 +194,7 @@ Partial Public Class EvsaRexToolKits
             ' PNG sources and any Opacity below 255 go to PngDrawZone, with the output renamed to
             ' .png. An empty BackFile with a BackImg skips this branch.
             If IO.Path.GetExtension(BackFile).ToLower = ".png" Or Opacity < 255 Then
-                Savepath = IO.Path.GetDirectoryName(Savepath) & "\" & IO.Path.GetFileNameWithoutExtension(Savepath) & ".png"
+                Savepath = IO.Path.GetDirectoryName(Savepath) & "/" & IO.Path.GetFileNameWithoutExtension(Savepath) & ".png"
                 BackImg = PngDrawZone(BackFile, Savepath, CutX, CutY, CutW, CutH, BackImg, NewW, NewH,
                                 Opacity, NoTip, Suc, OverWrite, ToGray, DisposeImageObj, RotateAngle)     '输出为png单独底层叠加调用的函数，包含旋转角度
                 Return BackImg      '所得文件是Savepath指定，那就必须返回生成文件，而不是返回传入文件名
@@ -226,7 +226,7 @@ Partial Public Class EvsaRexToolKits
         If NewW > 0 Then Dest = ZoomImg("", NewW, NewH, 1, Opacity, Dest, "", False, 80, False, False, False, False) : Opacity = 255
         ' SetOpacity returns a new bitmap and disposes Dest.
         If Opacity < 255 Then Dest = SetOpacity("", Dest, Opacity, ,, True)
-        If Opacity < 255 Then Savepath = IO.Path.GetDirectoryName(Savepath) & "\" & IO.Path.GetFileNameWithoutExtension(Savepath) & ".png"
+        If Opacity < 255 Then Savepath = IO.Path.GetDirectoryName(Savepath) & "/" & IO.Path.GetFileNameWithoutExtension(Savepath) & ".png"
         If Savepath <> "" Then
             If OverWrite Then IP.Dispose() : IP = Nothing
             SaveImageToFile(Dest, Savepath, JpegQuality, NoTip, ToGray, Suc, OverWrite, DisposeImageObj)
