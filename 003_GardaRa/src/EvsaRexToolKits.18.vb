@@ -96,7 +96,7 @@ Partial Public Class EvsaRexToolKits
                     Image.Save(AppTmp)
                     Image.Dispose()
                     Image = Nothing
-                    FileCopy(AppTmp, SavePath)
+                    If GetFullPath(AppTmp) <> GetFullPath(SavePath) Then FileCopy(AppTmp, SavePath)
                     If Dir(AppTmp) <> Dir(SavePath) Then Kill(AppTmp)
                     If Err.Number = 0 And ToGray = True Then
                         On Error Resume Next
@@ -158,7 +158,7 @@ Partial Public Class EvsaRexToolKits
                 FromImage.Save(AppTmp, jpgEncoderInfo, Params)
                 FromImage.Dispose()
                 FromImage = Nothing
-                FileCopy(AppTmp, SavePath)
+                If GetFullPath(AppTmp) <> GetFullPath(SavePath) Then FileCopy(AppTmp, SavePath)
                 ' With OverWrite, FromImage ends up as the image reloaded from the saved file.
                 FromImage = Bitmap.FromFile(SavePath)
                 If Dir(AppTmp) <> Dir(SavePath) Then Kill(AppTmp)
