@@ -586,7 +586,7 @@ Partial Public Class EvsaRexToolKits
         rasterImg.AdjustBrightness(80)
         rasterImg.AdjustContrast(5)
         rasterImg.AdjustGamma(GammaRed, GammaGreen, GammaBlue)
-        If SavePath <> "" Then SaveImageToFile(Me.Image, SavePath, JpegQuality, NoTip, ToGray, False, False, False)
+        If SavePath <> "" Then rasterImg.Save(SavePath) : If ToGray Then BmpToJpg(SavePath, SavePath, JpegQuality, True)
         Return BackImg
     End Function
 

@@ -201,17 +201,17 @@ Redospbc2:
         Dim imgx As RasterImage = TryCast(Img, RasterImage)
         If BlurWholeImage Then '模糊整张图
             ' Only one filter runs per call, picked by the first matching branch.
-            If BlurMethod.Contains("median") Or BlurMethod = 1 Then '中值
+            If BlurMethod.Contains("median") Or BlurMethod = "1" Then '中值
                 imgx.Filter(imgx.Bounds, New MedianFilterOptions(BlurRadius))
-            ElseIf BlurMethod.Contains("bilateral") Or BlurMethod = 2 Then '双边
+            ElseIf BlurMethod.Contains("bilateral") Or BlurMethod = "2" Then '双边
                 imgx.Filter(imgx.Bounds, New BilateralSmoothingFilterOptions(BlurRadius))
-            ElseIf BlurMethod.Contains("gaussianblur") Or BlurMethod = 3 Then '高斯模糊
+            ElseIf BlurMethod.Contains("gaussianblur") Or BlurMethod = "3" Then '高斯模糊
                 imgx.Filter(imgx.Bounds, New GaussianBlurFilterOptions(BlurRadius, GammaOrmSoothValue))
-            ElseIf BlurMethod.Contains("gausswiener") Or BlurMethod = 4 Then '高斯维纳
+            ElseIf BlurMethod.Contains("gausswiener") Or BlurMethod = "4" Then '高斯维纳
                 imgx.Filter(imgx.Bounds, New GaussWienerFilterOptions(BlurRadius, GammaOrmSoothValue))
-            ElseIf BlurMethod.Contains("motionwiener") Or BlurMethod = 5 Then '动态维纳
+            ElseIf BlurMethod.Contains("motionwiener") Or BlurMethod = "5" Then '动态维纳
                 imgx.Filter(imgx.Bounds, New MotionWienerFilterOptions(MotionWienerLength, MotionWienermSoothValue, MotionWienermDegree))
-            ElseIf BlurMethod.Contains("sharpen") Or BlurMethod = 6 Then '锐化
+            ElseIf BlurMethod.Contains("sharpen") Or BlurMethod = "6" Then '锐化
                 imgx.Filter(imgx.Bounds, New SharpenFilterOptions(BlurRadius, GammaOrmSoothValue))
             End If
         Else '模糊矩形区域
@@ -222,17 +222,17 @@ Redospbc2:
                 BlurW = Int(Img.Width / 100 * BlurW) : BlurH = Int(Img.Height / 100 * BlurH)
             End If
             Dim rect As New Aspose.Imaging.Rectangle(BlurX, BlurY, BlurW, BlurH)
-            If BlurMethod.Contains("median") Or BlurMethod = 0 Then '中值
+            If BlurMethod.Contains("median") Or BlurMethod = "0" Then '中值
                 imgx.Filter(rect, New MedianFilterOptions(BlurRadius))
-            ElseIf BlurMethod.Contains("bilateral") Or BlurMethod = 1 Then '双边
+            ElseIf BlurMethod.Contains("bilateral") Or BlurMethod = "1" Then '双边
                 imgx.Filter(rect, New BilateralSmoothingFilterOptions(BlurRadius))
-            ElseIf BlurMethod.Contains("gaussianblur") Or BlurMethod = 2 Then '高斯模糊
+            ElseIf BlurMethod.Contains("gaussianblur") Or BlurMethod = "2" Then '高斯模糊
                 imgx.Filter(rect, New GaussianBlurFilterOptions(BlurRadius, GammaOrmSoothValue))
-            ElseIf BlurMethod.Contains("gausswiener") Or BlurMethod = 3 Then '高斯维纳
+            ElseIf BlurMethod.Contains("gausswiener") Or BlurMethod = "3" Then '高斯维纳
                 imgx.Filter(rect, New GaussWienerFilterOptions(BlurRadius, GammaOrmSoothValue))
-            ElseIf BlurMethod.Contains("motionwiener") Or BlurMethod = 4 Then '动态维纳
+            ElseIf BlurMethod.Contains("motionwiener") Or BlurMethod = "4" Then '动态维纳
                 imgx.Filter(rect, New MotionWienerFilterOptions(MotionWienerLength, MotionWienermSoothValue, MotionWienermDegree))
-            ElseIf BlurMethod.Contains("sharpen") Or BlurMethod = 5 Then '锐化
+            ElseIf BlurMethod.Contains("sharpen") Or BlurMethod = "5" Then '锐化
                 imgx.Filter(rect, New SharpenFilterOptions(BlurRadius, GammaOrmSoothValue))
             End If
         End If

@@ -293,7 +293,7 @@ Partial Public Class EvsaRexToolKits
 
         ' Image.FromFile keeps SaveToFile open until the returned image is disposed, and the
         ' caller owns that image.
-        SaveImageDataByteArrayToFile = System.Drawing.Image.FromFile(SaveToFile)
+        SaveImageDataByteArrayToFile = myBitmap
         myRasterImage.Dispose()
         myRasterImage = Nothing
 
