@@ -607,9 +607,9 @@ Partial Public Class EvsaRexToolKits
 
         Dim myFont As New System.Drawing.Font(Fontname, Fontsize, myFontStyle)
         Dim textSize As System.Drawing.SizeF = myGraphics.MeasureString(CutOutText, myFont)
-        ' The font size grows with the square of measured width over TextW. For example, 24 pt
-        ' text that measures 300 px with TextW 150 becomes 24 × (300 / 150)^2 = 96 pt.
-        Fontsize = Fontsize * (textSize.Width / TextW) ^ 2
+        ' The font is scaled so the text measures TextW across: 24 pt text that measures 300 px
+        ' with TextW 150 becomes 12 pt. TextW 0 keeps the given size.
+        If TextW <> 0 Then Fontsize = Fontsize * TextW / textSize.Width
         myFont = New System.Drawing.Font(Fontname, Fontsize, myFontStyle)
         ' The re-measured size sets the text box used in the mask.
         textSize = myGraphics.MeasureString(CutOutText, myFont)
