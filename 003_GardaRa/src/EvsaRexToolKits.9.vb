@@ -97,9 +97,9 @@ Partial Public Class EvsaRexToolKits
         ' last vbCr is never cut; "a\rb\r" cuts a and b.
         Dim pointcount As Integer = PointArray.GetUpperBound(0)
         Dim SaveImg As Image
-        ' Files go to Savepath\SaveName\SaveName_1.ext, numbered from 1 in list order.
-        Directory.CreateDirectory(Savepath & "\" & SaveName)
-        Savepath = Savepath & "\" & SaveName & "\" & SaveName
+        ' Files go to Savepath/SaveName/SaveName_1.ext, numbered from 1 in list order.
+        Directory.CreateDirectory(Savepath & "/" & SaveName)
+        Savepath = Savepath & "/" & SaveName & "/" & SaveName
         Dim imgi As Integer
         Dim picw As Integer = InputImage.Width
         Dim pich As Integer = InputImage.Height
@@ -114,7 +114,7 @@ Partial Public Class EvsaRexToolKits
                 Points(2) = Int(picw * Points(2) / 100)
                 Points(3) = Int(pich * Points(3) / 100)
             End If
-            SaveImg = DrawPicZone("", Points(0), Points(1), Points(2), Points(3), JpegQuality, InputImage, 0, 0, Savepath & "_" & imgi & "." & SaveExt, NoTip, 255, False, False, False, False, 0)
+            SaveImg = DrawPicZone("", Points(0), Points(1), Points(2), Points(3), JpegQuality, InputImage.Clone, 0, 0, Savepath & "_" & imgi & "." & SaveExt, NoTip, 255, False, False, False, False, 0)
             ProgInfos = imgi & "/" & pointcount
             SaveImg.Dispose() : SaveImg = Nothing
             ' Lets the UI repaint and read ProgInfos between items; other handlers may also run
@@ -145,8 +145,8 @@ Partial Public Class EvsaRexToolKits
             MeanSplitCols = NonSplitColsArray.GetUpperBound(0)
             MeanSplitRows = NonSplitRowsArray.GetUpperBound(0)
         End If
-        Directory.CreateDirectory(Savepath & "\" & SaveName)
-        Savepath = Savepath & "\" & SaveName & "\" & SaveName
+        Directory.CreateDirectory(Savepath & "/" & SaveName)
+        Savepath = Savepath & "/" & SaveName & "/" & SaveName
         Dim CutX, CutY As Integer
         ' The Double quotient is rounded to Integer, 1000/3 giving 333; a zero count yields
         ' infinity and the conversion overflows.
@@ -169,7 +169,7 @@ Partial Public Class EvsaRexToolKits
                     If Not OrderFromRihgtToLeft Then
                         SequenceIndex += 1
                     End If
-                    SaveImg = DrawPicZone("", CutX, CutY, SplitSliceW, SplitSliceH, JpegQuality, InputImage, 0, 0, Savepath & "_" & SequenceIndex & "." & SaveExt, ShowErr, 255, False, False, False, False, 0)
+                    SaveImg = DrawPicZone("", CutX, CutY, SplitSliceW, SplitSliceH, JpegQuality, InputImage.Clone, 0, 0, Savepath & "_" & SequenceIndex & "." & SaveExt, ShowErr, 255, False, False, False, False, 0)
                     If OrderFromRihgtToLeft Then
                         SequenceIndex -= 1
                     End If
@@ -190,7 +190,7 @@ Partial Public Class EvsaRexToolKits
                     End If
                     ' Slice size stays the even share from SplitSliceW and SplitSliceH; only the
                     ' cut origin moves by the listed widths and heights.
-                    SaveImg = DrawPicZone("", CutX, CutY, SplitSliceW, SplitSliceH, JpegQuality, InputImage, 0, 0, Savepath & "_" & SequenceIndex & "." & SaveExt, ShowErr, 255, False, False, False, False, 0)
+                    SaveImg = DrawPicZone("", CutX, CutY, SplitSliceW, SplitSliceH, JpegQuality, InputImage.Clone, 0, 0, Savepath & "_" & SequenceIndex & "." & SaveExt, ShowErr, 255, False, False, False, False, 0)
                     If OrderFromRihgtToLeft Then
                         SequenceIndex -= 1
                     End If
