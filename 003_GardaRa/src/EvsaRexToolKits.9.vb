@@ -140,10 +140,9 @@ Partial Public Class EvsaRexToolKits
         If NonSplit Then
             NonSplitRowsArray = Split(NonSplitRowsParams, ",")
             NonSplitColsArray = Split(NonSplitColsParams, ",")
-            ' Counts become element count minus one, so "100,120,150,200" sets MeanSplitRows to 3
-            ' and the loop cuts three rows.
-            MeanSplitCols = NonSplitColsArray.GetUpperBound(0)
-            MeanSplitRows = NonSplitRowsArray.GetUpperBound(0)
+            ' Counts become element counts, so "100,120,150,200" sets MeanSplitRows to 4.
+            MeanSplitCols = NonSplitColsArray.GetUpperBound(0) + 1
+            MeanSplitRows = NonSplitRowsArray.GetUpperBound(0) + 1
         End If
         Directory.CreateDirectory(Savepath & "/" & SaveName)
         Savepath = Savepath & "/" & SaveName & "/" & SaveName
@@ -153,18 +152,14 @@ Partial Public Class EvsaRexToolKits
         Dim SplitSliceW As Integer = InputImage.Width / MeanSplitCols
         Dim SplitSliceH As Integer = InputImage.Height / MeanSplitRows
         Dim SaveImg As Image
-        ' Returns and reports (rows+1)*(cols+1); 3 rows and 3 columns give 16 while 9 slices are
-        ' cut, so progress reads x/16 and right-to-left files are numbered 16 down to 8.
-        Dim AllSlicesNum As Integer = (MeanSplitRows + 1) * (MeanSplitCols + 1)
+        ' Returns and reports rows*cols, the number of slices cut.
+        Dim AllSlicesNum As Integer = MeanSplitRows * MeanSplitCols
         Dim SequenceIndex As Integer
-        ' Numbers count down while cutting goes left to right and top to bottom, so the top-left
-        ' slice gets the highest number.
-        If OrderFromRihgtToLeft Then
-            SequenceIndex = AllSlicesNum
-        End If
         Dim RowStartNum As Integer
         If Not NonSplit Then
             For RowIndex As Integer = 0 To MeanSplitRows - 1
+                ' Right to left: each row counts down from its last number, rows numbered downwards.
+                If OrderFromRihgtToLeft Then SequenceIndex = (RowIndex + 1) * MeanSplitCols
                 For ColIndex As Integer = 0 To MeanSplitCols - 1
                     If Not OrderFromRihgtToLeft Then
                         SequenceIndex += 1
@@ -184,13 +179,14 @@ Partial Public Class EvsaRexToolKits
             Next
         Else
             For RowIndex As Integer = 0 To MeanSplitRows - 1
+                ' Right to left: each row counts down from its last number, rows numbered downwards.
+                If OrderFromRihgtToLeft Then SequenceIndex = (RowIndex + 1) * MeanSplitCols
                 For ColIndex As Integer = 0 To MeanSplitCols - 1
                     If Not OrderFromRihgtToLeft Then
                         SequenceIndex += 1
                     End If
-                    ' Slice size stays the even share from SplitSliceW and SplitSliceH; only the
-                    ' cut origin moves by the listed widths and heights.
-                    SaveImg = DrawPicZone("", CutX, CutY, SplitSliceW, SplitSliceH, JpegQuality, InputImage.Clone, 0, 0, Savepath & "_" & SequenceIndex & "." & SaveExt, ShowErr, 255, False, False, False, False, 0)
+                    ' Each slice takes its listed width and height.
+                    SaveImg = DrawPicZone("", CutX, CutY, NonSplitColsArray(ColIndex), NonSplitRowsArray(RowIndex), JpegQuality, InputImage.Clone, 0, 0, Savepath & "_" & SequenceIndex & "." & SaveExt, ShowErr, 255, False, False, False, False, 0)
                     If OrderFromRihgtToLeft Then
                         SequenceIndex -= 1
                     End If
