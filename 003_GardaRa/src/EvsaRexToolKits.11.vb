@@ -494,7 +494,7 @@ Partial Public Class EvsaRexToolKits
         End If
         If SavePath <> "" Then SaveImageToFile(NewImg, SavePath, JpegQuality, NoTip, ToGray, Suc, OverWrite, DisposeImageObj)
         ' With DisposeImageObj True both images are disposed and Nothing is returned. Otherwise
-        ' the result becomes the ByRef Img and MyImg, and the old Img is not disposed here.
+        ' the result becomes the ByRef Img and a copy of it MyImg, and the old Img is not disposed here.
         If DisposeImageObj = True Then
             On Error Resume Next
             Img.Dispose() : Img = Nothing
@@ -502,7 +502,7 @@ Partial Public Class EvsaRexToolKits
             NewImg.Dispose() : NewImg = Nothing
         Else
             Img = NewImg
-            MyImg = NewImg
+            MyImg = NewImg.Clone
             Return NewImg
         End If
     End Function

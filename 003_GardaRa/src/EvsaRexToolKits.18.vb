@@ -97,7 +97,7 @@ Partial Public Class EvsaRexToolKits
                     Image.Dispose()
                     Image = Nothing
                     If GetFullPath(AppTmp) <> GetFullPath(SavePath) Then FileCopy(AppTmp, SavePath)
-                    If Dir(AppTmp) <> Dir(SavePath) Then Kill(AppTmp)
+                    If GetFullPath(AppTmp) <> GetFullPath(SavePath) Then Kill(AppTmp)
                     If Err.Number = 0 And ToGray = True Then
                         On Error Resume Next
                         BmpToJpg(SavePath, SavePath, JpgQuality, ToGray)
@@ -161,7 +161,7 @@ Partial Public Class EvsaRexToolKits
                 If GetFullPath(AppTmp) <> GetFullPath(SavePath) Then FileCopy(AppTmp, SavePath)
                 ' With OverWrite, FromImage ends up as the image reloaded from the saved file.
                 FromImage = Bitmap.FromFile(SavePath)
-                If Dir(AppTmp) <> Dir(SavePath) Then Kill(AppTmp)
+                If GetFullPath(AppTmp) <> GetFullPath(SavePath) Then Kill(AppTmp)
             Else
                 FromImage.Save(SavePath, jpgEncoderInfo, Params)
             End If
