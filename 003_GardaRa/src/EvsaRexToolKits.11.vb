@@ -400,7 +400,7 @@ Partial Public Class EvsaRexToolKits
         newGraphics = Graphics.FromImage(bits)
         newGraphics.DrawImage(Img, New Rectangle(0, 0, W, H), newRect, GraphicsUnit.Pixel)
         If ZoomNewW > 0 Then
-            bits = ZoomImg("", ZoomNewW, ZoomNewH, 1, Opacity, bits, "", False, 80, False, False, False, False)
+            bits = ZoomImg("", ZoomNewW, ZoomNewH, 1, Opacity, bits, "", False, 80, False, False, False, False) : Opacity = 255
         End If
         If Opacity < 255 Then
             bits = SetOpacity("", bits, Opacity, "", "", True, "0-255")
