@@ -101,6 +101,8 @@ Partial Public Class EvsaRexToolKits
         Dim ForArea As Integer = 1
         Dim SmallImg As Bitmap
         If ForImg Is Nothing Then SmallImg = Bitmap.FromFile(ForPic) Else SmallImg = ForImg
+        ' libgdiplus blends a 24-bit picture through the colour matrix over black, so it is drawn as 32-bit ARGB.
+        If SmallImg.PixelFormat <> PixelFormat.Format32bppArgb Then SmallImg = New Bitmap(SmallImg)
 
         Dim tarimg As New Bitmap(bigImg.Width, bigImg.Height)    '最后的结果图片
         Dim Gfx As Graphics
