@@ -265,13 +265,12 @@ Partial Public Class EvsaRexToolKits
         Dim BackImgB As Bitmap, ForImgB As Bitmap
         If SrcImg IsNot Nothing Then BackImgB = SrcImg Else BackImgB = Bitmap.FromFile(BackFile)
         If ForImg IsNot Nothing Then ForImgB = ForImg Else ForImgB = Bitmap.FromFile(ForFile)
-        ' The foreground is cropped, and then scaled to BackW × BackH, only when a sub-region is
-        ' asked for. A whole foreground is used at its own size.
+        ' The foreground is cropped when a sub-region is asked for, then scaled to BackW × BackH.
         If ForX <> 0 Or ForY <> 0 Or ForW <> ForImgB.Width Or ForH <> ForImgB.Height Then
-            ForImgB = DrawPicZone(ForFile, ForX, ForY, ForW, ForH, JpegQuality, ForImgB, 0, -1)
-            If ForW <> BackW Or ForH <> BackH Then  ' 缩放到目标宽高
-                ForImgB = ZoomImg(ForFile, BackW, BackH, 1, JpegQuality, ForImgB, SavePath, NoTip, 80, False, False, False, False)
-            End If
+            ForImgB = DrawPicZone("", ForX, ForY, ForW, ForH, JpegQuality, ForImgB, 0, -1)
+        End If
+        If ForImgB.Width <> BackW Or ForImgB.Height <> BackH Then  ' 缩放到目标宽高
+            ForImgB = ZoomImg(ForFile, BackW, BackH, 1, 255, ForImgB, "", NoTip, 80, False, False, False, False)
         End If
 
         '起始点（p1, p2）,维度（p3,p4）
@@ -296,11 +295,12 @@ Partial Public Class EvsaRexToolKits
         Dim XNum As Long = -1      '判断横排重新计数，从0开始不能自动赋初值
         Dim n As Integer = 0
         For i = 0 To bits1.Length - 4 Step 4
-            If j = 0 Then XNum += 1
-            j = i / 4 Mod BackImgB.Width
+            XNum = i \ 4 \ BackImgB.Width
+            j = i \ 4 Mod BackImgB.Width
             '若Y坐标未到,直接下一行
-            If j >= BackX And j <= (BackX + BackW) Then
-                If XNum >= BackY And XNum <= (BackY + BackH) Then
+            If j >= BackX And j < (BackX + BackW) Then
+                If XNum >= BackY And XNum < (BackY + BackH) Then
+                    n = ((XNum - BackY) * BackW + j - BackX) * 4
                     If MixMode = 0 Then
                         bits1(i) = bits2(n)
                         bits1(i + 1) = bits2(n + 1)
@@ -315,16 +315,14 @@ Partial Public Class EvsaRexToolKits
                         ' to 255.
                         bits1(i + 3) = Opacity
                     ElseIf MixMode = 2 Then     '正片叠底
-                        ' And 255 keeps the product within one byte, so CByte cannot overflow.
-                        bits1(i) = CByte((CInt(bits1(i)) * bits2(n)) And 255) Mod 255
-                        bits1(i + 1) = CByte((CInt(bits1(i + 1)) * bits2(n + 1)) And 255) Mod 255
-                        bits1(i + 2) = CByte((CInt(bits1(i + 2)) * bits2(n + 2)) And 255) Mod 255
+                        bits1(i) = CInt(bits1(i)) * bits2(n) \ 255
+                        bits1(i + 1) = CInt(bits1(i + 1)) * bits2(n + 1) \ 255
+                        bits1(i + 2) = CInt(bits1(i + 2)) * bits2(n + 2) \ 255
                         bits1(i + 3) = Opacity
                     ElseIf MixMode = 3 Then
 
                     End If
                 End If
-                n += 4
             End If
         Next
         Runtime.InteropServices.Marshal.Copy(bits1, 0, bmData1.Scan0, bits1.Length - 1)
