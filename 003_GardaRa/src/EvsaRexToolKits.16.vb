@@ -440,7 +440,7 @@ Partial Public Class EvsaRexToolKits
       Optional ByRef Image1 As Image = Nothing, Optional ByRef Image2 As Image = Nothing, Optional UpDown As Boolean = True,
       Optional SavePath As String = "", Optional JpegQuality As Integer = 80, Optional ByRef NoTip As Boolean = False, Optional ToGray As Boolean = False) As Image
         Dim FillColor As Color = Color.FromArgb(FillAplpha, FillRed, FillGreen, FillBlue)
-        Dim BoardColor As Color = Color.FromArgb(FillAplpha, FillRed, FillGreen, FillBlue)
+        Dim BoardColor As Color = Color.FromArgb(FillAplpha, BoardRed, BoardGreen, BoardBlue)
         Dim Im1, Im2 As Image
         If Image1 Is Nothing = False Then Im1 = Image1 Else Im1 = Image.FromFile(Img1File)
         If Image2 Is Nothing = False Then Im2 = Image2 Else Im2 = Image.FromFile(Img2File)
@@ -465,8 +465,8 @@ Partial Public Class EvsaRexToolKits
             ' DrawRectangle covers width + 1 by height + 1 pixels, so the −1 makes the frame end
             ' on the last canvas pixel.
             r = New Rectangle(0, 0, w - 1 + 2 * BoardWidth, h - 1 + 2 * BoardWidth)  '新建色块的外框
-            g.FillRectangle(Brushes.White, r)                                   '给一个有颜色的长方形,定位按窗体定坐标的.和上,左边的，长宽应减一
-            g.DrawRectangle(Pens.White, r)
+            g.FillRectangle(New SolidBrush(FillColor), r)                                   '给一个有颜色的长方形,定位按窗体定坐标的.和上,左边的，长宽应减一
+            g.DrawRectangle(New Pen(BoardColor), r)
             ' Math.Round rounds halves to even, so a height difference of 1 centres at 0 and a
             ' difference of 3 at 2.
             H1 = Math.Round((h - Im1.Height) / 2)        '原图纵坐标
@@ -485,8 +485,8 @@ Partial Public Class EvsaRexToolKits
             g = Graphics.FromImage(DestPic)
             Dim r As Rectangle
             r = New Rectangle(0, 0, w - 1 + 2 * BoardWidth, h - 1 + 2 * BoardWidth)  '新建色块的外框
-            g.FillRectangle(Brushes.White, r)                                   '给一个有颜色的长方形,定位按窗体定坐标的.和上,左边的，长宽应减一
-            g.DrawRectangle(Pens.White, r)
+            g.FillRectangle(New SolidBrush(FillColor), r)                                   '给一个有颜色的长方形,定位按窗体定坐标的.和上,左边的，长宽应减一
+            g.DrawRectangle(New Pen(BoardColor), r)
             W1 = Math.Round((w - Im1.Width) / 2)
             H1 = BoardWidth
             g.DrawImage(Im1, W1 + BoardWidth, H1)
