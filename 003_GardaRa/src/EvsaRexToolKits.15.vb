@@ -610,7 +610,7 @@ Partial Public Class EvsaRexToolKits
 
 
         SaveImageToFile(WaterImage, OutFile, Quality, NoTip, ToGray, IsOk, OverWrite, True)
-
+        Return WaterImage
     End Function
 
     ''' <summary>

@@ -31,7 +31,7 @@ Partial Public Class EvsaRexToolKits
             ff = Image.FromFile(ForPic)
         End If
         If ZoomFor = True Then
-            ff = ZoomImg(ForPic, zone.Width, zone.Height, 0, 255, ff, "", True, JpegQuality, ToGray, Suc, OverWrite)
+            ff = ZoomImg(ForPic, zone.Width, zone.Height, 1, 255, ff, "", True, JpegQuality, ToGray, Suc, OverWrite)
         End If
         ' Both 1.0 and 255 count as fully opaque and take the plain draw.
         If Opacity <> 1.0 And Opacity / 255 <> 1.0 Then
@@ -40,6 +40,8 @@ Partial Public Class EvsaRexToolKits
             ' Matrix33 scales alpha, so it expects a 0-1 factor.
             Img_Cm.Matrix33 = Opacity
             img_a.SetColorMatrix(Img_Cm, ColorMatrixFlag.Default, ColorAdjustType.Bitmap)
+            ' libgdiplus blends a 24-bit picture through the colour matrix over black, so it is drawn as 32-bit ARGB.
+            If ff.PixelFormat <> PixelFormat.Format32bppArgb Then ff = New Bitmap(ff)
             ' Both branches draw the overlay at its own size; w and h only take effect when
             ' ZoomFor resizes it first.
             bgg.DrawImage(ff, New Rectangle(zone.X, zone.Y, ff.Width, ff.Height), 0, 0, ff.Width, ff.Height,
