@@ -530,9 +530,8 @@ Partial Public Class EvsaRexToolKits
         On Error Resume Next
         License.SetLicense(LicenseFile)
         Dim image As Aspose.Imaging.Image
-        ' Img is used only when it is given and InputFile is not empty; otherwise the image is
-        ' loaded from InputFile.
-        If Not (Img Is Nothing) And InputFile <> "" Then image = Img Else image = Aspose.Imaging.Image.Load(InputFile)
+        ' Img is used when it is given; otherwise the image is loaded from InputFile.
+        If Not (Img Is Nothing) Then image = Img Else image = Aspose.Imaging.Image.Load(InputFile)
         Dim pngObject As New Aspose.Imaging.FileFormats.Png.PngImage(image.Width, image.Height, Aspose.Imaging.FileFormats.Png.PngColorType.TruecolorWithAlpha)
         Dim graphicsPng As New Aspose.Imaging.Graphics(pngObject)
         Dim cm As New Aspose.Imaging.ColorMatrix()

@@ -447,7 +447,7 @@ Partial Public Class EvsaRexToolKits
             H = imgH
         End If
 
-        maskImg = Aspose.Imaging.Image.Create(myPngOptions, W, H)
+        maskImg = Aspose.Imaging.Image.Create(myPngOptions, imgW, imgH)
         myGraphics = New Aspose.Imaging.Graphics(maskImg)
         myGraphics.Clear(Aspose.Imaging.Color.Transparent)
 
