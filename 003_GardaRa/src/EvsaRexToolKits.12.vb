@@ -446,17 +446,17 @@ Partial Public Class EvsaRexToolKits
         ih = MyPic.Height
         iw = MyPic.Width
         g.Clear(Color.Transparent)
-        Dim re As Rectangle = New Rectangle(CropX, CropY, CropW, CropH)
+        Dim re As Rectangle = New Rectangle(0, 0, CropW, CropH)
         Dim pa As GraphicsPath = GetRoundedRectPath(re, Radius)
         pa.AddPath(pa, True)
         ' Only pixels inside the rounded rectangle can be painted; the area outside stays
         ' transparent.
         g.Clip = New Region(pa)
         g.Clear(Color.Transparent)
-        g.DrawImage(MyPic, New Point(CropX, CropY))
+        g.DrawImage(MyPic, New Rectangle(-CropX, -CropY, iw, ih))
         Do
             On Error Resume Next
-            MyPic.Save(SavetoFile, System.Drawing.Imaging.ImageFormat.Png)
+            bmp.Save(SavetoFile, System.Drawing.Imaging.ImageFormat.Png)
             If Err.Number = 61 And (Not NoTip) Then
                 If ShowDiskFullReport(SavetoFile.Substring(0, 1), NoTip) Then Exit Do
             End If
@@ -468,7 +468,7 @@ Partial Public Class EvsaRexToolKits
 
         MyPic.Dispose()
         MyPic = Nothing
-        Return MyPic
+        Return bmp
     End Function
 
     ''' <summary>
@@ -530,9 +530,8 @@ Partial Public Class EvsaRexToolKits
         On Error Resume Next
         License.SetLicense(LicenseFile)
         Dim image As Aspose.Imaging.Image
-        ' Img is used only when it is given and InputFile is not empty; otherwise the image is
-        ' loaded from InputFile.
-        If Not (Img Is Nothing) And InputFile <> "" Then image = Img Else image = Aspose.Imaging.Image.Load(InputFile)
+        ' Img is used when it is given; otherwise the image is loaded from InputFile.
+        If Not (Img Is Nothing) Then image = Img Else image = Aspose.Imaging.Image.Load(InputFile)
         Dim pngObject As New Aspose.Imaging.FileFormats.Png.PngImage(image.Width, image.Height, Aspose.Imaging.FileFormats.Png.PngColorType.TruecolorWithAlpha)
         Dim graphicsPng As New Aspose.Imaging.Graphics(pngObject)
         Dim cm As New Aspose.Imaging.ColorMatrix()

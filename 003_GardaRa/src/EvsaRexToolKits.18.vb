@@ -31,7 +31,7 @@ Partial Public Class EvsaRexToolKits
             ff = Image.FromFile(ForPic)
         End If
         If ZoomFor = True Then
-            ff = ZoomImg(ForPic, zone.Width, zone.Height, 0, 255, ff, "", True, JpegQuality, ToGray, Suc, OverWrite)
+            ff = ZoomImg(ForPic, zone.Width, zone.Height, 1, 255, ff, "", True, JpegQuality, ToGray, Suc, OverWrite)
         End If
         ' Both 1.0 and 255 count as fully opaque and take the plain draw.
         If Opacity <> 1.0 And Opacity / 255 <> 1.0 Then
@@ -40,6 +40,8 @@ Partial Public Class EvsaRexToolKits
             ' Matrix33 scales alpha, so it expects a 0-1 factor.
             Img_Cm.Matrix33 = Opacity
             img_a.SetColorMatrix(Img_Cm, ColorMatrixFlag.Default, ColorAdjustType.Bitmap)
+            ' libgdiplus blends a 24-bit picture through the colour matrix over black, so it is drawn as 32-bit ARGB.
+            If ff.PixelFormat <> PixelFormat.Format32bppArgb Then ff = New Bitmap(ff)
             ' Both branches draw the overlay at its own size; w and h only take effect when
             ' ZoomFor resizes it first.
             bgg.DrawImage(ff, New Rectangle(zone.X, zone.Y, ff.Width, ff.Height), 0, 0, ff.Width, ff.Height,
@@ -96,8 +98,8 @@ Partial Public Class EvsaRexToolKits
                     Image.Save(AppTmp)
                     Image.Dispose()
                     Image = Nothing
-                    FileCopy(AppTmp, SavePath)
-                    If Dir(AppTmp) <> Dir(SavePath) Then Kill(AppTmp)
+                    If GetFullPath(AppTmp) <> GetFullPath(SavePath) Then FileCopy(AppTmp, SavePath)
+                    If GetFullPath(AppTmp) <> GetFullPath(SavePath) Then Kill(AppTmp)
                     If Err.Number = 0 And ToGray = True Then
                         On Error Resume Next
                         BmpToJpg(SavePath, SavePath, JpgQuality, ToGray)
@@ -159,10 +161,10 @@ Partial Public Class EvsaRexToolKits
                 WriteJpegExif(FromImage.PropertyItems, AppTmp)
                 FromImage.Dispose()
                 FromImage = Nothing
-                FileCopy(AppTmp, SavePath)
+                If GetFullPath(AppTmp) <> GetFullPath(SavePath) Then FileCopy(AppTmp, SavePath)
                 ' With OverWrite, FromImage ends up as the image reloaded from the saved file.
                 FromImage = Bitmap.FromFile(SavePath)
-                If Dir(AppTmp) <> Dir(SavePath) Then Kill(AppTmp)
+                If GetFullPath(AppTmp) <> GetFullPath(SavePath) Then Kill(AppTmp)
             Else
                 FromImage.Save(SavePath, jpgEncoderInfo, Params)
                 WriteJpegExif(FromImage.PropertyItems, SavePath)

@@ -97,9 +97,9 @@ Partial Public Class EvsaRexToolKits
         ' last vbCr is never cut; "a\rb\r" cuts a and b.
         Dim pointcount As Integer = PointArray.GetUpperBound(0)
         Dim SaveImg As Image
-        ' Files go to Savepath\SaveName\SaveName_1.ext, numbered from 1 in list order.
-        Directory.CreateDirectory(Savepath & "\" & SaveName)
-        Savepath = Savepath & "\" & SaveName & "\" & SaveName
+        ' Files go to Savepath/SaveName/SaveName_1.ext, numbered from 1 in list order.
+        Directory.CreateDirectory(Savepath & "/" & SaveName)
+        Savepath = Savepath & "/" & SaveName & "/" & SaveName
         Dim imgi As Integer
         Dim picw As Integer = InputImage.Width
         Dim pich As Integer = InputImage.Height
@@ -114,7 +114,7 @@ Partial Public Class EvsaRexToolKits
                 Points(2) = Int(picw * Points(2) / 100)
                 Points(3) = Int(pich * Points(3) / 100)
             End If
-            SaveImg = DrawPicZone("", Points(0), Points(1), Points(2), Points(3), JpegQuality, InputImage, 0, 0, Savepath & "_" & imgi & "." & SaveExt, NoTip, 255, False, False, False, False, 0)
+            SaveImg = DrawPicZone("", Points(0), Points(1), Points(2), Points(3), JpegQuality, InputImage.Clone, 0, 0, Savepath & "_" & imgi & "." & SaveExt, NoTip, 255, False, False, False, False, 0)
             ProgInfos = imgi & "/" & pointcount
             SaveImg.Dispose() : SaveImg = Nothing
             ' Lets the UI repaint and read ProgInfos between items; other handlers may also run
@@ -140,36 +140,31 @@ Partial Public Class EvsaRexToolKits
         If NonSplit Then
             NonSplitRowsArray = Split(NonSplitRowsParams, ",")
             NonSplitColsArray = Split(NonSplitColsParams, ",")
-            ' Counts become element count minus one, so "100,120,150,200" sets MeanSplitRows to 3
-            ' and the loop cuts three rows.
-            MeanSplitCols = NonSplitColsArray.GetUpperBound(0)
-            MeanSplitRows = NonSplitRowsArray.GetUpperBound(0)
+            ' Counts become element counts, so "100,120,150,200" sets MeanSplitRows to 4.
+            MeanSplitCols = NonSplitColsArray.GetUpperBound(0) + 1
+            MeanSplitRows = NonSplitRowsArray.GetUpperBound(0) + 1
         End If
-        Directory.CreateDirectory(Savepath & "\" & SaveName)
-        Savepath = Savepath & "\" & SaveName & "\" & SaveName
+        Directory.CreateDirectory(Savepath & "/" & SaveName)
+        Savepath = Savepath & "/" & SaveName & "/" & SaveName
         Dim CutX, CutY As Integer
         ' The Double quotient is rounded to Integer, 1000/3 giving 333; a zero count yields
         ' infinity and the conversion overflows.
         Dim SplitSliceW As Integer = InputImage.Width / MeanSplitCols
         Dim SplitSliceH As Integer = InputImage.Height / MeanSplitRows
         Dim SaveImg As Image
-        ' Returns and reports (rows+1)*(cols+1); 3 rows and 3 columns give 16 while 9 slices are
-        ' cut, so progress reads x/16 and right-to-left files are numbered 16 down to 8.
-        Dim AllSlicesNum As Integer = (MeanSplitRows + 1) * (MeanSplitCols + 1)
+        ' Returns and reports rows*cols, the number of slices cut.
+        Dim AllSlicesNum As Integer = MeanSplitRows * MeanSplitCols
         Dim SequenceIndex As Integer
-        ' Numbers count down while cutting goes left to right and top to bottom, so the top-left
-        ' slice gets the highest number.
-        If OrderFromRihgtToLeft Then
-            SequenceIndex = AllSlicesNum
-        End If
         Dim RowStartNum As Integer
         If Not NonSplit Then
             For RowIndex As Integer = 0 To MeanSplitRows - 1
+                ' Right to left: each row counts down from its last number, rows numbered downwards.
+                If OrderFromRihgtToLeft Then SequenceIndex = (RowIndex + 1) * MeanSplitCols
                 For ColIndex As Integer = 0 To MeanSplitCols - 1
                     If Not OrderFromRihgtToLeft Then
                         SequenceIndex += 1
                     End If
-                    SaveImg = DrawPicZone("", CutX, CutY, SplitSliceW, SplitSliceH, JpegQuality, InputImage, 0, 0, Savepath & "_" & SequenceIndex & "." & SaveExt, ShowErr, 255, False, False, False, False, 0)
+                    SaveImg = DrawPicZone("", CutX, CutY, SplitSliceW, SplitSliceH, JpegQuality, InputImage.Clone, 0, 0, Savepath & "_" & SequenceIndex & "." & SaveExt, ShowErr, 255, False, False, False, False, 0)
                     If OrderFromRihgtToLeft Then
                         SequenceIndex -= 1
                     End If
@@ -184,13 +179,14 @@ Partial Public Class EvsaRexToolKits
             Next
         Else
             For RowIndex As Integer = 0 To MeanSplitRows - 1
+                ' Right to left: each row counts down from its last number, rows numbered downwards.
+                If OrderFromRihgtToLeft Then SequenceIndex = (RowIndex + 1) * MeanSplitCols
                 For ColIndex As Integer = 0 To MeanSplitCols - 1
                     If Not OrderFromRihgtToLeft Then
                         SequenceIndex += 1
                     End If
-                    ' Slice size stays the even share from SplitSliceW and SplitSliceH; only the
-                    ' cut origin moves by the listed widths and heights.
-                    SaveImg = DrawPicZone("", CutX, CutY, SplitSliceW, SplitSliceH, JpegQuality, InputImage, 0, 0, Savepath & "_" & SequenceIndex & "." & SaveExt, ShowErr, 255, False, False, False, False, 0)
+                    ' Each slice takes its listed width and height.
+                    SaveImg = DrawPicZone("", CutX, CutY, NonSplitColsArray(ColIndex), NonSplitRowsArray(RowIndex), JpegQuality, InputImage.Clone, 0, 0, Savepath & "_" & SequenceIndex & "." & SaveExt, ShowErr, 255, False, False, False, False, 0)
                     If OrderFromRihgtToLeft Then
                         SequenceIndex -= 1
                     End If
