@@ -378,6 +378,7 @@ Partial Public Class EvsaRexToolKits
             ' slots left by the early exit.
             iFile = CurFrame
             ' The canvas is sized to the largest width and height among the loaded images.
+            BackImg = Image.FromFile(BackCanvas)
             Dim bmp1 = ZoomImg("", w, h, 1.0, 255, BackImg, "", False, 80, False, False, False, False)
             BackImg = bmp1
             For i = 0 To iFile - 1

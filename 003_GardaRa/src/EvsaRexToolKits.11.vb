@@ -74,7 +74,7 @@ Partial Public Class EvsaRexToolKits
             Dim infiles As String()
             Dim images As System.Drawing.Image()
             Dim image_canvas As System.Drawing.Image
-            If InfilesForArray = "" Then infiles = GetFiles(InputFold, ArrNums, ExtType, False) Else infiles = InfilesForArray.Split(vbCrLf)
+            If InfilesForArray = "" Then infiles = GetFiles(InputFold, ArrNums, ExtType, False) Else infiles = Split(InfilesForArray, vbCrLf)
             ArrNums = infiles.Length
             ReDim images(ArrNums - 1)
             Dim p As Long
@@ -123,7 +123,6 @@ Partial Public Class EvsaRexToolKits
                 Else
                     AGE.AddFrame(images(p))
                 End If
-                Math.Max(Interlocked.Increment(p), p - 1)
 
                 ProgInfos = p & "/" & ArrNums
                 Application.DoEvents()

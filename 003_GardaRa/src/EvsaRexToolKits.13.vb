@@ -433,6 +433,8 @@ Partial Public Class EvsaRexToolKits
         Else
             tmps = IO.Directory.GetFiles(InputPath, Ext, IO.SearchOption.TopDirectoryOnly)
         End If
+        ' Directory.GetFiles gives no order on Linux; sorted by name as on NTFS, frames and pages follow the names.
+        Array.Sort(tmps, StringComparer.OrdinalIgnoreCase)
 
         ExtType = ExtType.ToLower
 
