@@ -112,10 +112,10 @@ Partial Public Class EvsaRexToolKits
             ' The gray conversion runs through a temporary ToGray.bmp in the executable folder. It
             ' applies only to pages from index 1 onward.
             If ToGray = True Then
-                ImgArray(i).Save(sPath & "\ToGray.bmp")
+                ImgArray(i).Save(sPath & "/ToGray.bmp")
                 If sPath = "" Then sPath = System.IO.Path.GetDirectoryName(Application.ExecutablePath)
-                BmpToJpg(sPath & "\ToGray.bmp", sPath & "\ToGray.bmp", 98, True)
-                ImgArray(i) = Image.FromFile(sPath & "\ToGray.bmp")
+                BmpToJpg(sPath & "/ToGray.bmp", sPath & "/ToGray.bmp", 98, True)
+                ImgArray(i) = Image.FromFile(sPath & "/ToGray.bmp")
             End If
             On Error Resume Next
             Tiff.SaveAdd(ImgArray(i), EPS)
@@ -184,12 +184,12 @@ Partial Public Class EvsaRexToolKits
             If h1 < bmp.Height Then h1 = bmp.Height
             If ToGray = True Then
                 If AppPath = "" Then AppPath = System.IO.Path.GetDirectoryName(Application.ExecutablePath)
-                bmp.Save(AppPath & "\ToGray.bmp")
+                bmp.Save(AppPath & "/ToGray.bmp")
                 ' The bitmap is disposed before BmpToJpg rewrites the same temporary file.
                 bmp.Dispose()
                 bmp = Nothing
-                BmpToJpg(AppPath & "\ToGray.bmp", AppPath & "\ToGray.bmp", 98, True)
-                bmp = Image.FromFile(AppPath & "\ToGray.bmp")
+                BmpToJpg(AppPath & "/ToGray.bmp", AppPath & "/ToGray.bmp", 98, True)
+                bmp = Image.FromFile(AppPath & "/ToGray.bmp")
             End If
             ' The end argument is true on the final frame of the loop.
             Call CreateGif(AGE, OutGifFile, BackCanvas, Repeat, Delay, "", "", "", "*", bmp, FrameNo, True, ((i = iPageCount - 1) Or (IsVLD = False And i >= 10)), NoTip, True, w1, h1, ImgArray, False, False, False)
@@ -270,7 +270,7 @@ Partial Public Class EvsaRexToolKits
                 graph = Graphics.FromImage(bmp)
                 graph.DrawImage(PPxc, New Rectangle(0, 0, PPxc.Width, PPxc.Height))
                 ' File names use the 0-based index, so page 1 is saved as name_0.ext.
-                SaveImageToFile(bmp, SavePath & "\" & SaveFile & "_" & i & "." & Ext, JpegQuality, NoTip, ToGray, False, False, False)
+                SaveImageToFile(bmp, SavePath & "/" & SaveFile & "_" & i & "." & Ext, JpegQuality, NoTip, ToGray, False, False, False)
             End If
             ProgInfos = i + 1 & "/" & iPageCount
             ' Unlicensed runs stop once the saved count reaches half the page count: with 7 pages
@@ -322,12 +322,12 @@ Partial Public Class EvsaRexToolKits
         For i As Integer = 0 To fixBmps.Count - 1
             If i >= Startpage - 1 And i <= EndPage - 1 Then
                 j += 1
-                SaveImageToFile(fixBmps(i), SavePath & "\" & SaveName & "_" & i & "." & SaveExt, Quality, NoTip, False, False, False, False)
+                SaveImageToFile(fixBmps(i), SavePath & "/" & SaveName & "_" & i & "." & SaveExt, Quality, NoTip, False, False, False, False)
                 fixBmps(i).dispose()
                 fixBmps(i) = Nothing
                 If Togray = True Then
                     ' The gray conversion rewrites the saved file in place.
-                    BmpToJpg(SavePath & "\" & SaveName & "_" & i & "." & SaveExt, SavePath & "\" & SaveName & "_" & i & "." & SaveExt, Quality, True)
+                    BmpToJpg(SavePath & "/" & SaveName & "_" & i & "." & SaveExt, SavePath & "/" & SaveName & "_" & i & "." & SaveExt, Quality, True)
                 End If
                 ' The check is made after increment, so unlicensed runs save 11 files before
                 ' stopping.

@@ -35,8 +35,8 @@ Partial Public Class EvsaRexToolKits
         ' Directory.Delete without a recursive flag removes only an empty folder; otherwise the
         ' folder stays and frame files are written over by name.
         On Error Resume Next
-        IO.Directory.Delete(AppPath & "\Gifs")
-        IO.Directory.CreateDirectory(AppPath & "\Gifs")
+        IO.Directory.Delete(AppPath & "/Gifs")
+        IO.Directory.CreateDirectory(AppPath & "/Gifs")
         Dim img = New Bitmap(GifFile)
         Dim frameDim As New System.Drawing.Imaging.FrameDimension(img.FrameDimensionsList(0))
         Dim w, h As Integer
@@ -70,9 +70,9 @@ Partial Public Class EvsaRexToolKits
             On Error Resume Next
             If h < img.Height Then h = img.Height
             ' Frame files are named by zero-based index, from 0.bmp upward.
-            cutImg.Save(AppPath & "\Gifs\" & i & ".bmp")
+            cutImg.Save(AppPath & "/Gifs/" & i & ".bmp")
             If ToGray Then
-                BmpToJpg(AppPath & "\Gifs\" & i & ".bmp", AppPath & "\Gifs\" & i & ".bmp", 98, True)
+                BmpToJpg(AppPath & "/Gifs/" & i & ".bmp", AppPath & "/Gifs/" & i & ".bmp", 98, True)
             End If
             cutImg.Dispose()
             cutImg = Nothing
@@ -99,7 +99,7 @@ Partial Public Class EvsaRexToolKits
         AGE.SetRepeat(Repeat)
 
 
-        CreateGif(AGE, SaveGifFile, BackCanvas, Repeat, Delay, "", "", AppPath & "\Gifs", "*", Nothing, 0, IsVLD, True, NoTip, False, w, h, Nothing, OverWrite, Suc, True)
+        CreateGif(AGE, SaveGifFile, BackCanvas, Repeat, Delay, "", "", AppPath & "/Gifs", "*", Nothing, 0, IsVLD, True, NoTip, False, w, h, Nothing, OverWrite, Suc, True)
 
 
         ' Finish writes the GIF trailer and closes the output, so it must come after all frames
@@ -107,7 +107,7 @@ Partial Public Class EvsaRexToolKits
         AGE.Finish()
         AGE = Nothing
         On Error Resume Next
-        IO.Directory.Delete(AppPath & "\Gifs")
+        IO.Directory.Delete(AppPath & "/Gifs")
         ' Suc is ByVal, so this does not reach the caller; reaching the end returns the Integer
         ' default 0.
         Suc = True
@@ -151,9 +151,9 @@ Partial Public Class EvsaRexToolKits
         Dim ImgPages(A - 1) As System.Drawing.Image
         If AppPath = "" Then AppPath = IO.Path.GetDirectoryName(Application.ExecutablePath)
         On Error Resume Next
-        IO.Directory.Delete(AppPath & "\TifPages\")
+        IO.Directory.Delete(AppPath & "/TifPages/")
         On Error Resume Next
-        IO.Directory.CreateDirectory(AppPath & "\TifPages\")
+        IO.Directory.CreateDirectory(AppPath & "/TifPages/")
 
         Dim tmax_Width, tmax_Height As Integer
         For i As Integer = 0 To A - 1
@@ -170,7 +170,7 @@ Partial Public Class EvsaRexToolKits
 
             If tmax_Width < bmptemp.Width Then tmax_Width = bmptemp.Width
             If tmax_Height < bmptemp.Height Then tmax_Height = bmptemp.Height
-            SaveImageToFile(ImgPages(i), AppPath & "\TifPages\" & i + 1 & ".jpg", JpegQuality, NoTip, ToGray, Suc, True, False)
+            SaveImageToFile(ImgPages(i), AppPath & "/TifPages/" & i + 1 & ".jpg", JpegQuality, NoTip, ToGray, Suc, True, False)
             ProgInfos = i + 1 & "/" & A
             Application.DoEvents()
         Next
@@ -244,7 +244,7 @@ Partial Public Class EvsaRexToolKits
 
             ' The overlaid result replaces the page file written in the first loop under the same
             ' name.
-            ImgPages(i) = OverlayImgs("", x, y, ImgPages(i).Width, ImgPages(i).Height, "", FillCanvasImg, ImgPages(i), JpegQuality, AppPath & "\TifPages\" & i + 1 & ".jpg", False, Opacity, True, ToGray, True, True, Suc, "0-1")
+            ImgPages(i) = OverlayImgs("", x, y, ImgPages(i).Width, ImgPages(i).Height, "", FillCanvasImg, ImgPages(i), JpegQuality, AppPath & "/TifPages/" & i + 1 & ".jpg", False, Opacity, True, ToGray, True, True, Suc, "0-1")
             FillCanvasImg = rsize_FillCanvasImg.Clone
             ProgInfos = i + 1 & "/" & A
             Application.DoEvents()
@@ -259,7 +259,7 @@ Partial Public Class EvsaRexToolKits
         rsize_FillCanvasImg = Nothing
 
         ' The TIFF is built from the page files in TifPages; PageImg is still Nothing here.
-        CreateTiff(PageImg, "", SaveTiffFile, Nothing, False, AppPath & "\TifPages", IsVLD, "*", CompressMode, True, NoTip, ToGray, JpegQuality, Suc, True, "0-None,1-LZW,2-CT3,3-CT4,4-RLE")
+        CreateTiff(PageImg, "", SaveTiffFile, Nothing, False, AppPath & "/TifPages", IsVLD, "*", CompressMode, True, NoTip, ToGray, JpegQuality, Suc, True, "0-None,1-LZW,2-CT3,3-CT4,4-RLE")
 
         Return Used
     End Function

@@ -138,7 +138,7 @@ Partial Public Class EvsaRexToolKits
         ' space right of x and below y; for example, width 1000, x 900 and a text 250 wide give TW
         ' 100. A nonzero TW skips both steps and uses TH as given.
         If TW = 0 Then
-            Call GetTextSize(BackFile, Txt, Fontname, FontSize, FontBold, FontItalic, FontUnderLine, FontStrikethru, TW, TH, Nothing)
+            Call GetTextSize(BackFile, Txt, Fontname, FontSize, FontBold, FontItalic, FontUnderLine, FontStrikethru, TW, TH, Pic.Clone)
             '如果设置的文字宽度大于赤边
             If Pic.Width - x < TW Then
                 TW = Pic.Width - x
@@ -278,7 +278,7 @@ Partial Public Class EvsaRexToolKits
                 If j = 0 Then CurrentImg = tempImg.Clone
                 ' Pages are named FileName-j.Ext counting from 0, for example scan-0.jpg and
                 ' scan-1.jpg.
-                SaveImageToFile(tempImg, SaveDir & "\" & FileName & "-" & j & "." & Ext, JpegQuality, NoTip, ToGray, False, False, False)
+                SaveImageToFile(tempImg, SaveDir & "/" & FileName & "-" & j & "." & Ext, JpegQuality, NoTip, ToGray, False, False, False)
                 ProgInfos = j + 1 & "/" & FrameCount
                 Application.DoEvents()
             Next
@@ -509,7 +509,7 @@ Partial Public Class EvsaRexToolKits
             ' An existing output file is rebuilt in TmpTiff.tiff beside the executable. Its first
             ' page is saved there, its other pages and the folder pictures are appended, and the
             ' temp file is copied over the output only after the final flush.
-            CTmpPath = AppPath & "\TmpTiff.tiff"
+            CTmpPath = AppPath & "/TmpTiff.tiff"
             B1 = Bitmap.FromFile(sOutTiffFile)
             B1.Save(MemStream, System.Drawing.Imaging.ImageFormat.Tiff)
             SrcImage = Image.FromStream(MemStream)    ' 载入tiff文件 

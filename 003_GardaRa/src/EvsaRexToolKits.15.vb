@@ -71,7 +71,7 @@ Partial Public Class EvsaRexToolKits
         If Dir(sOutTiffFile) <> "" And AddMode = False Then
             Dim PageTotal As Integer = GetTiffFrames(sOutTiffFile)
             ' Save the first frame.
-            TmpFile = AppPath & "\TmpTiff.tiff"
+            TmpFile = AppPath & "/TmpTiff.tiff"
 
             Dim tmpBtm As Bitmap = Image.FromFile(sOutTiffFile)
 
@@ -96,13 +96,13 @@ Partial Public Class EvsaRexToolKits
                 ' for input and output. Each image loaded from it is disposed before the next page
                 ' writes the file again.
                 If ToGray Then
-                    IconImage.Save(AppPath & "\ToGray.bmp")
+                    IconImage.Save(AppPath & "/ToGray.bmp")
                     IconImage.Dispose()
                     IconImage = Nothing
-                    Dim [oF] As String = AppPath & "\ToGray.bmp"
-                    Dim nF As String = AppPath & "\ToGray.bmp"
+                    Dim [oF] As String = AppPath & "/ToGray.bmp"
+                    Dim nF As String = AppPath & "/ToGray.bmp"
                     BmpToJpg([oF], nF, 98, True)
-                    IconImage = Image.FromFile(AppPath & "\ToGray.bmp")
+                    IconImage = Image.FromFile(AppPath & "/ToGray.bmp")
                 End If
 
                 Tiff.SaveAdd(IconImage, MyEncoderParameters)
@@ -126,13 +126,13 @@ Partial Public Class EvsaRexToolKits
 
             bitmap = Image.FromFile(FileArray(0))
             If ToGray Then
-                bitmap.Save(AppPath & "\ToGray.bmp")
+                bitmap.Save(AppPath & "/ToGray.bmp")
                 bitmap.Dispose()
                 bitmap = Nothing
-                Dim nF As String = AppPath & "\ToGray.bmp"
-                Dim [oF] As String = AppPath & "\ToGray.bmp"
+                Dim nF As String = AppPath & "/ToGray.bmp"
+                Dim [oF] As String = AppPath & "/ToGray.bmp"
                 BmpToJpg([oF], nF, 98, True)
-                bitmap = Image.FromFile(AppPath & "\ToGray.bmp")
+                bitmap = Image.FromFile(AppPath & "/ToGray.bmp")
             End If
 
             If AddMode Then
@@ -149,13 +149,13 @@ Partial Public Class EvsaRexToolKits
                 IconImage = Image.FromFile(FileArray(iNum))
                 MyEncoderParameters.Param(1) = New EncoderParameter(Encoder.SaveFlag, EncoderValue.FrameDimensionPage)
                 If ToGray Then
-                    IconImage.Save(AppPath & "\ToGray.bmp")
+                    IconImage.Save(AppPath & "/ToGray.bmp")
                     IconImage.Dispose()
                     IconImage = Nothing
-                    Dim [oF] As String = AppPath & "\ToGray.bmp"
-                    Dim nF As String = AppPath & "\ToGray.bmp"
+                    Dim [oF] As String = AppPath & "/ToGray.bmp"
+                    Dim nF As String = AppPath & "/ToGray.bmp"
                     BmpToJpg([oF], nF, 98, True)
-                    IconImage = Image.FromFile(AppPath & "\ToGray.bmp")
+                    IconImage = Image.FromFile(AppPath & "/ToGray.bmp")
                 End If
 
                 On Error Resume Next
@@ -179,13 +179,13 @@ Partial Public Class EvsaRexToolKits
             If Infile <> "" Then bitmap = Image.FromFile(Infile)
 
             If ToGray Then
-                bitmap.Save(AppPath & "\ToGray.bmp")
+                bitmap.Save(AppPath & "/ToGray.bmp")
                 bitmap.Dispose()
                 bitmap = Nothing
-                Dim nF As String = AppPath & "\ToGray.bmp"
-                Dim [oF] As String = AppPath & "\ToGray.bmp"
+                Dim nF As String = AppPath & "/ToGray.bmp"
+                Dim [oF] As String = AppPath & "/ToGray.bmp"
                 BmpToJpg([oF], nF, 98, True)
-                bitmap = Image.FromFile(AppPath & "\ToGray.bmp")
+                bitmap = Image.FromFile(AppPath & "/ToGray.bmp")
             End If
 
             If AddMode Then

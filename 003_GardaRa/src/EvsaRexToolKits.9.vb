@@ -296,9 +296,9 @@ Partial Public Class EvsaRexToolKits
                     ' Rotated or cut-out text goes through PrintText, plain text through
                     ' PrintOpacityText; Opacity from 0 to 1 is scaled to 0 to 255.
                     If RotAngle <> 0 Or IsCutOut Then
-                        img(i) = PrintText("", TextForPrint, Textx, Texty, FontName, FontSize, Red, Green, Blue, Opacity * 255, IsCutOut, FontBold, False, False, False, 0, 255, 255, 255, Opacity * 255, False, Opacity * 255, 255, 255, 255, RotAngle, img(i), True, "", False, False, False, "0-255", "正值顺时针，负值逆时针", 80, False)
+                        img(i) = PrintText("", TextForPrint, Textx, Texty, FontName, Fontize, Red, Green, Blue, Opacity * 255, IsCutOut, FontBold, False, False, False, 0, 255, 255, 255, Opacity * 255, False, Opacity * 255, 255, 255, 255, RotAngle, img(i), True, "", False, False, False, "0-255", "正值顺时针，负值逆时针", 80, False)
                     Else
-                        img(i) = PrintOpacityText("", TextForPrint, Textx, Texty, FontName, FontSize, Red, Green, Blue, FontBold, False, False, False, PicX, PicY, Opacity * 255, "", img(i), True, "0-255", 80, False)
+                        img(i) = PrintOpacityText("", TextForPrint, Textx, Texty, FontName, Fontize, Red, Green, Blue, FontBold, False, False, False, PicX, PicY, Opacity * 255, "", img(i), True, "0-255", 80, False)
                     End If
                 End If
             End If
@@ -318,7 +318,6 @@ Partial Public Class EvsaRexToolKits
             ' A frame that fails to encode is skipped without stopping the loop.
             On Error Resume Next
             en.AddFrame(img(i))
-            Math.Max(Threading.Interlocked.Increment(i), i - 1)
             ProgInfos = i & "/" & Totalframe
             Application.DoEvents()
         Next
