@@ -56,18 +56,6 @@ Partial Public Class EvsaRexToolKits
 #End Region
 #Region "API 声明 缩放图片函数"
 
-    ''' <summary>
-    ''' A Declare without a charset modifier marshals String arguments as ANSI, so file paths
-    ''' are passed in the system code page.
-    ''' </summary>
-    Private Declare Function ZoomPic Lib "ImageHandle.dll" (PicFileName As String, OutPicFile As String,
-                         NewWidth As Integer, NewHight As Integer) As Boolean
-
-    ''' <summary>
-    ''' When Quality is omitted, the JPEG is written at quality 88 and in colour.
-    ''' </summary>
-    Private Declare Function BmpToJpg Lib "ImageHandle.dll" (sourcename As String, destname As String, Optional Quality As Integer = 88, Optional toGray As Boolean = False) As Integer
-
     Private Declare Function GetWidHeight Lib "ImageHandle.dll" (PicFileName As String, ByRef Width As Integer, ByRef Hight As Integer) As Boolean
     Private Declare Function PicsOverLayer Lib "ImageHandle.dll" (BackPicFilename As String, ForPicFilename As String, OutPicFilename As String,
                            Left As Integer, Top As Integer, Optional Alpha As Integer = 0, Optional Transperance As Integer = 100) As Boolean
