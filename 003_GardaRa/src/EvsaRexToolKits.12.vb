@@ -32,10 +32,9 @@ Partial Public Class EvsaRexToolKits
             AppPath = IO.Path.GetDirectoryName(Application.ExecutablePath)
         End If
         ' From here every failing statement is skipped and execution goes on at the next line.
-        ' Directory.Delete without a recursive flag removes only an empty folder; otherwise the
-        ' folder stays and frame files are written over by name.
+        ' The folder is emptied first, so frames left by an earlier, longer GIF don't join this one.
         On Error Resume Next
-        IO.Directory.Delete(AppPath & "/Gifs")
+        IO.Directory.Delete(AppPath & "/Gifs", True)
         IO.Directory.CreateDirectory(AppPath & "/Gifs")
         Dim img = New Bitmap(GifFile)
         Dim frameDim As New System.Drawing.Imaging.FrameDimension(img.FrameDimensionsList(0))
@@ -64,6 +63,17 @@ Partial Public Class EvsaRexToolKits
         For i = 0 To frameCount - 1
             img.SelectActiveFrame(frameDim, i)
             cutImg = New Bitmap(img)
+            ' Frames in StartPage..EndPage, or in CutpagesRange ("2-4,6", one-based), are cut; the others stay whole.
+            Dim bCut As Boolean = Not cropRange And i >= StartPage - 1 And i <= EndPage - 1
+            For j As Integer = 0 To UpperOne
+                Dim pages() As String = pageRange(j).Split("-")
+                If i >= pages(0) - 1 And i <= pages(pages.Length - 1) - 1 Then bCut = True
+            Next
+            If bCut Then
+                ' In percent mode the values are percentages of the frame, as in CropTiff.
+                Dim kx As Single = If(PercentCutMode, cutImg.Width / 100, 1), ky As Single = If(PercentCutMode, cutImg.Height / 100, 1)
+                cutImg = DrawPicZone("", x * kx, y * ky, CutW * kx, CutH * ky, 98, cutImg)
+            End If
             On Error Resume Next
             If w < img.Width Then w = img.Width
 
@@ -99,7 +109,9 @@ Partial Public Class EvsaRexToolKits
         AGE.SetRepeat(Repeat)
 
 
-        CreateGif(AGE, SaveGifFile, BackCanvas, Repeat, Delay, "", "", AppPath & "/Gifs", "*", Nothing, 0, IsVLD, True, NoTip, False, w, h, Nothing, OverWrite, Suc, True)
+        ' AddI 1: CreateGif adds the frames to this encoder, started above with the transparent colour, instead of
+        ' starting the file a second time.
+        CreateGif(AGE, SaveGifFile, BackCanvas, Repeat, Delay, "", "", AppPath & "/Gifs", "*", Nothing, 1, IsVLD, True, NoTip, False, w, h, Nothing, OverWrite, Suc, True)
 
 
         ' Finish writes the GIF trailer and closes the output, so it must come after all frames
