@@ -100,12 +100,12 @@ Partial Public Class EvsaRexToolKits
             On Error Resume Next
             Kill(InTifFile)
         End If
-        ' The first page is saved as TIFF into memory, reloaded and saved with the MultiFrame flag
-        ' to start the output file; every later page is appended with SaveAdd.
+        ' The first page is saved as TIFF into memory, reloaded and written to start the output
+        ' file; every later page is appended (SaveTiffPage).
         Dim MybmpH As Image = ImgArray(0)
         MybmpH.Save(Savems2, Imaging.ImageFormat.Tiff)
         Tiff = Image.FromStream(Savems2)
-        Tiff.Save(OutTiffFile, GetEncoderInfo("image/tiff"), EPS)
+        SaveTiffPage(Tiff, Tiff, CompressMode, OutTiffFile)
         For i As Long = 1 To iPageCount - 1
             ' Appended pages need the FrameDimensionPage flag instead of MultiFrame.
             EPS.Param(1) = New EncoderParameter(Encoder.SaveFlag, EncoderValue.FrameDimensionPage)
@@ -118,7 +118,7 @@ Partial Public Class EvsaRexToolKits
                 ImgArray(i) = Image.FromFile(sPath & "/ToGray.bmp")
             End If
             On Error Resume Next
-            Tiff.SaveAdd(ImgArray(i), EPS)
+            SaveTiffPage(Tiff, ImgArray(i), CompressMode)
             ProgInfos = i & "/" & iPageCount
             Application.DoEvents()
         Next

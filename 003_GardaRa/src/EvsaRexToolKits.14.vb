@@ -239,7 +239,7 @@ Partial Public Class EvsaRexToolKits
         Else
             FrameCount = FrmCount
         End If
-        If Index >= FrameCount Then Index = FrameCount
+        If Index >= FrameCount Then Index = FrameCount - 1
         FrmCount = FrameCount
         DrvName = SavePath.Substring(0, 1)
         '取得生成小图的文件名 
@@ -286,9 +286,10 @@ Partial Public Class EvsaRexToolKits
         Else
             Dim objDimension As New FrameDimension(m_Img.FrameDimensionsList(0))
             m_Img.SelectActiveFrame(objDimension, Index)
-            CurrentImg = m_Img.Clone()
+            ' A copy of the selected page alone: libgdiplus clones and saves every page of the file.
+            CurrentImg = New Bitmap(m_Img)
             If SavePath <> "" Then
-                SaveImageToFile(m_Img, SavePath, JpegQuality, NoTip, ToGray, False, False, False)
+                SaveImageToFile(CurrentImg, SavePath, JpegQuality, NoTip, ToGray, False, False, False)
             End If
             tif = m_Img.GetThumbnailImage(m_Img.Width, m_Img.Height, Nothing, Nothing)
         End If
@@ -512,9 +513,9 @@ Partial Public Class EvsaRexToolKits
             ' temp file is copied over the output only after the final flush.
             CTmpPath = AppPath & "/TmpTiff.tiff"
             B1 = Bitmap.FromFile(sOutTiffFile)
-            B1.Save(MemStream, System.Drawing.Imaging.ImageFormat.Tiff)
+            B1.Save(MemStream, System.Drawing.Imaging.ImageFormat.Png) ' PNG: libgdiplus writes no indexed or multi-page picture as TIFF
             SrcImage = Image.FromStream(MemStream)    ' 载入tiff文件 
-            SrcImage.Save(CTmpPath, GetEncoderInfo("image/tiff"), eps)  '将第一页存为新的临时文件
+            SaveTiffPage(SrcImage, SrcImage, CompressMode, CTmpPath)  '将第一页存为新的临时文件
             B1.Dispose()
             B1 = Nothing
             FileExists = True
@@ -523,7 +524,7 @@ Partial Public Class EvsaRexToolKits
             For iInd = 1 To FrmCount - 1
                 SrcImg = GetSaveCurrentTifFrame(sOutTiffFile, iInd, "", "", FrmCount, False, SrcImg, "jpg", JpegQuality, NoTip, False)
                 eps.Param(1) = New EncoderParameter(Encoder.SaveFlag, EncoderValue.FrameDimensionPage)
-                SrcImage.SaveAdd(SrcImg, eps)
+                SaveTiffPage(SrcImage, SrcImg, CompressMode)
                 ProgInfos = iInd & "/" & FrmCount
                 ' GetSaveCurrentTifFrame returns the same object it stores in its ByRef
                 ' CurrentImg, so this one Dispose releases both.
@@ -544,18 +545,18 @@ Partial Public Class EvsaRexToolKits
             FirstImg = Image.FromFile(sSrcFile(0))
             If FileExists Then
                 eps.Param(1) = New EncoderParameter(Encoder.SaveFlag, EncoderValue.FrameDimensionPage)
-                SrcImage.SaveAdd(FirstImg, eps)  ' 先保存到开头 
+                SaveTiffPage(SrcImage, FirstImg, CompressMode)  ' 先保存到开头 
             Else
-                FirstImg.Save(MemStream, System.Drawing.Imaging.ImageFormat.Tiff)
+                FirstImg.Save(MemStream, System.Drawing.Imaging.ImageFormat.Png) ' PNG: libgdiplus writes no indexed or multi-page picture as TIFF
                 SrcImage = Image.FromStream(MemStream)
 
-                SrcImage.Save(sOutTiffFile, GetEncoderInfo("image/tiff"), eps)        ' 保存至新文件
+                SaveTiffPage(SrcImage, SrcImage, CompressMode, sOutTiffFile)        ' 保存至新文件
             End If
             For iInd = 1 To Amount - 1
                 SrcImg = Image.FromFile(sSrcFile(iInd))
                 eps.Param(1) = New EncoderParameter(Encoder.SaveFlag, EncoderValue.FrameDimensionPage)
                 On Error Resume Next
-                SrcImage.SaveAdd(SrcImg, eps)     ' 加入第二页、第三页... 
+                SaveTiffPage(SrcImage, SrcImg, CompressMode)     ' 加入第二页、第三页... 
                 ProgInfos = iInd & "/" & Amount
                 On Error Resume Next
                 ' Kill runs on every added picture after the first. The first folder file is never

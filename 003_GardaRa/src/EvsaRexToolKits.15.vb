@@ -75,12 +75,12 @@ Partial Public Class EvsaRexToolKits
 
             Dim tmpBtm As Bitmap = Image.FromFile(sOutTiffFile)
 
-            tmpBtm.Save(strm, System.Drawing.Imaging.ImageFormat.Tiff)
+            tmpBtm.Save(strm, System.Drawing.Imaging.ImageFormat.Png) ' PNG: libgdiplus writes no indexed or multi-page picture as TIFF
 
             ' An image made by Image.FromStream needs its stream open for as long as the image
             ' lives, so strm is disposed only after Tiff.
             Tiff = Image.FromStream(strm)
-            Tiff.Save(TmpFile, ImgInfo, MyEncoderParameters)
+            SaveTiffPage(Tiff, Tiff, CompressMode, TmpFile)
             tmpBtm.Dispose()
             tmpBtm = Nothing
 
@@ -105,7 +105,7 @@ Partial Public Class EvsaRexToolKits
                     IconImage = Image.FromFile(AppPath & "/ToGray.bmp")
                 End If
 
-                Tiff.SaveAdd(IconImage, MyEncoderParameters)
+                SaveTiffPage(Tiff, IconImage, CompressMode)
                 ProgInfos = iPage & "/" & PageTotal
                 IconImage.Dispose()
                 IconImage = Nothing
@@ -137,11 +137,11 @@ Partial Public Class EvsaRexToolKits
 
             If AddMode Then
                 MyEncoderParameters.Param(1) = New EncoderParameter(Encoder.SaveFlag, EncoderValue.FrameDimensionPage)
-                Tiff.SaveAdd(bitmap, MyEncoderParameters)
+                SaveTiffPage(Tiff, bitmap, CompressMode)
             Else
-                bitmap.Save(strm, System.Drawing.Imaging.ImageFormat.Tiff)
+                bitmap.Save(strm, System.Drawing.Imaging.ImageFormat.Png) ' PNG: libgdiplus writes no indexed or multi-page picture as TIFF
                 Tiff = Image.FromStream(strm)
-                Tiff.Save(sOutTiffFile, ImgInfo, MyEncoderParameters)
+                SaveTiffPage(Tiff, Tiff, CompressMode, sOutTiffFile)
             End If
 
             '从2开始,前面已经处理了第一个文件
@@ -159,7 +159,7 @@ Partial Public Class EvsaRexToolKits
                 End If
 
                 On Error Resume Next
-                Tiff.SaveAdd(IconImage, MyEncoderParameters)
+                SaveTiffPage(Tiff, IconImage, CompressMode)
                 ProgInfos = iNum & "/" & iFile
                 On Error Resume Next
                 ' Every folder file after the first is deleted once its page has been added. The
@@ -190,11 +190,11 @@ Partial Public Class EvsaRexToolKits
 
             If AddMode Then
                 MyEncoderParameters.Param(1) = New EncoderParameter(Encoder.SaveFlag, EncoderValue.FrameDimensionPage)
-                Tiff.SaveAdd(bitmap, MyEncoderParameters)
+                SaveTiffPage(Tiff, bitmap, CompressMode)
             Else
-                bitmap.Save(strm, System.Drawing.Imaging.ImageFormat.Tiff)
+                bitmap.Save(strm, System.Drawing.Imaging.ImageFormat.Png) ' PNG: libgdiplus writes no indexed or multi-page picture as TIFF
                 Tiff = Image.FromStream(strm)
-                Tiff.Save(sOutTiffFile, ImgInfo, MyEncoderParameters)
+                SaveTiffPage(Tiff, Tiff, CompressMode, sOutTiffFile)
                 ' AddMode goes back True to the caller once a new file has been started.
                 AddMode = True
             End If
