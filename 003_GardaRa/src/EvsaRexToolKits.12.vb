@@ -250,13 +250,14 @@ Partial Public Class EvsaRexToolKits
                 End If
             End If
 
-            ' Centres the page on the canvas: a canvas 1000 wide and a page 800 wide give x = 100.
-            x = (tmax_Width - ImgPages(i).Width) / 2
-            y = (tmax_Height - ImgPages(i).Height) / 2
+            ' Centres the page on the canvas: a canvas 1000 wide and a page 800 wide give cx = 100 (x and y stay
+            ' the cut of the next page).
+            Dim cx As Integer = (tmax_Width - ImgPages(i).Width) / 2
+            Dim cy As Integer = (tmax_Height - ImgPages(i).Height) / 2
 
             ' The overlaid result replaces the page file written in the first loop under the same
             ' name.
-            ImgPages(i) = OverlayImgs("", x, y, ImgPages(i).Width, ImgPages(i).Height, "", FillCanvasImg, ImgPages(i), JpegQuality, AppPath & "/TifPages/" & i + 1 & ".jpg", False, Opacity, True, ToGray, True, True, Suc, "0-1")
+            ImgPages(i) = OverlayImgs("", cx, cy, ImgPages(i).Width, ImgPages(i).Height, "", FillCanvasImg, ImgPages(i), JpegQuality, AppPath & "/TifPages/" & i + 1 & ".jpg", False, Opacity, True, ToGray, True, True, Suc, "0-1")
             FillCanvasImg = rsize_FillCanvasImg.Clone
             ProgInfos = i + 1 & "/" & A
             Application.DoEvents()
