@@ -1,7 +1,6 @@
 ' Does the COM host's part: creates EvsaRexToolKits and calls the public member named on the command line.
 ' Usage: GardaRa.Example MEMBER [ARG ...]   e.g. GardaRa.Example GetTextSize bg.png Hello "DejaVu Sans" 20 False False False False 0 0
-' Each argument is converted to its parameter's type; an Optional one left out, or given as "" where it is not text, takes its default
-' (a required one given as "" is Nothing, as for a ByRef encoder the call starts itself).
+' Each argument is converted to its parameter's type; an Optional one left out, or given as "" where it is not text, takes its default (a required one, Nothing).
 Module Program
     Function Main(args As String()) As Integer
         If args.Length = 0 Then Console.Error.WriteLine("usage: GardaRa.Example MEMBER [ARG ...]") : Return 2

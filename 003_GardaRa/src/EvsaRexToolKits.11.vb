@@ -399,7 +399,7 @@ Partial Public Class EvsaRexToolKits
         newGraphics = Graphics.FromImage(bits)
         newGraphics.DrawImage(Img, New Rectangle(0, 0, W, H), newRect, GraphicsUnit.Pixel)
         If ZoomNewW > 0 Then
-            bits = ZoomImg("", ZoomNewW, ZoomNewH, 1, Opacity, bits, "", False, 80, False, False, False, False)
+            bits = ZoomImg("", ZoomNewW, ZoomNewH, 1, Opacity, bits, "", False, 80, False, False, False, False) : Opacity = 255
         End If
         If Opacity < 255 Then
             bits = SetOpacity("", bits, Opacity, "", "", True, "0-255")
@@ -493,7 +493,7 @@ Partial Public Class EvsaRexToolKits
         End If
         If SavePath <> "" Then SaveImageToFile(NewImg, SavePath, JpegQuality, NoTip, ToGray, Suc, OverWrite, DisposeImageObj)
         ' With DisposeImageObj True both images are disposed and Nothing is returned. Otherwise
-        ' the result becomes the ByRef Img and MyImg, and the old Img is not disposed here.
+        ' the result becomes the ByRef Img and a copy of it MyImg, and the old Img is not disposed here.
         If DisposeImageObj = True Then
             On Error Resume Next
             Img.Dispose() : Img = Nothing
@@ -501,7 +501,7 @@ Partial Public Class EvsaRexToolKits
             NewImg.Dispose() : NewImg = Nothing
         Else
             Img = NewImg
-            MyImg = NewImg
+            MyImg = NewImg.Clone
             Return NewImg
         End If
     End Function
@@ -560,7 +560,7 @@ Partial Public Class EvsaRexToolKits
         Dim bitmapCrop As Bitmap = Nothing
 
         If AppPath = "" Then AppPath = Directory.GetCurrentDirectory()
-        Dim CropFileName As String = AppPath & "\CustomShapeCut.bmp"
+        Dim CropFileName As String = AppPath & "/CustomShapeCut.bmp"
         ' The region is first cut out by DrawPicZone into a fixed BMP file in AppPath, which
         ' Aspose then loads. Every call writes and reads this same file.
         DrawPicZone(InputFile, CropX, CropY, CropW, CropH, 98, bitmapCrop, 0, 0, CropFileName, NoTip, Opacity, ToGray, False, True, True, 0)

@@ -101,6 +101,8 @@ Partial Public Class EvsaRexToolKits
         Dim ForArea As Integer = 1
         Dim SmallImg As Bitmap
         If ForImg Is Nothing Then SmallImg = Bitmap.FromFile(ForPic) Else SmallImg = ForImg
+        ' libgdiplus blends a 24-bit picture through the colour matrix over black, so it is drawn as 32-bit ARGB.
+        If SmallImg.PixelFormat <> PixelFormat.Format32bppArgb Then SmallImg = New Bitmap(SmallImg)
 
         Dim tarimg As New Bitmap(bigImg.Width, bigImg.Height)    '最后的结果图片
         Dim Gfx As Graphics
@@ -194,7 +196,7 @@ Partial Public Class EvsaRexToolKits
             ' PNG sources and any Opacity below 255 go to PngDrawZone, with the output renamed to
             ' .png. An empty BackFile with a BackImg skips this branch.
             If IO.Path.GetExtension(BackFile).ToLower = ".png" Or Opacity < 255 Then
-                Savepath = IO.Path.GetDirectoryName(Savepath) & "\" & IO.Path.GetFileNameWithoutExtension(Savepath) & ".png"
+                Savepath = IO.Path.GetDirectoryName(Savepath) & "/" & IO.Path.GetFileNameWithoutExtension(Savepath) & ".png"
                 BackImg = PngDrawZone(BackFile, Savepath, CutX, CutY, CutW, CutH, BackImg, NewW, NewH,
                                 Opacity, NoTip, Suc, OverWrite, ToGray, DisposeImageObj, RotateAngle)     '输出为png单独底层叠加调用的函数，包含旋转角度
                 Return BackImg      '所得文件是Savepath指定，那就必须返回生成文件，而不是返回传入文件名
@@ -226,7 +228,7 @@ Partial Public Class EvsaRexToolKits
         If NewW > 0 Then Dest = ZoomImg("", NewW, NewH, 1, Opacity, Dest, "", False, 80, False, False, False, False) : Opacity = 255
         ' SetOpacity returns a new bitmap and disposes Dest.
         If Opacity < 255 Then Dest = SetOpacity("", Dest, Opacity, ,, True)
-        If Opacity < 255 Then Savepath = IO.Path.GetDirectoryName(Savepath) & "\" & IO.Path.GetFileNameWithoutExtension(Savepath) & ".png"
+        If Opacity < 255 Then Savepath = IO.Path.GetDirectoryName(Savepath) & "/" & IO.Path.GetFileNameWithoutExtension(Savepath) & ".png"
         If Savepath <> "" Then
             If OverWrite Then IP.Dispose() : IP = Nothing
             SaveImageToFile(Dest, Savepath, JpegQuality, NoTip, ToGray, Suc, OverWrite, DisposeImageObj)
@@ -263,13 +265,12 @@ Partial Public Class EvsaRexToolKits
         Dim BackImgB As Bitmap, ForImgB As Bitmap
         If SrcImg IsNot Nothing Then BackImgB = SrcImg Else BackImgB = Bitmap.FromFile(BackFile)
         If ForImg IsNot Nothing Then ForImgB = ForImg Else ForImgB = Bitmap.FromFile(ForFile)
-        ' The foreground is cropped, and then scaled to BackW × BackH, only when a sub-region is
-        ' asked for. A whole foreground is used at its own size.
+        ' The foreground is cropped when a sub-region is asked for, then scaled to BackW × BackH.
         If ForX <> 0 Or ForY <> 0 Or ForW <> ForImgB.Width Or ForH <> ForImgB.Height Then
-            ForImgB = DrawPicZone(ForFile, ForX, ForY, ForW, ForH, JpegQuality, ForImgB, 0, -1)
-            If ForW <> BackW Or ForH <> BackH Then  ' 缩放到目标宽高
-                ForImgB = ZoomImg(ForFile, BackW, BackH, 1, JpegQuality, ForImgB, SavePath, NoTip, 80, False, False, False, False)
-            End If
+            ForImgB = DrawPicZone("", ForX, ForY, ForW, ForH, JpegQuality, ForImgB, 0, -1)
+        End If
+        If ForImgB.Width <> BackW Or ForImgB.Height <> BackH Then  ' 缩放到目标宽高
+            ForImgB = ZoomImg(ForFile, BackW, BackH, 1, 255, ForImgB, "", NoTip, 80, False, False, False, False)
         End If
 
         '起始点（p1, p2）,维度（p3,p4）
@@ -294,11 +295,12 @@ Partial Public Class EvsaRexToolKits
         Dim XNum As Long = -1      '判断横排重新计数，从0开始不能自动赋初值
         Dim n As Integer = 0
         For i = 0 To bits1.Length - 4 Step 4
-            If j = 0 Then XNum += 1
-            j = i / 4 Mod BackImgB.Width
+            XNum = i \ 4 \ BackImgB.Width
+            j = i \ 4 Mod BackImgB.Width
             '若Y坐标未到,直接下一行
-            If j >= BackX And j <= (BackX + BackW) Then
-                If XNum >= BackY And XNum <= (BackY + BackH) Then
+            If j >= BackX And j < (BackX + BackW) Then
+                If XNum >= BackY And XNum < (BackY + BackH) Then
+                    n = ((XNum - BackY) * BackW + j - BackX) * 4
                     If MixMode = 0 Then
                         bits1(i) = bits2(n)
                         bits1(i + 1) = bits2(n + 1)
@@ -313,16 +315,14 @@ Partial Public Class EvsaRexToolKits
                         ' to 255.
                         bits1(i + 3) = Opacity
                     ElseIf MixMode = 2 Then     '正片叠底
-                        ' And 255 keeps the product within one byte, so CByte cannot overflow.
-                        bits1(i) = CByte((CInt(bits1(i)) * bits2(n)) And 255) Mod 255
-                        bits1(i + 1) = CByte((CInt(bits1(i + 1)) * bits2(n + 1)) And 255) Mod 255
-                        bits1(i + 2) = CByte((CInt(bits1(i + 2)) * bits2(n + 2)) And 255) Mod 255
+                        bits1(i) = CInt(bits1(i)) * bits2(n) \ 255
+                        bits1(i + 1) = CInt(bits1(i + 1)) * bits2(n + 1) \ 255
+                        bits1(i + 2) = CInt(bits1(i + 2)) * bits2(n + 2) \ 255
                         bits1(i + 3) = Opacity
                     ElseIf MixMode = 3 Then
 
                     End If
                 End If
-                n += 4
             End If
         Next
         Runtime.InteropServices.Marshal.Copy(bits1, 0, bmData1.Scan0, bits1.Length - 1)
@@ -440,7 +440,7 @@ Partial Public Class EvsaRexToolKits
       Optional ByRef Image1 As Image = Nothing, Optional ByRef Image2 As Image = Nothing, Optional UpDown As Boolean = True,
       Optional SavePath As String = "", Optional JpegQuality As Integer = 80, Optional ByRef NoTip As Boolean = False, Optional ToGray As Boolean = False) As Image
         Dim FillColor As Color = Color.FromArgb(FillAplpha, FillRed, FillGreen, FillBlue)
-        Dim BoardColor As Color = Color.FromArgb(FillAplpha, FillRed, FillGreen, FillBlue)
+        Dim BoardColor As Color = Color.FromArgb(FillAplpha, BoardRed, BoardGreen, BoardBlue)
         Dim Im1, Im2 As Image
         If Image1 Is Nothing = False Then Im1 = Image1 Else Im1 = Image.FromFile(Img1File)
         If Image2 Is Nothing = False Then Im2 = Image2 Else Im2 = Image.FromFile(Img2File)
@@ -465,8 +465,8 @@ Partial Public Class EvsaRexToolKits
             ' DrawRectangle covers width + 1 by height + 1 pixels, so the −1 makes the frame end
             ' on the last canvas pixel.
             r = New Rectangle(0, 0, w - 1 + 2 * BoardWidth, h - 1 + 2 * BoardWidth)  '新建色块的外框
-            g.FillRectangle(Brushes.White, r)                                   '给一个有颜色的长方形,定位按窗体定坐标的.和上,左边的，长宽应减一
-            g.DrawRectangle(Pens.White, r)
+            g.FillRectangle(New SolidBrush(FillColor), r)                                   '给一个有颜色的长方形,定位按窗体定坐标的.和上,左边的，长宽应减一
+            g.DrawRectangle(New Pen(BoardColor), r)
             ' Math.Round rounds halves to even, so a height difference of 1 centres at 0 and a
             ' difference of 3 at 2.
             H1 = Math.Round((h - Im1.Height) / 2)        '原图纵坐标
@@ -485,8 +485,8 @@ Partial Public Class EvsaRexToolKits
             g = Graphics.FromImage(DestPic)
             Dim r As Rectangle
             r = New Rectangle(0, 0, w - 1 + 2 * BoardWidth, h - 1 + 2 * BoardWidth)  '新建色块的外框
-            g.FillRectangle(Brushes.White, r)                                   '给一个有颜色的长方形,定位按窗体定坐标的.和上,左边的，长宽应减一
-            g.DrawRectangle(Pens.White, r)
+            g.FillRectangle(New SolidBrush(FillColor), r)                                   '给一个有颜色的长方形,定位按窗体定坐标的.和上,左边的，长宽应减一
+            g.DrawRectangle(New Pen(BoardColor), r)
             W1 = Math.Round((w - Im1.Width) / 2)
             H1 = BoardWidth
             g.DrawImage(Im1, W1 + BoardWidth, H1)
