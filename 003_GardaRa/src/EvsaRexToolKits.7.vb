@@ -237,6 +237,7 @@ Partial Public Class EvsaRexToolKits
         ThreadTranspRed = TranspRed
         ThreadTranspGreen = TranspGreen
         ThreadTranspBlue = TranspBlue
+        ThreadTogray = ToGray
 
         Dim myThreadForCutImage As New Threading.Thread(AddressOf ThreadForCutMultipageImage)
         myThreadForCutImage.Start()
