@@ -32,11 +32,10 @@ Partial Public Class EvsaRexToolKits
             AppPath = IO.Path.GetDirectoryName(Application.ExecutablePath)
         End If
         ' From here every failing statement is skipped and execution goes on at the next line.
-        ' Directory.Delete without a recursive flag removes only an empty folder; otherwise the
-        ' folder stays and frame files are written over by name.
+        ' The folder is emptied first, so frames left by an earlier, longer GIF don't join this one.
         On Error Resume Next
-        IO.Directory.Delete(AppPath & "\Gifs")
-        IO.Directory.CreateDirectory(AppPath & "\Gifs")
+        IO.Directory.Delete(AppPath & "/Gifs", True)
+        IO.Directory.CreateDirectory(AppPath & "/Gifs")
         Dim img = New Bitmap(GifFile)
         Dim frameDim As New System.Drawing.Imaging.FrameDimension(img.FrameDimensionsList(0))
         Dim w, h As Integer
@@ -64,15 +63,26 @@ Partial Public Class EvsaRexToolKits
         For i = 0 To frameCount - 1
             img.SelectActiveFrame(frameDim, i)
             cutImg = New Bitmap(img)
+            ' Frames in StartPage..EndPage, or in CutpagesRange ("2-4,6", one-based), are cut; the others stay whole.
+            Dim bCut As Boolean = Not cropRange And i >= StartPage - 1 And i <= EndPage - 1
+            For j As Integer = 0 To UpperOne
+                Dim pages() As String = pageRange(j).Split("-")
+                If i >= pages(0) - 1 And i <= pages(pages.Length - 1) - 1 Then bCut = True
+            Next
+            If bCut Then
+                ' In percent mode the values are percentages of the frame, as in CropTiff.
+                Dim kx As Single = If(PercentCutMode, cutImg.Width / 100, 1), ky As Single = If(PercentCutMode, cutImg.Height / 100, 1)
+                cutImg = DrawPicZone("", x * kx, y * ky, CutW * kx, CutH * ky, 98, cutImg)
+            End If
             On Error Resume Next
             If w < img.Width Then w = img.Width
 
             On Error Resume Next
             If h < img.Height Then h = img.Height
             ' Frame files are named by zero-based index, from 0.bmp upward.
-            cutImg.Save(AppPath & "\Gifs\" & i & ".bmp")
+            cutImg.Save(AppPath & "/Gifs/" & i & ".bmp")
             If ToGray Then
-                BmpToJpg(AppPath & "\Gifs\" & i & ".bmp", AppPath & "\Gifs\" & i & ".bmp", 98, True)
+                BmpToJpg(AppPath & "/Gifs/" & i & ".bmp", AppPath & "/Gifs/" & i & ".bmp", 98, True)
             End If
             cutImg.Dispose()
             cutImg = Nothing
@@ -99,7 +109,9 @@ Partial Public Class EvsaRexToolKits
         AGE.SetRepeat(Repeat)
 
 
-        CreateGif(AGE, SaveGifFile, BackCanvas, Repeat, Delay, "", "", AppPath & "\Gifs", "*", Nothing, 0, IsVLD, True, NoTip, False, w, h, Nothing, OverWrite, Suc, True)
+        ' AddI 1: CreateGif adds the frames to this encoder, started above with the transparent colour, instead of
+        ' starting the file a second time.
+        CreateGif(AGE, SaveGifFile, BackCanvas, Repeat, Delay, "", "", AppPath & "/Gifs", "*", Nothing, 1, IsVLD, True, NoTip, False, w, h, Nothing, OverWrite, Suc, True)
 
 
         ' Finish writes the GIF trailer and closes the output, so it must come after all frames
@@ -107,7 +119,7 @@ Partial Public Class EvsaRexToolKits
         AGE.Finish()
         AGE = Nothing
         On Error Resume Next
-        IO.Directory.Delete(AppPath & "\Gifs")
+        IO.Directory.Delete(AppPath & "/Gifs")
         ' Suc is ByVal, so this does not reach the caller; reaching the end returns the Integer
         ' default 0.
         Suc = True
@@ -151,9 +163,9 @@ Partial Public Class EvsaRexToolKits
         Dim ImgPages(A - 1) As System.Drawing.Image
         If AppPath = "" Then AppPath = IO.Path.GetDirectoryName(Application.ExecutablePath)
         On Error Resume Next
-        IO.Directory.Delete(AppPath & "\TifPages\")
+        IO.Directory.Delete(AppPath & "/TifPages/")
         On Error Resume Next
-        IO.Directory.CreateDirectory(AppPath & "\TifPages\")
+        IO.Directory.CreateDirectory(AppPath & "/TifPages/")
 
         Dim tmax_Width, tmax_Height As Integer
         For i As Integer = 0 To A - 1
@@ -170,7 +182,7 @@ Partial Public Class EvsaRexToolKits
 
             If tmax_Width < bmptemp.Width Then tmax_Width = bmptemp.Width
             If tmax_Height < bmptemp.Height Then tmax_Height = bmptemp.Height
-            SaveImageToFile(ImgPages(i), AppPath & "\TifPages\" & i + 1 & ".jpg", JpegQuality, NoTip, ToGray, Suc, True, False)
+            SaveImageToFile(ImgPages(i), AppPath & "/TifPages/" & i + 1 & ".jpg", JpegQuality, NoTip, ToGray, Suc, True, False)
             ProgInfos = i + 1 & "/" & A
             Application.DoEvents()
         Next
@@ -238,13 +250,14 @@ Partial Public Class EvsaRexToolKits
                 End If
             End If
 
-            ' Centres the page on the canvas: a canvas 1000 wide and a page 800 wide give x = 100.
-            x = (tmax_Width - ImgPages(i).Width) / 2
-            y = (tmax_Height - ImgPages(i).Height) / 2
+            ' Centres the page on the canvas: a canvas 1000 wide and a page 800 wide give cx = 100 (x and y stay
+            ' the cut of the next page).
+            Dim cx As Integer = (tmax_Width - ImgPages(i).Width) / 2
+            Dim cy As Integer = (tmax_Height - ImgPages(i).Height) / 2
 
             ' The overlaid result replaces the page file written in the first loop under the same
             ' name.
-            ImgPages(i) = OverlayImgs("", x, y, ImgPages(i).Width, ImgPages(i).Height, "", FillCanvasImg, ImgPages(i), JpegQuality, AppPath & "\TifPages\" & i + 1 & ".jpg", False, Opacity, True, ToGray, True, True, Suc, "0-1")
+            ImgPages(i) = OverlayImgs("", cx, cy, ImgPages(i).Width, ImgPages(i).Height, "", FillCanvasImg, ImgPages(i), JpegQuality, AppPath & "/TifPages/" & i + 1 & ".jpg", False, Opacity, True, ToGray, True, True, Suc, "0-1")
             FillCanvasImg = rsize_FillCanvasImg.Clone
             ProgInfos = i + 1 & "/" & A
             Application.DoEvents()
@@ -259,7 +272,7 @@ Partial Public Class EvsaRexToolKits
         rsize_FillCanvasImg = Nothing
 
         ' The TIFF is built from the page files in TifPages; PageImg is still Nothing here.
-        CreateTiff(PageImg, "", SaveTiffFile, Nothing, False, AppPath & "\TifPages", IsVLD, "*", CompressMode, True, NoTip, ToGray, JpegQuality, Suc, True, "0-None,1-LZW,2-CT3,3-CT4,4-RLE")
+        CreateTiff(PageImg, "", SaveTiffFile, Nothing, False, AppPath & "/TifPages", IsVLD, "*", CompressMode, True, NoTip, ToGray, JpegQuality, Suc, True, "0-None,1-LZW,2-CT3,3-CT4,4-RLE")
 
         Return Used
     End Function

@@ -71,16 +71,16 @@ Partial Public Class EvsaRexToolKits
         If Dir(sOutTiffFile) <> "" And AddMode = False Then
             Dim PageTotal As Integer = GetTiffFrames(sOutTiffFile)
             ' Save the first frame.
-            TmpFile = AppPath & "\TmpTiff.tiff"
+            TmpFile = AppPath & "/TmpTiff.tiff"
 
             Dim tmpBtm As Bitmap = Image.FromFile(sOutTiffFile)
 
-            tmpBtm.Save(strm, System.Drawing.Imaging.ImageFormat.Tiff)
+            tmpBtm.Save(strm, System.Drawing.Imaging.ImageFormat.Png) ' PNG: libgdiplus writes no indexed or multi-page picture as TIFF
 
             ' An image made by Image.FromStream needs its stream open for as long as the image
             ' lives, so strm is disposed only after Tiff.
             Tiff = Image.FromStream(strm)
-            Tiff.Save(TmpFile, ImgInfo, MyEncoderParameters)
+            SaveTiffPage(Tiff, Tiff, CompressMode, TmpFile)
             tmpBtm.Dispose()
             tmpBtm = Nothing
 
@@ -96,16 +96,16 @@ Partial Public Class EvsaRexToolKits
                 ' for input and output. Each image loaded from it is disposed before the next page
                 ' writes the file again.
                 If ToGray Then
-                    IconImage.Save(AppPath & "\ToGray.bmp")
+                    IconImage.Save(AppPath & "/ToGray.bmp")
                     IconImage.Dispose()
                     IconImage = Nothing
-                    Dim [oF] As String = AppPath & "\ToGray.bmp"
-                    Dim nF As String = AppPath & "\ToGray.bmp"
+                    Dim [oF] As String = AppPath & "/ToGray.bmp"
+                    Dim nF As String = AppPath & "/ToGray.bmp"
                     BmpToJpg([oF], nF, 98, True)
-                    IconImage = Image.FromFile(AppPath & "\ToGray.bmp")
+                    IconImage = Image.FromFile(AppPath & "/ToGray.bmp")
                 End If
 
-                Tiff.SaveAdd(IconImage, MyEncoderParameters)
+                SaveTiffPage(Tiff, IconImage, CompressMode)
                 ProgInfos = iPage & "/" & PageTotal
                 IconImage.Dispose()
                 IconImage = Nothing
@@ -126,22 +126,22 @@ Partial Public Class EvsaRexToolKits
 
             bitmap = Image.FromFile(FileArray(0))
             If ToGray Then
-                bitmap.Save(AppPath & "\ToGray.bmp")
+                bitmap.Save(AppPath & "/ToGray.bmp")
                 bitmap.Dispose()
                 bitmap = Nothing
-                Dim nF As String = AppPath & "\ToGray.bmp"
-                Dim [oF] As String = AppPath & "\ToGray.bmp"
+                Dim nF As String = AppPath & "/ToGray.bmp"
+                Dim [oF] As String = AppPath & "/ToGray.bmp"
                 BmpToJpg([oF], nF, 98, True)
-                bitmap = Image.FromFile(AppPath & "\ToGray.bmp")
+                bitmap = Image.FromFile(AppPath & "/ToGray.bmp")
             End If
 
             If AddMode Then
                 MyEncoderParameters.Param(1) = New EncoderParameter(Encoder.SaveFlag, EncoderValue.FrameDimensionPage)
-                Tiff.SaveAdd(bitmap, MyEncoderParameters)
+                SaveTiffPage(Tiff, bitmap, CompressMode)
             Else
-                bitmap.Save(strm, System.Drawing.Imaging.ImageFormat.Tiff)
+                bitmap.Save(strm, System.Drawing.Imaging.ImageFormat.Png) ' PNG: libgdiplus writes no indexed or multi-page picture as TIFF
                 Tiff = Image.FromStream(strm)
-                Tiff.Save(sOutTiffFile, ImgInfo, MyEncoderParameters)
+                SaveTiffPage(Tiff, Tiff, CompressMode, sOutTiffFile)
             End If
 
             '从2开始,前面已经处理了第一个文件
@@ -149,17 +149,17 @@ Partial Public Class EvsaRexToolKits
                 IconImage = Image.FromFile(FileArray(iNum))
                 MyEncoderParameters.Param(1) = New EncoderParameter(Encoder.SaveFlag, EncoderValue.FrameDimensionPage)
                 If ToGray Then
-                    IconImage.Save(AppPath & "\ToGray.bmp")
+                    IconImage.Save(AppPath & "/ToGray.bmp")
                     IconImage.Dispose()
                     IconImage = Nothing
-                    Dim [oF] As String = AppPath & "\ToGray.bmp"
-                    Dim nF As String = AppPath & "\ToGray.bmp"
+                    Dim [oF] As String = AppPath & "/ToGray.bmp"
+                    Dim nF As String = AppPath & "/ToGray.bmp"
                     BmpToJpg([oF], nF, 98, True)
-                    IconImage = Image.FromFile(AppPath & "\ToGray.bmp")
+                    IconImage = Image.FromFile(AppPath & "/ToGray.bmp")
                 End If
 
                 On Error Resume Next
-                Tiff.SaveAdd(IconImage, MyEncoderParameters)
+                SaveTiffPage(Tiff, IconImage, CompressMode)
                 ProgInfos = iNum & "/" & iFile
                 On Error Resume Next
                 ' Every folder file after the first is deleted once its page has been added. The
@@ -179,22 +179,22 @@ Partial Public Class EvsaRexToolKits
             If Infile <> "" Then bitmap = Image.FromFile(Infile)
 
             If ToGray Then
-                bitmap.Save(AppPath & "\ToGray.bmp")
+                bitmap.Save(AppPath & "/ToGray.bmp")
                 bitmap.Dispose()
                 bitmap = Nothing
-                Dim nF As String = AppPath & "\ToGray.bmp"
-                Dim [oF] As String = AppPath & "\ToGray.bmp"
+                Dim nF As String = AppPath & "/ToGray.bmp"
+                Dim [oF] As String = AppPath & "/ToGray.bmp"
                 BmpToJpg([oF], nF, 98, True)
-                bitmap = Image.FromFile(AppPath & "\ToGray.bmp")
+                bitmap = Image.FromFile(AppPath & "/ToGray.bmp")
             End If
 
             If AddMode Then
                 MyEncoderParameters.Param(1) = New EncoderParameter(Encoder.SaveFlag, EncoderValue.FrameDimensionPage)
-                Tiff.SaveAdd(bitmap, MyEncoderParameters)
+                SaveTiffPage(Tiff, bitmap, CompressMode)
             Else
-                bitmap.Save(strm, System.Drawing.Imaging.ImageFormat.Tiff)
+                bitmap.Save(strm, System.Drawing.Imaging.ImageFormat.Png) ' PNG: libgdiplus writes no indexed or multi-page picture as TIFF
                 Tiff = Image.FromStream(strm)
-                Tiff.Save(sOutTiffFile, ImgInfo, MyEncoderParameters)
+                SaveTiffPage(Tiff, Tiff, CompressMode, sOutTiffFile)
                 ' AddMode goes back True to the caller once a new file has been started.
                 AddMode = True
             End If
