@@ -119,6 +119,11 @@ Partial Public Class EvsaRexToolKits
 
         ext = System.IO.Path.GetExtension(OutFile)
         IsSaveTiff = ext.ToLower.Contains(".tif")
+        ' The encoder whose extensions hold OutFile's extension, so the file is re-encoded as its name says.
+        Dim ExtFormat As System.Drawing.Imaging.ImageFormat
+        For Each Codec As System.Drawing.Imaging.ImageCodecInfo In System.Drawing.Imaging.ImageCodecInfo.GetImageEncoders()
+            If (Codec.FilenameExtension & ";").ToLower.Contains("*" & ext.ToLower & ";") Then ExtFormat = New System.Drawing.Imaging.ImageFormat(Codec.FormatID)
+        Next
 
         If Not dstImage Is Nothing Then
             If IsSaveTiff Then
@@ -155,7 +160,7 @@ Partial Public Class EvsaRexToolKits
                         dstImage.SaveAdd(eps)
                     Else
                         On Error Resume Next
-                        dstImage.Save(OverWriteName)
+                        dstImage.Save(OverWriteName, ExtFormat)
                     End If
                     If Err.Number = 61 And Not NoTip Then If ShowDiskFullReport(OverWriteName.Substring(0, 1), NoTip) Then Exit Do
                     Application.DoEvents()
@@ -178,7 +183,7 @@ Partial Public Class EvsaRexToolKits
                         dstImage.SaveAdd(eps)
                     Else
                         On Error Resume Next
-                        dstImage.Save(OutFile)
+                        dstImage.Save(OutFile, ExtFormat)
                     End If
                     If Err.Number = 61 And Not NoTip Then If ShowDiskFullReport(OutFile.Substring(0, 1), NoTip) Then Exit Do
                     Application.DoEvents()
