@@ -502,6 +502,8 @@ Partial Public Class EvsaRexToolKits
             If Not RotateAngle = 0.0F Then
                 g.TranslateTransform(x, y)
                 g.RotateTransform(RotateAngle)
+                ' The path already stands at x, y, so it is moved back before drawing: it turns about x, y as the plain text does.
+                g.TranslateTransform(-x, -y)
                 g.DrawPath(pen, gp)
                 g.ResetTransform()
             Else
