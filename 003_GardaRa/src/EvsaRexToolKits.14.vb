@@ -138,7 +138,8 @@ Partial Public Class EvsaRexToolKits
         ' space right of x and below y; for example, width 1000, x 900 and a text 250 wide give TW
         ' 100. A nonzero TW skips both steps and uses TH as given.
         If TW = 0 Then
-            Call GetTextSize(BackFile, Txt, Fontname, FontSize, FontBold, FontItalic, FontUnderLine, FontStrikethru, TW, TH, Nothing)
+            ' Measured on a copy of Pic, which GetTextSize disposes: BackFile is "" when the picture comes as BackImg.
+            Call GetTextSize(BackFile, Txt, Fontname, FontSize, FontBold, FontItalic, FontUnderLine, FontStrikethru, TW, TH, Pic.Clone)
             '如果设置的文字宽度大于赤边
             If Pic.Width - x < TW Then
                 TW = Pic.Width - x
