@@ -140,6 +140,8 @@ Partial Public Class EvsaRexToolKits
         Dim B_bmpdataNew As BitmapData = b_BmpNew.LockBits(New Rectangle(0, 0, b_BmpNew.Width, b_BmpNew.Height), ImageLockMode.WriteOnly, PixelFormat.Format32bppArgb)
         Dim B_Pixel(Math.Abs(B_bmpdata.Stride) * B_bmpdata.Height - 1) As Byte
         Marshal.Copy(B_bmpdata.Scan0, B_Pixel, 0, B_Pixel.Length)
+        ' The second layer holds the noise: 0 to NoiseValue on each byte.
+        Dim Rnd As New Random() : For k As Integer = 0 To B_Pixel.Length - 1 : B_Pixel(k) = Rnd.Next(NoiseValue + 1) : Next
         b_Bmp.UnlockBits(B_bmpdata)
         bmp.UnlockBits(bmpdata)
         ' The step comes from the source bitmap's own pixel format, not from the 32bpp layout of
@@ -155,6 +157,7 @@ Partial Public Class EvsaRexToolKits
         Next
         Marshal.Copy(pixel, 0, bmpdataNew.Scan0, pixel.Length)
         bmpNew.UnlockBits(bmpdataNew)
+        If SaveFile <> "" Then Call New EvsaRexToolKits().SaveImageToFile(bmpNew, SaveFile, 80, True, False, False, False, False)
 
         ' The caller's bitmap, whether passed in or loaded, is disposed and SourceImage is
         ' replaced by the new one.
