@@ -1,6 +1,6 @@
 ' Does the COM host's part: creates EvsaRexToolKits and calls the public member named on the command line.
 ' Usage: GardaRa.Example MEMBER [ARG ...]   e.g. GardaRa.Example GetTextSize bg.png Hello "DejaVu Sans" 20 False False False False 0 0
-' Each argument is converted to its parameter's type; an Optional one left out, or given as "" where it is not text, takes its default.
+' Each argument is converted to its parameter's type; an Optional one left out, or given as "" where it is not text, takes its default; a Byte() one names the file whose bytes are passed.
 Module Program
     Function Main(args As String()) As Integer
         If args.Length = 0 Then Console.Error.WriteLine("usage: GardaRa.Example MEMBER [ARG ...]") : Return 2
@@ -16,7 +16,7 @@ Module Program
         Dim values(ps.Length - 1) As Object
         For i = 0 To ps.Length - 1
             Dim t As Type = If(ps(i).ParameterType.IsByRef, ps(i).ParameterType.GetElementType(), ps(i).ParameterType)
-            values(i) = If(i < given.Length AndAlso (given(i) <> "" OrElse t Is GetType(String)), If(t Is GetType(Object), given(i), TypeDescriptor.GetConverter(t).ConvertFromInvariantString(given(i))), ps(i).DefaultValue)
+            values(i) = If(i < given.Length AndAlso (given(i) <> "" OrElse t Is GetType(String)), If(t Is GetType(Byte()), IO.File.ReadAllBytes(given(i)), If(t Is GetType(Object), given(i), TypeDescriptor.GetConverter(t).ConvertFromInvariantString(given(i)))), ps(i).DefaultValue)
         Next
         Dim result = m.Invoke(tk, values)
         Console.WriteLine(If(result, "(Nothing)"))
