@@ -631,11 +631,11 @@ Partial Public Class EvsaRexToolKits
         BASE_STR = Mid(BASE_STR, Idx + 1)
 
 
-        ' Anything after the last "=" is dropped. Data with no padding yields an empty string and
-        ' returns Nothing; for example, 3 bytes encode to 4 characters with no "=".
+        ' Anything after the last "=" is dropped. Data with no padding (3 bytes encode to 4
+        ' characters with no "=") is kept whole.
         Idx = InStrRev(BASE_STR, "=")
-        BASE_STR = Left$(BASE_STR, Idx)
-        If BASE_STR = Nothing Or Right(BASE_STR, 1) <> "=" Then
+        If Idx > 0 Then BASE_STR = Left$(BASE_STR, Idx)
+        If BASE_STR = Nothing Then
             Return Nothing
         End If
         Dim b As Byte() = Convert.FromBase64String(BASE_STR)
