@@ -186,6 +186,7 @@ Partial Public Class EvsaRexToolKits
         YDPI = B1.VerticalResolution
         B1.Dispose()
         B1 = Nothing
+        Return True
     End Function
     Function SetImageDPI(ByVal ImageFile As String, ByRef XDPI As Integer, ByRef YDPI As Integer) As Boolean
         Dim B1 As Bitmap
@@ -207,6 +208,7 @@ Partial Public Class EvsaRexToolKits
         B = C1.B
         B1.Dispose()
         B1 = Nothing
+        Return True
     End Function
     Function GetTiffFrames(ByVal TifFile As String) As Integer
         Dim B1 As Bitmap
