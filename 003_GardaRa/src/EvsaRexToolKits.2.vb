@@ -111,6 +111,9 @@ Partial Public Class EvsaRexToolKits
         End Using
         '亮度处理
         bmpNew = New Bitmap(bmp.Width, bmp.Height, PixelFormat.Format32bppArgb)
+        ' Mono's libgdiplus reads 0 DPI where a file gives none and sets no property item on a new bitmap
+        ' (PNG gamma, EXIF), so there those steps are skipped.
+        On Error Resume Next
         bmpNew.SetResolution(bmp.HorizontalResolution, bmp.VerticalResolution)
         For Each p As PropertyItem In bmp.PropertyItems
             bmp.SetPropertyItem(p)
