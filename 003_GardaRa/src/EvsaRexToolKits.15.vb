@@ -502,6 +502,8 @@ Partial Public Class EvsaRexToolKits
             If Not RotateAngle = 0.0F Then
                 g.TranslateTransform(x, y)
                 g.RotateTransform(RotateAngle)
+                ' The path already stands at x, y, so it is moved back before drawing: it turns about x, y as the plain text does.
+                g.TranslateTransform(-x, -y)
                 g.DrawPath(pen, gp)
                 g.ResetTransform()
             Else
@@ -629,11 +631,11 @@ Partial Public Class EvsaRexToolKits
         BASE_STR = Mid(BASE_STR, Idx + 1)
 
 
-        ' Anything after the last "=" is dropped. Data with no padding yields an empty string and
-        ' returns Nothing; for example, 3 bytes encode to 4 characters with no "=".
+        ' Anything after the last "=" is dropped. Data with no padding (3 bytes encode to 4
+        ' characters with no "=") is kept whole.
         Idx = InStrRev(BASE_STR, "=")
-        BASE_STR = Left$(BASE_STR, Idx)
-        If BASE_STR = Nothing Or Right(BASE_STR, 1) <> "=" Then
+        If Idx > 0 Then BASE_STR = Left$(BASE_STR, Idx)
+        If BASE_STR = Nothing Then
             Return Nothing
         End If
         Dim b As Byte() = Convert.FromBase64String(BASE_STR)
