@@ -29,45 +29,109 @@ Namespace Global.Aspose.Pdf.Facades
         Public Property Rectangle As Rectangle
     End Class
 
+    ' Finds and deletes the stamps this stand-in drew: each is a content stream of its page, marked with its id, text and box.
     Partial Public Class PdfContentEditor
         Implements IDisposable
+        Friend Const StampKey As String = "/StampInfo"
+        Private _doc As Document
+
         Public Sub BindPdf(srcDoc As Document)
-            Throw New NotImplementedException()
+            _doc = srcDoc
         End Sub
         Public Sub BindPdf(srcFile As String)
-            Throw New NotImplementedException()
+            _doc = New Document(srcFile)
         End Sub
-        Public Function GetStamps(pageNumber As Integer) As StampInfo()
-            Throw New NotImplementedException()
+
+        ' The stamp marks of a page's content streams, by their place in /Contents.
+        Friend Shared Function Marks(pp As PdfPage) As List(Of KeyValuePair(Of Integer, PdfDictionary))
+            Dim result As New List(Of KeyValuePair(Of Integer, PdfDictionary))
+            For i As Integer = 0 To pp.Contents.Elements.Count - 1
+                Dim stream As PdfDictionary = TryCast(pp.Contents.Elements.GetObject(i), PdfDictionary)
+                Dim info As PdfDictionary = If(stream Is Nothing, Nothing, TryCast(stream.Elements.GetObject(StampKey), PdfDictionary))
+                If info IsNot Nothing Then result.Add(New KeyValuePair(Of Integer, PdfDictionary)(i, info))
+            Next
+            Return result
         End Function
+
+        Friend Shared Function NextStampId(pdf As PdfDocument) As Integer
+            Dim last As Integer = 0
+            For Each pp As PdfPage In pdf.Pages
+                For Each m In Marks(pp)
+                    last = Math.Max(last, m.Value.Elements.GetInteger("/Id"))
+                Next
+            Next
+            Return last + 1
+        End Function
+
+        Public Function GetStamps(pageNumber As Integer) As StampInfo()
+            Dim result As New List(Of StampInfo)
+            For Each m In Marks(_doc.Pages(pageNumber).PdfPage)
+                Dim r As PdfRectangle = m.Value.Elements.GetRectangle("/Rect")
+                result.Add(New StampInfo With {.StampId = m.Value.Elements.GetInteger("/Id"), .Text = m.Value.Elements.GetString("/Text"),
+                                               .Rectangle = New Rectangle(r.X1, r.Y1, r.X2, r.Y2)})
+            Next
+            Return result.ToArray()
+        End Function
+
+        ' Deletes the stamps with this id from every page. A stamp's stream is emptied but for the q and Q that PDFsharp put
+        ' around earlier content, so the page's graphics states stay balanced.
         Public Sub DeleteStampById(stampId As Integer)
-            Throw New NotImplementedException()
+            Dim pdf As PdfDocument = _doc.Live()
+            For Each pp As PdfPage In pdf.Pages
+                For Each m In Marks(pp)
+                    If m.Value.Elements.GetInteger("/Id") <> stampId Then Continue For
+                    Dim stream As PdfDictionary = CType(pp.Contents.Elements.GetObject(m.Key), PdfDictionary)
+                    Dim ops As String = System.Text.Encoding.ASCII.GetString(stream.Stream.UnfilteredValue)
+                    Dim balance As Integer = System.Text.RegularExpressions.Regex.Matches(ops, "(?<![^\s])q(?![^\s])").Count -
+                                             System.Text.RegularExpressions.Regex.Matches(ops, "(?<![^\s])Q(?![^\s])").Count
+                    stream.Elements.Remove("/Filter")
+                    stream.Elements.Remove(StampKey)
+                    stream.Stream.Value = System.Text.Encoding.ASCII.GetBytes(String.Concat(Enumerable.Repeat(If(balance > 0, "q ", "Q "), Math.Abs(balance))))
+                Next
+            Next
         End Sub
+
         Public Sub Save(destFile As String)
-            Throw New NotImplementedException()
+            _doc.Save(destFile)
         End Sub
         Public Sub Dispose() Implements IDisposable.Dispose
         End Sub
     End Class
 
+    ' Prints through CUPS: the document goes to lp with the printer, copies and page range of the settings.
     Partial Public Class PdfViewer
         Implements IDisposable
+        Private _doc As Document
         Public Property AutoResize As Boolean
         Public Sub BindPdf(srcDoc As Document)
-            Throw New NotImplementedException()
+            _doc = srcDoc
         End Sub
         Public Sub BindPdf(srcFile As String)
-            Throw New NotImplementedException()
+            _doc = New Document(srcFile)
         End Sub
         Public Sub PrintDocumentWithSettings(printerSettings As System.Drawing.Printing.PrinterSettings)
-            Throw New NotImplementedException()
+            PrintDocumentWithSettings(Nothing, printerSettings)
         End Sub
         Public Sub PrintDocumentWithSettings(pageSettings As System.Drawing.Printing.PageSettings, printerSettings As System.Drawing.Printing.PrinterSettings)
-            Throw New NotImplementedException()
+            Dim args As String = ""
+            If Not String.IsNullOrEmpty(printerSettings.PrinterName) Then args &= " -d " & Quote(printerSettings.PrinterName)
+            args &= " -n " & Math.Max(1, CInt(printerSettings.Copies))
+            If printerSettings.PrintRange = System.Drawing.Printing.PrintRange.SomePages Then args &= " -P " & printerSettings.FromPage & "-" & printerSettings.ToPage
+            If AutoResize Then args &= " -o fit-to-page"
+            Dim dir As String = NewTempDir()
+            Try
+                Dim file As String = Path.Combine(dir, "print.pdf")
+                System.IO.File.WriteAllBytes(file, _doc.Snapshot())
+                Run("lp", args & " " & Quote(file))
+            Finally
+                Directory.Delete(dir, True)
+            End Try
         End Sub
         Public Sub Close()
+            _doc = Nothing
         End Sub
         Public Sub Dispose() Implements IDisposable.Dispose
+            Close()
         End Sub
     End Class
 
