@@ -36,7 +36,7 @@ Partial Public Class Form1
         If ChAutoTrim.Checked Then
             P = New Process
             With P
-                .StartInfo.FileName = AppPath + "\convert.exe"
+                .StartInfo.FileName = AppPath + "/Convert.exe"
                 .StartInfo.CreateNoWindow = True
                 .StartInfo.WindowStyle = ProcessWindowStyle.Hidden
                 .StartInfo.WorkingDirectory = AppPath
@@ -163,19 +163,19 @@ Partial Public Class Form1
                             ' Error 61 is the VB "disk full" error, and the save repeats until it
                             ' succeeds, the user cancels or the batch is aborted.
                             On Error Resume Next
-                            img.Save(SavePath & "\" & PdfName & "-" & i & SaveExt, System.Drawing.Imaging.ImageFormat.Jpeg)
+                            img.Save(SavePath & "/" & PdfName & "-" & i & SaveExt, System.Drawing.Imaging.ImageFormat.Jpeg)
                         ElseIf SaveExt.Contains("png") Then
                             On Error Resume Next
-                            img.Save(SavePath & "\" & PdfName & "-" & i & SaveExt, System.Drawing.Imaging.ImageFormat.Png)
+                            img.Save(SavePath & "/" & PdfName & "-" & i & SaveExt, System.Drawing.Imaging.ImageFormat.Png)
                         ElseIf SaveExt.Contains("gif") Then
                             On Error Resume Next
-                            img.Save(SavePath & "\" & PdfName & "-" & i & SaveExt, System.Drawing.Imaging.ImageFormat.Gif)
+                            img.Save(SavePath & "/" & PdfName & "-" & i & SaveExt, System.Drawing.Imaging.ImageFormat.Gif)
                         ElseIf SaveExt.Contains("bmp") Then
                             On Error Resume Next
-                            img.Save(SavePath & "\" & PdfName & "-" & i & SaveExt, System.Drawing.Imaging.ImageFormat.Bmp)
+                            img.Save(SavePath & "/" & PdfName & "-" & i & SaveExt, System.Drawing.Imaging.ImageFormat.Bmp)
                         ElseIf SaveExt.Contains("tif") Then
                             On Error Resume Next
-                            img.Save(SavePath & "\" & PdfName & "-" & i & SaveExt, System.Drawing.Imaging.ImageFormat.Tiff)
+                            img.Save(SavePath & "/" & PdfName & "-" & i & SaveExt, System.Drawing.Imaging.ImageFormat.Tiff)
                         End If
                         If Err.Number = 61 And Not GetPrintingInfos.Abort Then
                             ResultCode = MsgBox(SavePath.Substring(0, 1) & "盘空间不足，请释放磁盘空间后重试保存！", MsgBoxStyle.RetryCancel, "消息")
@@ -186,33 +186,33 @@ Partial Public Class Form1
                         ' convert.exe trims the saved image in place, because the input and output
                         ' paths are the same. The wait loop pumps messages so the form stays
                         ' responsive.
-                        P.StartInfo.Arguments = "-trim """ & SavePath & "\" & PdfName & "-" & i & SaveExt & """  """ & SavePath & "\" & PdfName & "-" & i & SaveExt & """"
+                        P.StartInfo.Arguments = "-trim """ & SavePath & "/" & PdfName & "-" & i & SaveExt & """  """ & SavePath & "/" & PdfName & "-" & i & SaveExt & """"
                         P.Start()
                         Do : Application.DoEvents() : Loop While P.HasExited = False
                         If ChTrimAndMerger.Checked Then
                             ' Each trimmed page becomes a one-page Tmp.pdf that is appended to
                             ' PdfMerger. Tmp.pdf is reused for every page, so pages must be
                             ' handled one at a time.
-                            ConvertImgToPdf(SavePath & "\" & PdfName & "-" & i & SaveExt, AppPath & "\Tmp.pdf")
-                            Dim PDF1 As New Aspose.Pdf.Document(AppPath & "\Tmp.pdf")
+                            ConvertImgToPdf(SavePath & "/" & PdfName & "-" & i & SaveExt, AppPath & "/Tmp.pdf")
+                            Dim PDF1 As New Aspose.Pdf.Document(AppPath & "/Tmp.pdf")
                             PdfMerger.Pages.Add(PDF1.Pages)
                             PDF1.Dispose()
                             ' In this single-line If, both the error setting and the Kill depend
                             ' on the condition.
-                            If ChDelPdfPage.Checked And Not ChToLongImage.Checked Then On Error Resume Next : Kill(SavePath & "\" & PdfName & "-" & i & SaveExt)
+                            If ChDelPdfPage.Checked And Not ChToLongImage.Checked Then On Error Resume Next : Kill(SavePath & "/" & PdfName & "-" & i & SaveExt)
                         End If
                     End If
                 Else '继续转换
                     If ChAutoTrim.Checked Then
                         ' The in-memory image is written to Tmp.bmp and disposed first so
                         ' convert.exe can overwrite that file.
-                        img.Save(AppPath & "\Tmp.bmp") : img.Dispose() : img = Nothing
-                        P.StartInfo.Arguments = "-trim """ & AppPath & "\Tmp.bmp"" """ & AppPath & "\Tmp.bmp"""
+                        img.Save(AppPath & "/Tmp.bmp") : img.Dispose() : img = Nothing
+                        P.StartInfo.Arguments = "-trim """ & AppPath & "/Tmp.bmp"" """ & AppPath & "/Tmp.bmp"""
                         P.Start()
                         Do : Application.DoEvents() : Loop While P.HasExited = False
                         ' FromFile keeps Tmp.bmp open until img is disposed below, which happens
                         ' before the next page reuses the file.
-                        img = Drawing.Image.FromFile(AppPath & "\Tmp.bmp")
+                        img = Drawing.Image.FromFile(AppPath & "/Tmp.bmp")
                     End If
                     W = img.Width : H = img.Height
                     If BmpTotalW < W Then BmpTotalW = W
@@ -222,7 +222,7 @@ Partial Public Class Form1
                     If Bmp Is Nothing Then
                         ' The canvas is Canvas.jpg stretched to J1×J2, so any area not covered by
                         ' a page shows that picture.
-                        Dim bmpTmp As Bitmap = Bitmap.FromFile(AppPath & "\Canvas.jpg")
+                        Dim bmpTmp As Bitmap = Bitmap.FromFile(AppPath & "/Canvas.jpg")
                         Bmp = New Bitmap(bmpTmp, J1, J2)
                         bmpTmp.Dispose() : bmpTmp = Nothing
                         GR = System.Drawing.Graphics.FromImage(Bmp)
@@ -235,7 +235,7 @@ Partial Public Class Form1
                 Else
                     If CmbSplitPdf.SelectedIndex >= 5 Then
                         img.Dispose() : img = Nothing
-                        Dim OutFile As String = SavePath & "\" & PdfName & "-" & i & SaveExt
+                        Dim OutFile As String = SavePath & "/" & PdfName & "-" & i & SaveExt
                         ' Splitting runs only if the page image was actually saved.
                         If Dir(OutFile) <> "" Then
                             X = 0 : TotalH = 0 : Dim DD As Integer = 1 : Dim TotalSplit As Integer = 0 : Dim SplitW As Integer = 0 : Dim SplitH As Integer = 0 : Dim O As String = PageGrid.Rows(Pi).Cells(8).Value
@@ -244,18 +244,18 @@ Partial Public Class Form1
                             ' 1 and NPdfSplitCol = 2 give 2 × 3 = 6 tiles, named "-(row×column)".
                             Select Case CmbSplitPdf.SelectedIndex
                                 Case 5
-                                    On Error Resume Next : SplitImage(OutFile, SavePath & "\" & PdfName & "-" & i & "-上" & SaveExt, 0, 0, W, H / 2, NQuality.Value)
-                                    On Error Resume Next : SplitImage(OutFile, SavePath & "\" & PdfName & "-" & i & "-下" & SaveExt, 0, H / 2, W, H / 2, NQuality.Value)
+                                    On Error Resume Next : SplitImage(OutFile, SavePath & "/" & PdfName & "-" & i & "-上" & SaveExt, 0, 0, W, H / 2, NQuality.Value)
+                                    On Error Resume Next : SplitImage(OutFile, SavePath & "/" & PdfName & "-" & i & "-下" & SaveExt, 0, H / 2, W, H / 2, NQuality.Value)
                                 Case 6
-                                    On Error Resume Next : SplitImage(OutFile, SavePath & "\" & PdfName & "-" & i & "-左" & SaveExt, 0, 0, W / 2, H, NQuality.Value)
-                                    On Error Resume Next : SplitImage(OutFile, SavePath & "\" & PdfName & "-" & i & "-右" & SaveExt, W / 2, 0, W / 2, H, NQuality.Value)
+                                    On Error Resume Next : SplitImage(OutFile, SavePath & "/" & PdfName & "-" & i & "-左" & SaveExt, 0, 0, W / 2, H, NQuality.Value)
+                                    On Error Resume Next : SplitImage(OutFile, SavePath & "/" & PdfName & "-" & i & "-右" & SaveExt, W / 2, 0, W / 2, H, NQuality.Value)
                                 Case 7
                                     SplitW = W / (NPdfSplitN.Value + 1) : SplitH = H / (NPdfSplitCol.Value + 1)
                                     TotalSplit = (NPdfSplitN.Value + 1) * (NPdfSplitCol.Value + 1)
                                     Dim NoBreak As Boolean
                                     For p3 As Integer = 0 To NPdfSplitN.Value
                                         For p4 As Integer = 0 To NPdfSplitCol.Value
-                                            On Error Resume Next : NoBreak = SplitImage(OutFile, SavePath & "\" & PdfName & "-" & i & "-(" & p3 + 1 & "×" & p4 + 1 & ")" & SaveExt, X, TotalH, SplitW, SplitH, NQuality.Value)
+                                            On Error Resume Next : NoBreak = SplitImage(OutFile, SavePath & "/" & PdfName & "-" & i & "-(" & p3 + 1 & "×" & p4 + 1 & ")" & SaveExt, X, TotalH, SplitW, SplitH, NQuality.Value)
                                             ' SplitImage returns True only when the user cancels a
                                             ' disk-full prompt. That ends both loops, and with
                                             ' ChSaveAs checked it aborts the whole batch.
@@ -286,11 +286,11 @@ SaveResults:
         If ChTrimAndMerger.Checked Then
             ' The merged PDF goes to the parent folder of SavePath. For example, "D:\out\img"
             ' gives "D:\out". Without ChSaveAs it replaces the source file instead.
-            ResultCode = InStrRev(SavePath, "\")
+            ResultCode = InStrRev(SavePath, "/")
             Dim SP As String = Strings.Left(SavePath, ResultCode - 1)
             Do
                 If ChSaveAs.Checked Then
-                    On Error Resume Next : PdfMerger.Save(SP & "\" & PdfName & ".pdf")
+                    On Error Resume Next : PdfMerger.Save(SP & "/" & PdfName & ".pdf")
                     If Err.Number = 61 Then
                         ResultCode = MsgBox(SP.Substring(0, 1) & "盘空间不足，请释放磁盘空间之后重试保存！", MsgBoxStyle.OkCancel Or vbYesNo Or MsgBoxStyle.Critical, "消息")
                         If ResultCode = MsgBoxResult.Cancel Then Exit Do
@@ -309,19 +309,19 @@ SaveResults:
             Do
                 If SaveExt.Contains("jp") Then
                     On Error Resume Next
-                    Bmp.Save(SavePath & "\" & PdfName & SaveExt, System.Drawing.Imaging.ImageFormat.Jpeg)
+                    Bmp.Save(SavePath & "/" & PdfName & SaveExt, System.Drawing.Imaging.ImageFormat.Jpeg)
                 ElseIf SaveExt.Contains("png") Then
                     On Error Resume Next
-                    Bmp.Save(SavePath & "\" & PdfName & SaveExt, System.Drawing.Imaging.ImageFormat.Png)
+                    Bmp.Save(SavePath & "/" & PdfName & SaveExt, System.Drawing.Imaging.ImageFormat.Png)
                 ElseIf SaveExt.Contains("gif") Then
                     On Error Resume Next
-                    Bmp.Save(SavePath & "\" & PdfName & SaveExt, System.Drawing.Imaging.ImageFormat.Gif)
+                    Bmp.Save(SavePath & "/" & PdfName & SaveExt, System.Drawing.Imaging.ImageFormat.Gif)
                 ElseIf SaveExt.Contains("bmp") Then
                     On Error Resume Next
-                    Bmp.Save(SavePath & "\" & PdfName & SaveExt, System.Drawing.Imaging.ImageFormat.Bmp)
+                    Bmp.Save(SavePath & "/" & PdfName & SaveExt, System.Drawing.Imaging.ImageFormat.Bmp)
                 ElseIf SaveExt.Contains("tif") Then
                     On Error Resume Next
-                    Bmp.Save(SavePath & "\" & PdfName & SaveExt, System.Drawing.Imaging.ImageFormat.Tiff)
+                    Bmp.Save(SavePath & "/" & PdfName & SaveExt, System.Drawing.Imaging.ImageFormat.Tiff)
                 End If
                 If Err.Number = 61 And Not GetPrintingInfos.Abort Then
                     ResultCode = MsgBox(SavePath.Substring(0, 1) & "盘空间不足，请释放磁盘空间后重试保存！", MsgBoxStyle.RetryCancel, "消息")
@@ -331,7 +331,7 @@ SaveResults:
             Bmp.Dispose() : Bmp = Nothing
             ' Crops the saved long image from the top-left to the summed width and height of the
             ' drawn pieces, which removes canvas area left unused after trimming.
-            On Error Resume Next : DrawPicZone(SavePath & "\" & PdfName & SaveExt, SavePath & "\" & PdfName & SaveExt, 0, 0, BmpTotalW, BmpTotalH, 90)
+            On Error Resume Next : DrawPicZone(SavePath & "/" & PdfName & SaveExt, SavePath & "/" & PdfName & SaveExt, 0, 0, BmpTotalW, BmpTotalH, 90)
 
         End If
     End Function

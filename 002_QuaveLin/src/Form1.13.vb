@@ -170,7 +170,7 @@ Partial Public Class Form1
 
             ' Source path is built from the folder (column 3), the name (column 1) and the
             ' extension (column 2).
-            PdfPath = PageGrid.Rows(i).Cells(3).Value & "\" & PageGrid.Rows(i).Cells(1).Value & "." & PageGrid.Rows(i).Cells(2).Value '源文件
+            PdfPath = PageGrid.Rows(i).Cells(3).Value & "/" & PageGrid.Rows(i).Cells(1).Value & "." & PageGrid.Rows(i).Cells(2).Value '源文件
 
             ' Extract and delete (1, 2) and long-image export write straight into the output
             ' folder. The other modes use a subfolder named after the file, under the output
@@ -180,10 +180,10 @@ Partial Public Class Form1
                     Tmppath = TOutputDir.Text
                 Else
                     If ChSaveAs.Checked = True Then
-                        Tmppath = TOutputDir.Text & "\" & PageGrid.Rows(i).Cells(1).Value
+                        Tmppath = TOutputDir.Text & "/" & PageGrid.Rows(i).Cells(1).Value
 
                     Else
-                        Tmppath = PageGrid.Rows(i).Cells(3).Value & "\" & PageGrid.Rows(i).Cells(1).Value
+                        Tmppath = PageGrid.Rows(i).Cells(3).Value & "/" & PageGrid.Rows(i).Cells(1).Value
 
                     End If
                 End If
@@ -328,7 +328,7 @@ Partial Public Class Form1
                             ' only the latest Save; the loop repeats only on disk full while not
                             ' aborted, and Cancel leaves it.
                             On Error Resume Next
-                            MyPDF.Save(Tmppath & "\" & PageGrid.Rows(i).Cells(1).Value & ".pdf")
+                            MyPDF.Save(Tmppath & "/" & PageGrid.Rows(i).Cells(1).Value & ".pdf")
 
                             If Err.Number = 61 And GetPrintingInfos.Abort = False Then
                                 ' The first character of the path is the drive letter shown in the
@@ -401,7 +401,7 @@ Partial Public Class Form1
                         If ChDrawAllToOne.Checked = False Or PageGrid.Rows.Count = 1 Then
                             Do
                                 On Error Resume Next
-                                tmpMypdf.Save(Tmppath & "\" & PageGrid.Rows(i).Cells(1).Value & ".pdf")
+                                tmpMypdf.Save(Tmppath & "/" & PageGrid.Rows(i).Cells(1).Value & ".pdf")
 
                                 If Err.Number = 61 And GetPrintingInfos.Abort = False Then
 
@@ -511,15 +511,15 @@ Partial Public Class Form1
                                 jpgimg = DrawRatateRect(jpgimg, NPdfPageRotate.Value)
                             End If
 
-                            jpgimg.Save(AppPath & "\Tmp.png", System.Drawing.Imaging.ImageFormat.Png)
+                            jpgimg.Save(AppPath & "/Tmp.png", System.Drawing.Imaging.ImageFormat.Png)
                             jpgimg.Dispose()
                             jpgimg = Nothing
 
-                            ConvertImgToPdf(AppPath & "\Tmp.png",
-                                            AppPath & "\Tmp.pdf"
+                            ConvertImgToPdf(AppPath & "/Tmp.png",
+                                            AppPath & "/Tmp.pdf"
                                            )
 
-                            Dim yy As New Document(AppPath & "\Tmp.pdf")
+                            Dim yy As New Document(AppPath & "/Tmp.pdf")
                             MyPDFTmp.Pages.Add(yy.Pages)
                             yy.Dispose()
                             yy = Nothing
@@ -579,11 +579,11 @@ Partial Public Class Form1
                     Do
                         If ChRotateAnyAngle.Checked = True Then
                             On Error Resume Next
-                            MyPDFTmp.Save(Tmppath & "\" & PageGrid.Rows(i).Cells(1).Value & ".pdf")
+                            MyPDFTmp.Save(Tmppath & "/" & PageGrid.Rows(i).Cells(1).Value & ".pdf")
                         Else
                             '预设旋转角度
                             On Error Resume Next
-                            MyPDF.Save(Tmppath & "\" & PageGrid.Rows(i).Cells(1).Value & ".pdf")
+                            MyPDF.Save(Tmppath & "/" & PageGrid.Rows(i).Cells(1).Value & ".pdf")
                         End If
 
                         If Err.Number = 61 And GetPrintingInfos.Abort = False Then
@@ -605,7 +605,7 @@ Partial Public Class Form1
         If ChDrawAllToOne.Checked = True And PageGrid.Rows.Count > 1 Then
             ' Uses full-width colons because an ASCII colon is not allowed in Windows file names;
             ' the date parts are not zero-padded.
-            DstFilePath = TOutputDir.Text & "\我的提取" & Now.Year & "-" & Now.Month & "-" & Now.Day & " " & Now.Hour & "：" & Now.Minute & "：" & Now.Second & "(抽取).pdf"
+            DstFilePath = TOutputDir.Text & "/我的提取" & Now.Year & "-" & Now.Month & "-" & Now.Day & " " & Now.Hour & "：" & Now.Minute & "：" & Now.Second & "(抽取).pdf"
             Do
                 On Error Resume Next
                 pdfAllToOne.Save(DstFilePath)
@@ -622,7 +622,7 @@ Partial Public Class Form1
             ResultCode = MsgBox("Pdf文件页面处理完毕！" & vbCrLf & "要打开输出目录吗？", MsgBoxStyle.Information + MsgBoxStyle.YesNo, "消息")
 
             If ResultCode = vbYes Then
-                OpenFolder(PageGrid.CurrentRow.Cells(3).Value & "\" & PageGrid.CurrentRow.Cells(1).Value)
+                OpenFolder(PageGrid.CurrentRow.Cells(3).Value & "/" & PageGrid.CurrentRow.Cells(1).Value)
             End If
         Else
             ResultCode = MsgBox("Pdf文件页面处理完毕！" & vbCrLf & "要打开输出目录吗？", MsgBoxStyle.Information + MsgBoxStyle.YesNo, "消息")
@@ -630,27 +630,27 @@ Partial Public Class Form1
             If ResultCode = vbYes Then
                 If PageGrid.Rows.Count = 1 Then '只有一个文件
                     If CmbPageHandle.SelectedIndex = 0 And ChToLongImage.Checked = False Then
-                        OpenFolder(TOutputDir.Text & "\" & PageGrid.Rows(0).Cells(1).Value)
+                        OpenFolder(TOutputDir.Text & "/" & PageGrid.Rows(0).Cells(1).Value)
                     Else
                         OpenFolder(TOutputDir.Text, True, True)
 
                         If CmbPageHandle.SelectedIndex = 0 And ChToLongImage.Checked = True Then
-                            Shell("explorer.exe /select,""" & TOutputDir.Text & "\" & PageGrid.Rows(0).Cells(1).Value & "." & CmbPdfToImageType.Text & """", vbNormalFocus)
+                            Shell("explorer.exe /select,""" & TOutputDir.Text & "/" & PageGrid.Rows(0).Cells(1).Value & "." & CmbPdfToImageType.Text & """", vbNormalFocus)
                         ElseIf CmbPageHandle.SelectedIndex = 1 Then
-                            Shell("explorer.exe /select,""" & TOutputDir.Text & "\" & PageGrid.Rows(0).Cells(1).Value & ".pdf""", vbNormalFocus)
+                            Shell("explorer.exe /select,""" & TOutputDir.Text & "/" & PageGrid.Rows(0).Cells(1).Value & ".pdf""", vbNormalFocus)
                         ElseIf CmbPageHandle.SelectedIndex = 3 Then '批量拆分页
                             ' Split options 7 and up give one PDF per source, so that file is
                             ' opened instead of a folder.
                             If CmbSplitPdf.SelectedIndex >= 7 Then '按“插入书签”拆分或是“自增页码重命名文件”拆分
                                 OpenFolder(TOutputDir.Text, True, True)
-                                Shell("explorer.exe """ & TOutputDir.Text & "\" & PageGrid.Rows(0).Cells(1).Value & ".pdf""", vbNormalFocus)
+                                Shell("explorer.exe """ & TOutputDir.Text & "/" & PageGrid.Rows(0).Cells(1).Value & ".pdf""", vbNormalFocus)
                             Else
-                                OpenFolder(TOutputDir.Text & "\" & PageGrid.Rows(0).Cells(1).Value, True, True)
-                                Shell("explorer.exe """ & TOutputDir.Text & "\" & PageGrid.Rows(0).Cells(1).Value & """", vbNormalFocus)
+                                OpenFolder(TOutputDir.Text & "/" & PageGrid.Rows(0).Cells(1).Value, True, True)
+                                Shell("explorer.exe """ & TOutputDir.Text & "/" & PageGrid.Rows(0).Cells(1).Value & """", vbNormalFocus)
 
                             End If
                         Else
-                            Shell("explorer.exe /select,""" & TOutputDir.Text & "\" & PageGrid.Rows(0).Cells(1).Value & ".pdf""", vbNormalFocus)
+                            Shell("explorer.exe /select,""" & TOutputDir.Text & "/" & PageGrid.Rows(0).Cells(1).Value & ".pdf""", vbNormalFocus)
                         End If
                     End If
                 Else

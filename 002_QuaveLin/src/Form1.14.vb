@@ -136,7 +136,7 @@ Partial Public Class Form1
             ' Save's result. Err 61 is the VB disk-full error. Any other error, or none, ends the
             ' loop.
             On Error Resume Next
-            pdf1.Save(SavePath & "\" & PdfN & ".pdf")
+            pdf1.Save(SavePath & "/" & PdfN & ".pdf")
             If Err.Number = 61 And GetPrintingInfos.Abort = False Then
                 ' Substring(0, 1) takes the drive letter, so SavePath must not be empty. A result
                 ' of 2 (Cancel) stops retrying.
@@ -275,7 +275,7 @@ Partial Public Class Form1
         End If
         Do
             On Error Resume Next
-            pdf1.Save(SavePath & "\" & PdfN & ".pdf")
+            pdf1.Save(SavePath & "/" & PdfN & ".pdf")
             If Err.Number = 61 And GetPrintingInfos.Abort = False Then
                 ResultCode = MsgBox(SavePath.Substring(0, 1) & "盘空间不足，请释放磁盘空间后重试保存！", vbRetryCancel, "消息")
                 If ResultCode = 2 Then Exit Do
@@ -427,7 +427,7 @@ Partial Public Class Form1
         End If
         Do
             On Error Resume Next
-            pdf1.Save(SavePath & "\" & PdfN & ".pdf")
+            pdf1.Save(SavePath & "/" & PdfN & ".pdf")
             If Err.Number = 61 And GetPrintingInfos.Abort = False Then
                 ResultCode = MsgBox(SavePath.Substring(0, 1) & "盘空间不足，请释放磁盘空间后重试保存！", vbRetryCancel, "消息")
                 If ResultCode = 2 Then Exit Do

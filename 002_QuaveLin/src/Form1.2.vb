@@ -353,7 +353,7 @@ Partial Public Class Form1
                 For Each CC As Aspose.Pdf.Operator In p.Contents : NewP.Contents.Add(CC) : Next
                 PageGrid.Rows(FileIndex).Cells(8).Value = "正在Pdf页面分割第" & FileIndex & "页之" & ColI & "/" & r & "行" : Application.DoEvents()
             Next
-        Next : NewPDf.Save(通用.AppPath & "\Tmp.pdf") : NewPDf.Dispose() : NewPDf = Nothing : d.Dispose() : d = Nothing : Dim pf As New PdfFileEditor(), Tmp As New Aspose.Pdf.Document(通用.AppPath & "\Tmp.pdf") : r = Col : Dim w As Double = Tmp.Pages(1).Rect.Width / r : NewPDf = New Aspose.Pdf.Document
+        Next : NewPDf.Save(通用.AppPath & "/Tmp.pdf") : NewPDf.Dispose() : NewPDf = Nothing : d.Dispose() : d = Nothing : Dim pf As New PdfFileEditor(), Tmp As New Aspose.Pdf.Document(通用.AppPath & "/Tmp.pdf") : r = Col : Dim w As Double = Tmp.Pages(1).Rect.Width / r : NewPDf = New Aspose.Pdf.Document
         Dim rr As Integer = Tmp.Pages.Count
         For I As Integer = 1 To rr
             Dim pp As Aspose.Pdf.Page = Tmp.Pages(I)

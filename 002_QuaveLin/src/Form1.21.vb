@@ -185,8 +185,8 @@ Partial Public Class Form1
     Private Sub CmdRotatePre_Click(sender As Object, e As EventArgs) Handles CmdRotatePre.Click 'Pdf旋转预览
         If PageGrid.Rows.Count = 0 Then Beep() : Exit Sub
         CmdRotatePre.Enabled = False
-        ' The path is built as folder (column 3) + "\" + name (column 1) + ".pdf".
-        Dim TWaterFile As String = PageGrid.CurrentRow.Cells(3).Value & "\" & PageGrid.CurrentRow.Cells(1).Value & ".pdf"
+        ' The path is built as folder (column 3) + "/" + name (column 1) + ".pdf".
+        Dim TWaterFile As String = PageGrid.CurrentRow.Cells(3).Value & "/" & PageGrid.CurrentRow.Cells(1).Value & ".pdf"
         Dim doc As New Aspose.Pdf.Document(TWaterFile)
         Dim stream As New MemoryStream
         ' Aspose page numbering starts at 1, so this is the first page.

@@ -229,9 +229,9 @@ Partial Public Class Form1
             CmbWaterFontname.Items.Add(Ft.Name)
         Next
 
-        If Dir(AppPath & "\Convert.exe") = "" Then
+        If Dir(AppPath & "/Convert.exe") = "" Then
             On Error Resume Next
-            FileCopy(AppPath & "\Convert.dll", AppPath & "\Convert.exe")
+            FileCopy(AppPath & "/Convert.dll", AppPath & "/Convert.exe")
         End If
         CmbWaterText.SelectedIndex = 0
     End Sub
@@ -292,12 +292,12 @@ Partial Public Class Form1
         Dim MufExt As Boolean = False
         Dim FileNoExt As String, ExtName As String
         If Ext = "*.*" Then
-            fil = Dir(MainDir & "\*.*") '设置查找条件  
+            fil = Dir(MainDir & "/*.*") '设置查找条件  
         ElseIf InStrRev(Ext, ".") <> InStr(Ext, ".") Then
-            fil = Dir(MainDir & "\*.*") '设置查找条件  
+            fil = Dir(MainDir & "/*.*") '设置查找条件  
             MufExt = True
         Else
-            fil = Dir(MainDir & "\" & Ext) '设置查找条件  
+            fil = Dir(MainDir & "/" & Ext) '设置查找条件  
         End If
 
         If fil <> "" And fil <> "." And fil <> ".." Then
@@ -308,7 +308,7 @@ Partial Public Class Form1
                 If MufExt And Ext.Contains(ExtName) Or Not MufExt Then
                     PageGrid.Rows.Add("√")
                     PageGrid.Rows.Item(PageGrid.Rows.Count - 1).Cells(1).Value = FileNoExt
-                    PageGrid.Rows.Item(PageGrid.Rows.Count - 1).Cells(2).Value = Ext
+                    PageGrid.Rows.Item(PageGrid.Rows.Count - 1).Cells(2).Value = ExtName
                     PageGrid.Rows.Item(PageGrid.Rows.Count - 1).Cells(3).Value = LstDirectory
                     LFilesList.Text = LFilesList.Tag & PageGrid.Rows.Count
                 End If

@@ -269,16 +269,16 @@ Partial Public Class Form1
         Dim ImageToPdfConverterProcess As New Process
         ' Each path is quoted so paths with spaces reach Convert.exe as one argument each.
         ImageToPdfConverterProcess.StartInfo.Arguments = """" & InputImageFile & """ """ & OutputPdfFile & """"
-        If Dir(AppPath & "\Convert.exe") = "" Then
+        If Dir(AppPath & "/Convert.exe") = "" Then
             ' From here to the end of the function, runtime errors are skipped, including a failed
             ' copy or a failed Start.
             On Error Resume Next
-            FileCopy(AppPath & "\Convert.dll", AppPath & "\Convert.exe")
+            FileCopy(AppPath & "/Convert.dll", AppPath & "/Convert.exe")
         End If
 
         ImageToPdfConverterProcess.StartInfo.CreateNoWindow = True
         ImageToPdfConverterProcess.StartInfo.WindowStyle = ProcessWindowStyle.Hidden
-        ImageToPdfConverterProcess.StartInfo.FileName = AppPath & "\Convert.exe"
+        ImageToPdfConverterProcess.StartInfo.FileName = AppPath & "/Convert.exe"
         ImageToPdfConverterProcess.Start()
 
         ' This busy-waits with DoEvents until the converter exits or GetPrintingInfos.Abort is

@@ -72,7 +72,7 @@ Partial Public Class Form1
                 ' Goes on only if a folder was chosen.
                 If Dir$(TOutputDir.Text, vbDirectory) = "" Then Exit Sub
             End If
-            NewPdfName = TOutputDir.Text & "\" & TMergePdfName.Text & ".pdf"
+            NewPdfName = TOutputDir.Text & "/" & TMergePdfName.Text & ".pdf"
             If Dir$(NewPdfName) <> "" Then
                 ' vbYesNo with icon flags 32 + 16 = 48 shows Yes/No with the exclamation icon.
                 ResultCode = MsgBox("合并后的Pdf文档保存目录已存在同名文件，是否覆盖？", vbYesNo + vbQuestion + vbCritical, "消息")
@@ -89,7 +89,7 @@ Partial Public Class Form1
             ' leaves 5 GB minus 100 MB for output.
             Dim NewCapacity As Long = di.AvailableFreeSpace - 104857600   '预留100Mb空间
             For Indx = 0 To PageGrid.Rows.Count - 1
-                Path_Old = PageGrid.Rows(Indx).Cells(3).Value & "\" & PageGrid.Rows(Indx).Cells(1).Value & "." & PageGrid.Rows(Indx).Cells(2).Value
+                Path_Old = PageGrid.Rows(Indx).Cells(3).Value & "/" & PageGrid.Rows(Indx).Cells(1).Value & "." & PageGrid.Rows(Indx).Cells(2).Value
                 Dim NewF As New IO.FileInfo(Path_Old)
                 MergeFileSize += NewF.Length
                 If MergeFileSize > NewCapacity Then
@@ -217,7 +217,7 @@ Partial Public Class Form1
         If CmbPdfMergeMode.SelectedIndex = 1 Then
             ' Grid columns are: 3 folder, 1 name without extension, 2 extension, and 4 cached page
             ' count.
-            F = PageGrid.Rows(0).Cells(3).Value & "\" & PageGrid.Rows(0).Cells(1).Value & "." & PageGrid.Rows(0).Cells(2).Value
+            F = PageGrid.Rows(0).Cells(3).Value & "/" & PageGrid.Rows(0).Cells(1).Value & "." & PageGrid.Rows(0).Cells(2).Value
             LastL = FileLen(F)
             PageCount = 0
             If ChPdfMergeFromPics.Checked Then
@@ -225,32 +225,32 @@ Partial Public Class Form1
                 PageGrid.Rows(0).Cells(4).Value = 1
                 If ChEachPicToPdf.Checked Then
                     If ChSaveInsitu.Checked Then
-                        tmpConvertImg = PageGrid.Rows(0).Cells(3).Value & "\" & PageGrid.Rows(0).Cells(1).Value & ".pdf"
+                        tmpConvertImg = PageGrid.Rows(0).Cells(3).Value & "/" & PageGrid.Rows(0).Cells(1).Value & ".pdf"
                     Else
                         If ChKeepDir.Checked Then
                             ' Mid(..., 3) drops the drive letter and colon, so the source tree is
                             ' rebuilt under the output folder. For example, D:\a\b becomes
                             ' Out\a\b.
-                            tmpConvertImg = TOutputDir.Text & "\" & Mid(PageGrid.Rows(0).Cells(3).Value, 3) & "\" & PageGrid.Rows(0).Cells(1).Value & ".pdf"
-                            If Dir$(TOutputDir.Text & "\" & Mid(PageGrid.Rows(0).Cells(3).Value, 3), vbDirectory) = "" Then
+                            tmpConvertImg = TOutputDir.Text & "/" & Mid(PageGrid.Rows(0).Cells(3).Value, 3) & "/" & PageGrid.Rows(0).Cells(1).Value & ".pdf"
+                            If Dir$(TOutputDir.Text & "/" & Mid(PageGrid.Rows(0).Cells(3).Value, 3), vbDirectory) = "" Then
                                 On Error Resume Next
-                                Directory.CreateDirectory(TOutputDir.Text & "\" & Mid(PageGrid.Rows(0).Cells(3).Value, 3))
+                                Directory.CreateDirectory(TOutputDir.Text & "/" & Mid(PageGrid.Rows(0).Cells(3).Value, 3))
                             End If
                         Else
-                            tmpConvertImg = TOutputDir.Text & "\" & PageGrid.Rows(0).Cells(1).Value & ".pdf"
+                            tmpConvertImg = TOutputDir.Text & "/" & PageGrid.Rows(0).Cells(1).Value & ".pdf"
                         End If
                     End If
                 Else
                     ' Tmp.pdf is one scratch file reused by every conversion. Each converted
                     ' result must be loaded before the next conversion overwrites it.
-                    tmpConvertImg = AppPath & "\Tmp.pdf"
+                    tmpConvertImg = AppPath & "/Tmp.pdf"
                 End If
                 ConvertImgToPdf(F, tmpConvertImg)
                 NewDoc = New Aspose.Pdf.Document(tmpConvertImg)
             ElseIf ChPdfImage.Checked Then
                 If PageGrid.Rows(0).Cells(2).Value.ToString.ToLower <> "pdf" Then
-                    ConvertImgToPdf(F, AppPath & "\Tmp.pdf")
-                    NewDoc = New Aspose.Pdf.Document(AppPath & "\Tmp.pdf")
+                    ConvertImgToPdf(F, AppPath & "/Tmp.pdf")
+                    NewDoc = New Aspose.Pdf.Document(AppPath & "/Tmp.pdf")
                 Else
                     NewDoc = New Aspose.Pdf.Document(F)
                 End If
@@ -287,35 +287,35 @@ Partial Public Class Form1
                 PageGrid.Rows(Indx - 1).Selected = False
                 PageGrid.Rows(Indx).Selected = True
                 PageGrid.FirstDisplayedScrollingRowIndex = Indx
-                F = PageGrid.Rows(Indx).Cells(3).Value & "\" & PageGrid.Rows(Indx).Cells(1).Value & "." & PageGrid.Rows(Indx).Cells(2).Value   'F坐标是第NIndx个
+                F = PageGrid.Rows(Indx).Cells(3).Value & "/" & PageGrid.Rows(Indx).Cells(1).Value & "." & PageGrid.Rows(Indx).Cells(2).Value   'F坐标是第NIndx个
                 LastL += FileLen(F)
                 If ChPdfMergeFromPics.Checked Then
                     PageGrid.Rows(Indx).Cells(4).Value = 1
                     PageCount = 1  '第NIndx页
                     If ChEachPicToPdf.Checked Then
                         If ChSaveInsitu.Checked Then
-                            tmpConvertImg = PageGrid.Rows(Indx).Cells(3).Value & "\" & PageGrid.Rows(Indx).Cells(1).Value & ".pdf"
+                            tmpConvertImg = PageGrid.Rows(Indx).Cells(3).Value & "/" & PageGrid.Rows(Indx).Cells(1).Value & ".pdf"
                         Else
                             If ChKeepDir.Checked Then
-                                tmpConvertImg = TOutputDir.Text & "\" & Mid(PageGrid.Rows(Indx).Cells(3).Value, 3) & "\" & PageGrid.Rows(Indx).Cells(1).Value & ".pdf"
-                                If Dir$(TOutputDir.Text & "\" & Mid(PageGrid.Rows(Indx).Cells(3).Value, 3), vbDirectory) = "" Then
+                                tmpConvertImg = TOutputDir.Text & "/" & Mid(PageGrid.Rows(Indx).Cells(3).Value, 3) & "/" & PageGrid.Rows(Indx).Cells(1).Value & ".pdf"
+                                If Dir$(TOutputDir.Text & "/" & Mid(PageGrid.Rows(Indx).Cells(3).Value, 3), vbDirectory) = "" Then
                                     On Error Resume Next
-                                    Directory.CreateDirectory(TOutputDir.Text & "\" & Mid(PageGrid.Rows(Indx).Cells(3).Value, 3))
+                                    Directory.CreateDirectory(TOutputDir.Text & "/" & Mid(PageGrid.Rows(Indx).Cells(3).Value, 3))
                                 End If
                             Else
-                                tmpConvertImg = TOutputDir.Text & "\" & PageGrid.Rows(Indx).Cells(1).Value & ".pdf"
+                                tmpConvertImg = TOutputDir.Text & "/" & PageGrid.Rows(Indx).Cells(1).Value & ".pdf"
                             End If
                         End If
                     Else
-                        tmpConvertImg = AppPath & "\Tmp.pdf"
+                        tmpConvertImg = AppPath & "/Tmp.pdf"
                     End If
                     ConvertImgToPdf(F, tmpConvertImg)
                     SubDoc = New Aspose.Pdf.Document(tmpConvertImg)
                 Else
                     If ChPdfImage.Checked Then
                         If PageGrid.Rows(Indx).Cells(2).Value.ToString.ToLower <> "pdf" Then
-                            ConvertImgToPdf(F, AppPath & "\Tmp.pdf")
-                            SubDoc = New Aspose.Pdf.Document(AppPath & "\Tmp.pdf")
+                            ConvertImgToPdf(F, AppPath & "/Tmp.pdf")
+                            SubDoc = New Aspose.Pdf.Document(AppPath & "/Tmp.pdf")
                         Else
                             SubDoc = New Aspose.Pdf.Document(F)
                             SubDoc.Decrypt()
@@ -354,7 +354,7 @@ Partial Public Class Form1
                     ' after files 3, 6 and 9 as Name-1, Name-2 and Name-3.
                     If OldHPC Mod NMerge.Value = 0 Then
                         LastRc += 1
-                        NewPdfName = TOutputDir.Text & "\" & TMergePdfName.Text & "-" & LastRc & ".pdf"
+                        NewPdfName = TOutputDir.Text & "/" & TMergePdfName.Text & "-" & LastRc & ".pdf"
                         Do
                             On Error Resume Next
                             NewDoc.Save(NewPdfName)
@@ -413,7 +413,7 @@ MergeLoopExit:
                 If NewDoc IsNot Nothing Then '只有NewDoc不为空，才需要保存最后一次的Pdf
                     '满NMerge个的已在上面保存，剩余不足NMerge个的在这里保存
                     LastRc += 1
-                    NewPdfName = TOutputDir.Text & "\" & TMergePdfName.Text & "-" & LastRc & ".pdf"
+                    NewPdfName = TOutputDir.Text & "/" & TMergePdfName.Text & "-" & LastRc & ".pdf"
                     Do
                         On Error Resume Next
                         NewDoc.Save(NewPdfName)
@@ -517,29 +517,29 @@ MergeSaveEnd:
                         NewPdfName = dirs(SubIdx) & ".pdf"
                     ElseIf CmbPdfRenameRule.SelectedIndex = 2 Then
                         If ChPdfMergeFromPics.Checked Then
-                            NewPdfName = CmbAPdfList.Items(Indx) & "\" & System.IO.Path.GetFileNameWithoutExtension(Pics(0)) & ".pdf"
+                            NewPdfName = CmbAPdfList.Items(Indx) & "/" & System.IO.Path.GetFileNameWithoutExtension(Pics(0)) & ".pdf"
                         Else
-                            NewPdfName = CmbAPdfList.Items(Indx) & "\" & System.IO.Path.GetFileName(Pics(0))
+                            NewPdfName = CmbAPdfList.Items(Indx) & "/" & System.IO.Path.GetFileName(Pics(0))
                         End If
                         If Dir$(NewPdfName) <> "" Then
-                            Pos = InStrRev(dirs(SubIdx), "\")  '子目录最后一个\符号之后的部分
-                            NewPdfName = System.IO.Path.GetDirectoryName(NewPdfName) & "\" & System.IO.Path.GetFileNameWithoutExtension(NewPdfName) & "(" & Mid(dirs(SubIdx), Pos + 1) & ").pdf"
+                            Pos = InStrRev(dirs(SubIdx), "/")  '子目录最后一个/符号之后的部分
+                            NewPdfName = System.IO.Path.GetDirectoryName(NewPdfName) & "/" & System.IO.Path.GetFileNameWithoutExtension(NewPdfName) & "(" & Mid(dirs(SubIdx), Pos + 1) & ").pdf"
                         End If
                     ElseIf CmbPdfRenameRule.SelectedIndex = 3 Then
                         If ChSaveInsitu.Checked Then
-                            NewPdfName = dirs(SubIdx) & "\" & TMergePdfName.Text & ".pdf"
+                            NewPdfName = dirs(SubIdx) & "/" & TMergePdfName.Text & ".pdf"
                         Else
                             ' + is evaluated before &, so SubIdx + 1 is added as a number. SubIdx
                             ' 0 gives "-1".
-                            NewPdfName = CmbAPdfList.Items(Indx) & "\" & TMergePdfName.Text & "-" & SubIdx + 1 & ".pdf"
+                            NewPdfName = CmbAPdfList.Items(Indx) & "/" & TMergePdfName.Text & "-" & SubIdx + 1 & ".pdf"
                         End If
                     End If
 
                     If ChPdfMergeFromPics.Checked Then
                         If ChEachPicToPdf.Checked Then
-                            tmpConvertImg = PageGrid.Rows(0).Cells(3).Value & "\" & PageGrid.Rows(0).Cells(1).Value & ".pdf"
+                            tmpConvertImg = PageGrid.Rows(0).Cells(3).Value & "/" & PageGrid.Rows(0).Cells(1).Value & ".pdf"
                         Else
-                            tmpConvertImg = AppPath & "\Tmp.pdf"
+                            tmpConvertImg = AppPath & "/Tmp.pdf"
                         End If
                         ConvertImgToPdf(Pics(0), tmpConvertImg)
                         NewDoc = New Aspose.Pdf.Document(tmpConvertImg)
@@ -551,8 +551,8 @@ MergeSaveEnd:
                         If ChPdfImage.Checked Then
                             Tmp1 = System.IO.Path.GetExtension(Pics(0)).ToLower
                             If Not Tmp1.Contains("pdf") Then
-                                ConvertImgToPdf(Pics(0), AppPath & "\Tmp.pdf")
-                                NewDoc = New Aspose.Pdf.Document(AppPath & "\Tmp.pdf")
+                                ConvertImgToPdf(Pics(0), AppPath & "/Tmp.pdf")
+                                NewDoc = New Aspose.Pdf.Document(AppPath & "/Tmp.pdf")
                             Else
                                 NewDoc = New Aspose.Pdf.Document(Pics(0))
                                 NewDoc.Decrypt()
@@ -576,9 +576,9 @@ MergeSaveEnd:
                         If ChPdfMergeFromPics.Checked Then
                             NewPageC += 1
                             If ChEachPicToPdf.Checked Then
-                                tmpConvertImg = PageGrid.Rows(0).Cells(3).Value & "\" & PageGrid.Rows(0).Cells(1).Value & ".pdf"
+                                tmpConvertImg = PageGrid.Rows(0).Cells(3).Value & "/" & PageGrid.Rows(0).Cells(1).Value & ".pdf"
                             Else
-                                tmpConvertImg = AppPath & "\Tmp.pdf"
+                                tmpConvertImg = AppPath & "/Tmp.pdf"
                             End If
                             ConvertImgToPdf(Pics(SubIndx), tmpConvertImg)
                             SubDoc = New Aspose.Pdf.Document(tmpConvertImg)
@@ -586,8 +586,8 @@ MergeSaveEnd:
                             If ChPdfImage.Checked Then
                                 Dim hj As String = System.IO.Path.GetExtension(Pics(SubIndx)).ToLower
                                 If Not hj.Contains("pdf") Then
-                                    ConvertImgToPdf(Pics(SubIndx), AppPath & "\Tmp.pdf")
-                                    SubDoc = New Aspose.Pdf.Document(AppPath & "\Tmp.pdf")
+                                    ConvertImgToPdf(Pics(SubIndx), AppPath & "/Tmp.pdf")
+                                    SubDoc = New Aspose.Pdf.Document(AppPath & "/Tmp.pdf")
                                 Else
                                     SubDoc = New Aspose.Pdf.Document(Pics(SubIndx))
                                     SubDoc.Decrypt()
@@ -662,14 +662,14 @@ NextMainDir:
             Do
                 MixF = CmbAPdfList.Items(Indx)
                 If ChPdfMergeFromPics.Checked Then
-                    ConvertImgToPdf(MixF, AppPath & "\Tmp.pdf")
-                    MixF = AppPath & "\Tmp.pdf"
+                    ConvertImgToPdf(MixF, AppPath & "/Tmp.pdf")
+                    MixF = AppPath & "/Tmp.pdf"
                 Else
                     If ChPdfImage.Checked Then
                         Tmp1 = System.IO.Path.GetExtension(MixF).ToLower
                         If Not Tmp1.Contains("pdf") Then
-                            ConvertImgToPdf(MixF, AppPath & "\Tmp.pdf")
-                            MixF = AppPath & "\Tmp.pdf"
+                            ConvertImgToPdf(MixF, AppPath & "/Tmp.pdf")
+                            MixF = AppPath & "/Tmp.pdf"
                         End If
                     End If
                 End If
@@ -687,14 +687,14 @@ NextMainDir:
 
                 MixF = CmbBPdfList.Items(Indx)
                 If ChPdfMergeFromPics.Checked Then
-                    ConvertImgToPdf(MixF, AppPath & "\Tmp.pdf")
-                    MixF = AppPath & "\Tmp.pdf"
+                    ConvertImgToPdf(MixF, AppPath & "/Tmp.pdf")
+                    MixF = AppPath & "/Tmp.pdf"
                 Else
                     If ChPdfImage.Checked Then
                         Tmp1 = System.IO.Path.GetExtension(MixF).ToLower
                         If Not Tmp1.Contains("pdf") Then
-                            ConvertImgToPdf(MixF, AppPath & "\Tmp.pdf")
-                            MixF = AppPath & "\Tmp.pdf"
+                            ConvertImgToPdf(MixF, AppPath & "/Tmp.pdf")
+                            MixF = AppPath & "/Tmp.pdf"
                         End If
                     End If
                 End If
@@ -710,14 +710,14 @@ NextMainDir:
                 If ChCPdfList.Checked Then
                     MixF = CmbCPdfList.Items(Indx)
                     If ChPdfMergeFromPics.Checked Then
-                        ConvertImgToPdf(MixF, AppPath & "\Tmp.pdf")
-                        MixF = AppPath & "\Tmp.pdf"
+                        ConvertImgToPdf(MixF, AppPath & "/Tmp.pdf")
+                        MixF = AppPath & "/Tmp.pdf"
                     Else
                         If ChPdfImage.Checked Then
                             Tmp1 = System.IO.Path.GetExtension(MixF).ToLower
                             If Not Tmp1.Contains("pdf") Then
-                                ConvertImgToPdf(MixF, AppPath & "\Tmp.pdf")
-                                MixF = AppPath & "\Tmp.pdf"
+                                ConvertImgToPdf(MixF, AppPath & "/Tmp.pdf")
+                                MixF = AppPath & "/Tmp.pdf"
                             End If
                         End If
                     End If
@@ -731,14 +731,14 @@ NextMainDir:
                     If ChDPdfList.Checked Then
                         MixF = CmbDPdfList.Items(Indx)
                         If ChPdfMergeFromPics.Checked Then
-                            ConvertImgToPdf(MixF, AppPath & "\Tmp.pdf")
-                            MixF = AppPath & "\Tmp.pdf"
+                            ConvertImgToPdf(MixF, AppPath & "/Tmp.pdf")
+                            MixF = AppPath & "/Tmp.pdf"
                         Else
                             If ChPdfImage.Checked Then
                                 Tmp1 = System.IO.Path.GetExtension(MixF).ToLower
                                 If Not Tmp1.Contains("pdf") Then
-                                    ConvertImgToPdf(MixF, AppPath & "\Tmp.pdf")
-                                    MixF = AppPath & "\Tmp.pdf"
+                                    ConvertImgToPdf(MixF, AppPath & "/Tmp.pdf")
+                                    MixF = AppPath & "/Tmp.pdf"
                                 End If
                             End If
                         End If
@@ -751,7 +751,7 @@ NextMainDir:
                         NewDoc.Pages.Add(SubDoc.Pages)
                     End If
                 End If
-                NewPdfName = TOutputDir.Text & "\" & NewPdfName & ".pdf"
+                NewPdfName = TOutputDir.Text & "/" & NewPdfName & ".pdf"
                 Do
                     On Error Resume Next
                     NewDoc.Save(NewPdfName)

@@ -19,7 +19,7 @@ Partial Public Class Form1
             OldPN = CInt(PageGrid.Rows(I).Cells(4).Value)
             ' Path is folder (cell 3) + name without extension (cell 1) + "." + extension without
             ' dot (cell 2), matching how MenuSubAddFiles fills the row.
-            PDFName = PageGrid.Rows(I).Cells(3).Value & "\" & PageGrid.Rows(I).Cells(1).Value & "." & PageGrid.Rows(I).Cells(2).Value
+            PDFName = PageGrid.Rows(I).Cells(3).Value & "/" & PageGrid.Rows(I).Cells(1).Value & "." & PageGrid.Rows(I).Cells(2).Value
             If OldPN = 0 Then
                 ' The document is disposed before the Rename below, so the file is not still open
                 ' when it is renamed.
@@ -34,7 +34,7 @@ Partial Public Class Form1
             On Error Resume Next
             ' Inserts the count before the extension, e.g. "a.pdf" with 12 pages becomes
             ' "a(共12页).pdf".
-            Rename(PDFName, PageGrid.Rows(I).Cells(3).Value & "\" & PageGrid.Rows(I).Cells(1).Value & "(共" & OldPN & "页)." &
+            Rename(PDFName, PageGrid.Rows(I).Cells(3).Value & "/" & PageGrid.Rows(I).Cells(1).Value & "(共" & OldPN & "页)." &
                     PageGrid.Rows(I).Cells(2).Value)
             On Error Resume Next
             ' At I = 0, Rows(I - 1) raises, and only that statement is skipped. The current row is
@@ -93,7 +93,7 @@ Partial Public Class Form1
         If PDFName = "" Then Beep() : Exit Sub
         SetControlsState(True) : Application.DoEvents() : SR = "页数" & vbTab & "文件名" : GetPrintingInfos.Abort = False
         For I = 0 To PageGrid.Rows.Count - 1
-            PDFNam = PageGrid.Rows(I).Cells(3).Value & "\" & PageGrid.Rows(I).Cells(1).Value & "." & PageGrid.Rows(I).Cells(2).Value
+            PDFNam = PageGrid.Rows(I).Cells(3).Value & "/" & PageGrid.Rows(I).Cells(1).Value & "." & PageGrid.Rows(I).Cells(2).Value
             OldPN = 0 : OldPN = CInt(PageGrid.Rows(I).Cells(4).Value)
             If OldPN = 0 Then
                 DocPDF = New Aspose.Pdf.Document(PDFNam) : DocPDF.Decrypt() : OldPN = DocPDF.Pages.Count
@@ -258,7 +258,7 @@ Partial Public Class Form1
         ' closing.
         On Error Resume Next : Kill(通用.AppPath & "\CutMedia32.exe")
         On Error Resume Next : SaveSetting("YCEvtarioTools", "Default", "AppOver", 1)
-        On Error Resume Next : Kill(通用.AppPath & "\Convert.exe") : HasUnload = True
+        On Error Resume Next : Kill(通用.AppPath & "/Convert.exe") : HasUnload = True
         Dim ps As Process()
         ' Background print processes are killed by name so they do not outlive this window.
         ps = Process.GetProcessesByName("YCBackPrint")

@@ -63,7 +63,7 @@ RetryPage:
                     PdfN.Pages.Add(F.Pages(I_PdfPagesToSplit))
                 Else
                     On Error Resume Next
-                    SPdf.Extract(PdfFile, I_PdfPagesToSplit, I_PdfPagesToSplit, SavePath & "\" & FN & "-" & I_PdfPagesToSplit & ".pdf")
+                    SPdf.Extract(PdfFile, I_PdfPagesToSplit, I_PdfPagesToSplit, SavePath & "/" & FN & "-" & I_PdfPagesToSplit & ".pdf")
                 End If
                 SbF += 1
             ElseIf CmbSplitPdf.SelectedIndex = 2 Then
@@ -73,7 +73,7 @@ RetryPage:
                         PdfN.Pages.Add(F.Pages(I_PdfPagesToSplit))
                     Else
                         On Error Resume Next
-                        SPdf.Extract(PdfFile, I_PdfPagesToSplit, I_PdfPagesToSplit, SavePath & "\" & FN & "-" & I_PdfPagesToSplit & ".pdf")
+                        SPdf.Extract(PdfFile, I_PdfPagesToSplit, I_PdfPagesToSplit, SavePath & "/" & FN & "-" & I_PdfPagesToSplit & ".pdf")
                     End If
 
                     SbF += 1
@@ -86,7 +86,7 @@ RetryPage:
                         PdfN.Pages.Add(F.Pages(I_PdfPagesToSplit))
                     Else
                         On Error Resume Next
-                        SPdf.Extract(PdfFile, I_PdfPagesToSplit, I_PdfPagesToSplit, SavePath & "\" & FN & "-" & I_PdfPagesToSplit & ".pdf")
+                        SPdf.Extract(PdfFile, I_PdfPagesToSplit, I_PdfPagesToSplit, SavePath & "/" & FN & "-" & I_PdfPagesToSplit & ".pdf")
                     End If
 
                     SbF += 1
@@ -104,13 +104,13 @@ RetryPage:
                     Next
                 Else
                     On Error Resume Next
-                    SPdf.Extract(PdfFile, I_PdfPagesToSplit, I_PdfPagesToSplit + NPdfSplitN.Value - 1, SavePath & "\" & FN & "-" & I_PdfPagesToSplit & "--" & (I_PdfPagesToSplit + NPdfSplitN.Value - 1) & ".pdf")
+                    SPdf.Extract(PdfFile, I_PdfPagesToSplit, I_PdfPagesToSplit + NPdfSplitN.Value - 1, SavePath & "/" & FN & "-" & I_PdfPagesToSplit & "--" & (I_PdfPagesToSplit + NPdfSplitN.Value - 1) & ".pdf")
                     ' When the chunk cannot be extracted, it is extracted again up to the last
                     ' page and the index is pushed past PageCount so the loop ends; 10 pages
                     ' in chunks of 4 give 1-4, 5-8 and 9-10.
                     If Err.Number <> 0 Then
                         On Error Resume Next
-                        SPdf.Extract(PdfFile, I_PdfPagesToSplit, PageCount, SavePath & "\" & FN & "-" & I_PdfPagesToSplit & "--" & PageCount & ".pdf")
+                        SPdf.Extract(PdfFile, I_PdfPagesToSplit, PageCount, SavePath & "/" & FN & "-" & I_PdfPagesToSplit & "--" & PageCount & ".pdf")
                         I_PdfPagesToSplit = PageCount + 1
                     End If
                 End If
@@ -128,10 +128,10 @@ RetryPage:
                     Next
                 Else
                     On Error Resume Next
-                    SPdf.Extract(PdfFile, I_PdfPagesToSplit, I_PdfPagesToSplit + n - 1, SavePath & "\" & FN & "-" & I_PdfPagesToSplit & "--" & (I_PdfPagesToSplit + n - 1) & ".pdf")
+                    SPdf.Extract(PdfFile, I_PdfPagesToSplit, I_PdfPagesToSplit + n - 1, SavePath & "/" & FN & "-" & I_PdfPagesToSplit & "--" & (I_PdfPagesToSplit + n - 1) & ".pdf")
                     If Err.Number <> 0 Then
                         On Error Resume Next
-                        SPdf.Extract(PdfFile, I_PdfPagesToSplit, PageCount, SavePath & "\" & FN & "-" & I_PdfPagesToSplit & "--" & PageCount & ".pdf")
+                        SPdf.Extract(PdfFile, I_PdfPagesToSplit, PageCount, SavePath & "/" & FN & "-" & I_PdfPagesToSplit & "--" & PageCount & ".pdf")
                         I_PdfPagesToSplit = PageCount + 1
                     End If
                 End If
@@ -156,7 +156,7 @@ RetryPage:
                 If CanSplite And (Not NtB) Then
                     Dim FP As Integer = Val(RG(0)), TP As Integer = Val(RG(1))
                     Dim TmpFile As String
-                    TmpFile = SavePath & "\" & FN & "-" & FP & "--" & TP & ".pdf"
+                    TmpFile = SavePath & "/" & FN & "-" & FP & "--" & TP & ".pdf"
                     On Error Resume Next
                     SPdf.Extract(PdfFile, FP, TP, TmpFile)
                     ' Error 61 is the disk-full error; choosing Cancel (2) stops the loop and
@@ -268,10 +268,10 @@ Ldbj:
                     OpdfD.Pages.Add(KKN.Pages)
                 End If
             Next
-            Pos = InStrRev(SavePath, "\")
+            Pos = InStrRev(SavePath, "/")
             Dim LeftPath As String = Strings.Left(SavePath, Pos)
             On Error Resume Next
-            OpdfD.Save(LeftPath & "\" & FN & ".pdf")
+            OpdfD.Save(LeftPath & "/" & FN & ".pdf")
             OpdfD.Dispose()
             ' The split folder is removed only when ChSaveAs is checked and ChKeepSplit is
             ' not.
@@ -279,24 +279,24 @@ Ldbj:
                 Directory.Delete(SavePath, True)
             End If
         ElseIf CmbSplitPdf.SelectedIndex = 9 Then
-            Pos = InStrRev(SavePath, "\")
+            Pos = InStrRev(SavePath, "/")
             Dim LeftPath As String = Strings.Left(SavePath, Pos)
             ' The gathered pages go to Tmp.pdf under 通用.AppPath and are cut into rows and
             ' columns from there; the count shown is rows times columns.
-            PdfN.Save(通用.AppPath & "\Tmp.pdf")
+            PdfN.Save(通用.AppPath & "/Tmp.pdf")
             PdfN.Dispose()
             PdfN = Nothing
-            SplitPdfByRowCol(通用.AppPath & "\Tmp.pdf", LeftPath & "\" & FN & ".pdf", Pi, NPdfSplitN.Value, NPdfSplitCol.Value)
+            SplitPdfByRowCol(通用.AppPath & "/Tmp.pdf", LeftPath & "/" & FN & ".pdf", Pi, NPdfSplitN.Value, NPdfSplitCol.Value)
             SbF = NPdfSplitN.Value * NPdfSplitCol.Value
             If ChKeepSplit.Checked Then
-                Dim SPdfn As New Aspose.Pdf.Facades.PdfFileEditor, nZPDFt As New Aspose.Pdf.Document((LeftPath & "\" & FN & ".pdf"))
+                Dim SPdfn As New Aspose.Pdf.Facades.PdfFileEditor, nZPDFt As New Aspose.Pdf.Document((LeftPath & "/" & FN & ".pdf"))
                 Dim ZPageCount As Integer = nZPDFt.Pages.Count
                 nZPDFt.Dispose()
                 ' With ChKeepSplit checked, the combined result is split again into one file
                 ' per page in SavePath.
                 For ZPage As Integer = 1 To ZPageCount
                     On Error Resume Next
-                    SPdfn.Extract((LeftPath & "\" & FN & ".pdf"), ZPage, ZPage, SavePath & "\" & FN & "-" & ZPage & ".pdf")
+                    SPdfn.Extract((LeftPath & "/" & FN & ".pdf"), ZPage, ZPage, SavePath & "/" & FN & "-" & ZPage & ".pdf")
                     PageGrid.Rows(Pi).Cells(8).Value = "拆分分割后的子文档中..." & ZPage & "/" & ZPageCount
                     If GetPrintingInfos.Abort Then Exit For
                 Next
