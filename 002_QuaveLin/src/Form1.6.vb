@@ -236,7 +236,7 @@ Partial Public Class Form1
             If .ShowDialog() = Windows.Forms.DialogResult.Cancel Then Exit Sub
             ' Only a non-empty choice is kept. It is stored so the next dialog starts there.
             If .SelectedPath <> "" Then TOutputDir.Text = .SelectedPath : PreFolder = .SelectedPath : _
-                SaveSetting("YCEvtarioTools", "Default", "PreFolder", PreFolder)
+                SaveSetting("TordeLinTools", "Default", "PreFolder", PreFolder)
         End With
     End Sub
 

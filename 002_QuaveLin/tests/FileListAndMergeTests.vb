@@ -18,6 +18,10 @@ Public Class FileListAndMergeTests
         Using w As New QuaveWindow(dir)
             w.Run("MenuSubInputDir_Click")
             Assert.Equal(dir, w.Ctl(Of TextBox)("TInputDir").Text)
+            w.Typed.Enqueue(more)
+            w.Run("MenuSubOutputDir_Click")
+            Assert.Equal(more, w.Ctl(Of TextBox)("TOutputDir").Text)
+            Assert.Equal(more, GetSetting("TordeLinTools", "Default", "PreFolder"))   ' where the next start's dialogs begin
             w.Ctl(Of CheckBox)("ChSubFolder").Checked = True
             w.Run("MenuSubReadFiles_Click")
             Dim rows = Function() w.Grid.Rows.Cast(Of DataGridViewRow)().Select(Function(r) r.Cells(3).Value & "/" & r.Cells(1).Value & "." & r.Cells(2).Value).ToList()

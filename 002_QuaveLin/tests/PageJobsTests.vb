@@ -7,7 +7,8 @@ Imports PdfSharp.Pdf
 ''' <summary>
 ''' QuaveLin's main window built in-process as the non-member start makes it, with a clock that answers the
 ''' modal boxes it opens the way a user would: message boxes (each text kept in Said), file dialogs (the next
-''' name in Typed is typed in and Open/Save clicked) and the folder dialog (OK on the folder it starts in).
+''' name in Typed is typed in and Open/Save clicked) and the folder dialog (the next name in Typed, if any, is
+''' chosen, and OK clicked).
 ''' </summary>
 Friend NotInheritable Class QuaveWindow
     Implements IDisposable
@@ -75,6 +76,7 @@ Friend NotInheritable Class QuaveWindow
                         CType(Field(dialog, "fileNameComboBox"), ComboBox).Text = Typed.Dequeue()
                         CType(Field(dialog, "openSaveButton"), Button).PerformClick()
                     ElseIf TypeOf dialog Is FolderBrowserDialog Then
+                        If Typed.Count > 0 Then CType(dialog, FolderBrowserDialog).SelectedPath = Typed.Dequeue()
                         CType(Field(dialog, "okButton"), Button).PerformClick()
                     End If
             End Select
