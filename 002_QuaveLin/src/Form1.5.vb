@@ -278,7 +278,7 @@ Partial Public Class Form1
                 NewDoc = Nothing
                 NewDoc = New Aspose.Pdf.Document
             End If
-            For Indx = 0 To PageGrid.Rows.Count - 1
+            For Indx = If(ChMergeNAsOne.Checked, 0, 1) To PageGrid.Rows.Count - 1
                 ' Percent done. For example, row index 3 of 10 gives 40.
                 PrintProgressBar.Value = (Indx + 1) / PageGrid.Rows.Count * 100
                 On Error Resume Next

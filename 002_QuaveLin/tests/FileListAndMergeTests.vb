@@ -56,4 +56,52 @@ Public Class FileListAndMergeTests
             Assert.Equal(0, w.Grid.Rows.Count)
         End Using
     End Sub
+
+    Private Shared Sub Merge(w As QuaveWindow, mode As Integer, output As String)
+        w.Ctl(Of ComboBox)("CmbFunction").SelectedIndex = 1
+        w.Ctl(Of ComboBox)("CmbPdfMergeMode").SelectedIndex = mode
+        w.Ctl(Of TextBox)("TOutputDir").Text = output
+    End Sub
+
+    ''' <summary>
+    ''' Merge mode 1: the listed PDFs in list order into one file; a non-member's run stops at row Count\2+1.
+    ''' </summary>
+    <Fact>
+    Public Sub MergeListedPdfs()
+        Dim dir As String = NewFolder(), out As String = NewFolder()
+        Dim files As String() = Enumerable.Range(0, 6).Select(Function(i) MakePdf(dir & "/f" & i & ".pdf", 300 + 10 * i)).ToArray()
+        MakePdf(dir & "/f2.pdf", 320, 325)
+        Using w As New QuaveWindow()
+            Merge(w, 1, out)
+            w.AddFiles(files)
+            w.Ctl(Of TextBox)("TMergePdfName").Text = "all"
+            w.Run("CmdPdfMerge_Click")
+            Assert.Equal({300.0, 310, 320, 325, 330, 340}, Widths(out & "/all.pdf"))
+            ' Every 2 files into one: all-1, all-2, and the rest (row 4, where the run stops) in all-3.
+            w.Ctl(Of CheckBox)("ChMergeNAsOne").Checked = True
+            w.Answer = Function(text, buttons) If(text.Contains("覆盖"), DialogResult.Yes, DialogResult.No)   ' all.pdf is there
+            w.Run("CmdPdfMerge_Click")
+            Assert.Equal({300.0, 310}, Widths(out & "/all-1.pdf"))
+            Assert.Equal({320.0, 325, 330}, Widths(out & "/all-2.pdf"))
+            Assert.Equal({340.0}, Widths(out & "/all-3.pdf"))
+            Assert.False(File.Exists(out & "/all-4.pdf"))
+        End Using
+    End Sub
+
+    ''' <summary>Merge mode 1 from pictures: each picture becomes a page of its own size through Convert.exe.</summary>
+    <Fact>
+    Public Sub MergeListedPictures()
+        Dim dir As String = NewFolder(), out As String = NewFolder()
+        Tool("convert", "-size 200x100 xc:red " & dir & "/p1.jpg")
+        Tool("convert", "-size 150x250 xc:blue " & dir & "/p2.png")
+        Tool("convert", "-size 120x80 xc:green " & dir & "/p3.gif")
+        Using w As New QuaveWindow()
+            Merge(w, 1, out)
+            w.Ctl(Of CheckBox)("ChPdfMergeFromPics").Checked = True
+            w.AddFiles(dir & "/p1.jpg", dir & "/p2.png", dir & "/p3.gif")
+            w.Ctl(Of TextBox)("TMergePdfName").Text = "pics"
+            w.Run("CmdPdfMerge_Click")
+            Assert.Equal({(200.0, 100.0), (150.0, 250.0), (120.0, 80.0)}, Pages(out & "/pics.pdf").Select(Function(p) (p.W, p.H)))
+        End Using
+    End Sub
 End Class

@@ -26,6 +26,11 @@ Friend NotInheritable Class QuaveWindow
         Form = New QuaveLin.Form1()
         Form.Show()
         Application.DoEvents()
+        ' In-process the executable is the test host, so the program's folder (AppPath, where its load copies
+        ' Convert.dll to Convert.exe) is set to the tests' folder, where QuaveLin.exe lies, as its own start makes it.
+        Dim program As String = AppDomain.CurrentDomain.BaseDirectory.TrimEnd("/"c)
+        GetType(QuaveLin.Form1).Assembly.GetType("QuaveLin.通用").GetField("AppPath").SetValue(Nothing, program)
+        If Not File.Exists(program & "/Convert.exe") Then File.Copy(program & "/Convert.dll", program & "/Convert.exe")
         Clock.Start()
     End Sub
 
