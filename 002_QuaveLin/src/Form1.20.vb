@@ -159,9 +159,9 @@ Partial Public Class Form1
 
 
     Private Sub CmbCPdfList_MouseUp(sender As Object, e As MouseEventArgs) Handles CmbCPdfList.MouseUp, CmbDPdfList.MouseUp
-        ' A right-click on either list is handled like a right-click on the PDF button.
+        ' A right-click on either list is handled like a right-click on that list's button.
         If e.Button = Windows.Forms.MouseButtons.Right Then
-            CmdCPdf_MouseUp(sender, e)
+            If sender Is CmbDPdfList Then CmdDPdf_MouseUp(sender, e) Else CmdCPdf_MouseUp(sender, e)
         End If
     End Sub
 

@@ -164,7 +164,7 @@ Partial Public Class Form1
         FileOpen.Multiselect = True
         FileOpen.ShowDialog()
         SetControlsState(True)
-        CmdCPdf.Enabled = False
+        CmdDPdf.Enabled = False
         Dim fn As Long
         For Each itm As String In FileOpen.FileNames
             fn += 1

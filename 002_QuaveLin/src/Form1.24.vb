@@ -451,7 +451,7 @@ Label01:
         If e.Button = Windows.Forms.MouseButtons.Right And CmbDPdfList.Items.Count > 0 Then
             ' OkCancel with DefaultButton2 makes Cancel the default. Only OK (1) clears the list
             ' and resets the counter held in Tag and the caption.
-            ResultCode = MsgBox("清空C列表？", MsgBoxStyle.OkCancel Or MsgBoxStyle.Critical Or MsgBoxStyle.Question Or MsgBoxStyle.DefaultButton2, "消息")
+            ResultCode = MsgBox("清空D列表？", MsgBoxStyle.OkCancel Or MsgBoxStyle.Critical Or MsgBoxStyle.Question Or MsgBoxStyle.DefaultButton2, "消息")
             If ResultCode = 1 Then
 
                 CmbDPdfList.Items.Clear()

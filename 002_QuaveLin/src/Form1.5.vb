@@ -445,7 +445,7 @@ MergeSaveEnd:
             For Indx = 0 To CmbAPdfList.Items.Count - 1
                 If GetPrintingInfos.Abort Then Exit For
                 Dim dirs() As String
-                dirs = IO.Directory.GetDirectories(CmbAPdfList.Items(Indx))
+                dirs = IO.Directory.GetDirectories(CmbAPdfList.Items(Indx)).OrderBy(Function(n) n, StringComparer.OrdinalIgnoreCase).ToArray()
                 ' GetUpperBound(0) is -1 when there are no subfolders, so the inner loop does not
                 ' run.
                 Dim SubDirCounts As Integer = dirs.GetUpperBound(0)
@@ -457,11 +457,11 @@ MergeSaveEnd:
                         ' Pictures are gathered by type in a fixed order (jpg, jpeg, png, gif,
                         ' tif), not by name across types. A three-letter pattern such as "*.tif"
                         ' also matches ".tiff".
-                        Dim fil0 = IO.Directory.GetFiles(dirs(SubIdx), "*.jpg")
-                        Dim fil1 = IO.Directory.GetFiles(dirs(SubIdx), "*.jpeg")
-                        Dim fil2 = IO.Directory.GetFiles(dirs(SubIdx), "*.png")
-                        Dim fil3 = IO.Directory.GetFiles(dirs(SubIdx), "*.gif")
-                        Dim fil4 = IO.Directory.GetFiles(dirs(SubIdx), "*.tif")
+                        Dim fil0 = IO.Directory.GetFiles(dirs(SubIdx), "*.jpg").OrderBy(Function(n) n, StringComparer.OrdinalIgnoreCase).ToArray()
+                        Dim fil1 = IO.Directory.GetFiles(dirs(SubIdx), "*.jpeg").OrderBy(Function(n) n, StringComparer.OrdinalIgnoreCase).ToArray()
+                        Dim fil2 = IO.Directory.GetFiles(dirs(SubIdx), "*.png").OrderBy(Function(n) n, StringComparer.OrdinalIgnoreCase).ToArray()
+                        Dim fil3 = IO.Directory.GetFiles(dirs(SubIdx), "*.gif").OrderBy(Function(n) n, StringComparer.OrdinalIgnoreCase).ToArray()
+                        Dim fil4 = IO.Directory.GetFiles(dirs(SubIdx), "*.tif").OrderBy(Function(n) n, StringComparer.OrdinalIgnoreCase).ToArray()
                         For Each filen In fil0
                             ReDim Preserve Pics(FabNum)
                             Pics(FabNum) = filen
@@ -489,7 +489,7 @@ MergeSaveEnd:
                         Next
                     Else
                         If ChPdfImage.Checked Then
-                            Dim Dirs2 = IO.Directory.GetFiles(dirs(SubIdx))
+                            Dim Dirs2 = IO.Directory.GetFiles(dirs(SubIdx)).OrderBy(Function(n) n, StringComparer.OrdinalIgnoreCase).ToArray()
                             For Each filen In Dirs2
                                 Tmp1 = System.IO.Path.GetExtension(filen).ToLower
                                 ' The extension is looked up inside the joined pattern string.
@@ -502,7 +502,7 @@ MergeSaveEnd:
                                 End If
                             Next
                         Else
-                            Pics = IO.Directory.GetFiles(dirs(SubIdx), "*.pdf")
+                            Pics = IO.Directory.GetFiles(dirs(SubIdx), "*.pdf").OrderBy(Function(n) n, StringComparer.OrdinalIgnoreCase).ToArray()
                         End If
                     End If
                     ' Pics(0) opens the new document and the loop appends from index 1 onward. A

@@ -11,7 +11,7 @@ Public Class FileListAndMergeTests
     Public Sub FileListAndPageCounts()
         Dim dir As String = NewFolder(), more As String = NewFolder()
         MakePdf(dir & "/a.pdf", 300, 310, 320)
-        MakePdf(dir & "/b.pdf", 300, 310, 320, 330, 340)
+        MakePdf(more & "/b.pdf", 300, 310, 320, 330, 340)
         MakePdf(dir & "/sub/c.pdf", 300, 310)
         File.WriteAllText(dir & "/note.txt", "not a pdf")
         MakePdf(more & "/d.pdf", 300)
@@ -25,21 +25,21 @@ Public Class FileListAndMergeTests
             w.Ctl(Of CheckBox)("ChSubFolder").Checked = True
             w.Run("MenuSubReadFiles_Click")
             Dim rows = Function() w.Grid.Rows.Cast(Of DataGridViewRow)().Select(Function(r) r.Cells(3).Value & "/" & r.Cells(1).Value & "." & r.Cells(2).Value).ToList()
-            Assert.Equal({dir & "/a.pdf", dir & "/b.pdf", dir & "/sub/c.pdf"}, rows())
-            w.AddFiles(more & "/d.pdf")
-            Assert.Equal(4, w.Grid.Rows.Count)
+            Assert.Equal({dir & "/a.pdf", dir & "/sub/c.pdf"}, rows())
+            w.AddFiles(more & "/b.pdf", more & "/d.pdf")
+            Assert.Equal({dir & "/a.pdf", dir & "/sub/c.pdf", more & "/b.pdf", more & "/d.pdf"}, rows())
             Assert.Equal("√", w.Grid.Rows(3).Cells(0).Value)
             ' A double-click on the check column's header clears every mark (the rows start checked), a click marks c.
             w.Run("DG_ColumnHeaderMouseDoubleClick", New DataGridViewCellMouseEventArgs(0, -1, 0, 0, New MouseEventArgs(MouseButtons.Left, 2, 0, 0, 0)))
             w.Run("DG_ColumnHeaderMouseDoubleClick", New DataGridViewCellMouseEventArgs(0, -1, 0, 0, New MouseEventArgs(MouseButtons.Left, 2, 0, 0, 0)))
-            w.Run("DG_CellClick", New DataGridViewCellEventArgs(0, 2))
-            Assert.Equal({"", "", "√", ""}, w.Grid.Rows.Cast(Of DataGridViewRow)().Select(Function(r) CStr(r.Cells(0).Value)))
+            w.Run("DG_CellClick", New DataGridViewCellEventArgs(0, 1))
+            Assert.Equal({"", "√", "", ""}, w.Grid.Rows.Cast(Of DataGridViewRow)().Select(Function(r) CStr(r.Cells(0).Value)))
             w.Run("MenuOpsDelFiles_Click")   ' "No": delete the checked rows
-            Assert.Equal({dir & "/a.pdf", dir & "/b.pdf", more & "/d.pdf"}, rows())
+            Assert.Equal({dir & "/a.pdf", more & "/b.pdf", more & "/d.pdf"}, rows())
 
             ' Non-member: the names of the first half of the list (rows 0 and 1 of 3) get their page counts.
             w.Run("MenuOpAddPagesInfo_Click")
-            Assert.True(File.Exists(dir & "/a(共3页).pdf") And File.Exists(dir & "/b(共5页).pdf") And File.Exists(more & "/d.pdf"))
+            Assert.True(File.Exists(dir & "/a(共3页).pdf") And File.Exists(more & "/b(共5页).pdf") And File.Exists(more & "/d.pdf"))
             Assert.False(File.Exists(dir & "/a.pdf"))
             Assert.Contains("共有8页", w.Said.Last())
             Assert.Equal({"3", "5", Nothing}, w.Grid.Rows.Cast(Of DataGridViewRow)().Select(Function(r) r.Cells(4).Value?.ToString()))
@@ -48,7 +48,7 @@ Public Class FileListAndMergeTests
             w.Typed.Enqueue(more & "/pages.txt")
             w.Answer = Function(text, buttons) If(buttons = MessageBoxButtons.YesNoCancel, DialogResult.Cancel, DialogResult.No)
             w.Run("MenuOpSavePages_Click")
-            Assert.Equal({"页数" & vbTab & "文件名", "3" & vbTab & dir & "/a.pdf", "5" & vbTab & dir & "/b.pdf", "总页数" & vbTab & "8"},
+            Assert.Equal({"页数" & vbTab & "文件名", "3" & vbTab & dir & "/a.pdf", "5" & vbTab & more & "/b.pdf", "总页数" & vbTab & "8"},
                          File.ReadAllText(more & "/pages.txt").Split({vbCrLf}, StringSplitOptions.None))
 
             w.Answer = Function(text, buttons) DialogResult.OK
@@ -102,6 +102,63 @@ Public Class FileListAndMergeTests
             w.Ctl(Of TextBox)("TMergePdfName").Text = "pics"
             w.Run("CmdPdfMerge_Click")
             Assert.Equal({(200.0, 100.0), (150.0, 250.0), (120.0, 80.0)}, Pages(out & "/pics.pdf").Select(Function(p) (p.W, p.H)))
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' Merge mode 2: each sub-folder of a main folder from list A into SubFolder.pdf beside it (rule 1), after
+    ''' the disk check reads the folder's size through CreateObject("Scripting.FileSystemObject"). A non-member
+    ''' gets half the files of a folder and half the sub-folders.
+    ''' </summary>
+    <Fact>
+    Public Sub MergeSubFolders()
+        Dim main As String = NewFolder()
+        MakePdf(main & "/s1/x1.pdf", 300) : MakePdf(main & "/s1/x2.pdf", 310, 315) : MakePdf(main & "/s1/x3.pdf", 320)
+        MakePdf(main & "/s2/y1.pdf", 400) : MakePdf(main & "/s2/y2.pdf", 410)
+        MakePdf(main & "/s3/z1.pdf", 500) : MakePdf(main & "/s3/z2.pdf", 510)
+        Using w As New QuaveWindow()
+            Merge(w, 2, NewFolder())
+            w.Typed.Enqueue(main)
+            w.Run("CmdAPdf_Click")
+            w.Run("CmdPdfMerge_Click")
+            Assert.Equal({300.0, 310, 315}, Widths(main & "/s1.pdf"))
+            Assert.Equal({400.0, 410}, Widths(main & "/s2.pdf"))
+            Assert.False(File.Exists(main & "/s3.pdf"))
+            Assert.Contains("共合并生成2个Pdf文件", w.Said.Last())
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' Merge mode 3: the n-th files of lists A, B, C and D into A_B_C_D.pdf, six pairs for a non-member; a
+    ''' right-click on list D clears D alone.
+    ''' </summary>
+    <Fact>
+    Public Sub MergePairsFromLists()
+        Dim dir As String = NewFolder(), out As String = NewFolder()
+        Dim lists As New Dictionary(Of String, String())
+        For Each l As String In {"A", "B", "C", "D"}
+            Dim n As Integer = lists.Count
+            lists(l) = Enumerable.Range(0, 7).Select(Function(i) MakePdf(dir & "/" & l & i & ".pdf", 300 + 100 * n + i)).ToArray()
+        Next
+        Using w As New QuaveWindow()
+            Merge(w, 3, out)
+            w.Ctl(Of CheckBox)("ChCPdfList").Checked = True
+            w.Ctl(Of CheckBox)("ChDPdfList").Checked = True
+            For Each l As String In {"A", "B", "C", "D"}
+                w.Typed.Enqueue(String.Join(" ", lists(l).Select(Function(f) """" & f & """")))
+                w.Run("Cmd" & l & "Pdf_Click")
+            Next
+            Assert.True({"A", "B", "C", "D"}.All(Function(l) w.Ctl(Of Button)("Cmd" & l & "Pdf").Enabled))
+            w.Run("CmdPdfMerge_Click")
+            For i As Integer = 0 To 5
+                Assert.Equal({300.0 + i, 400 + i, 500 + i, 600 + i}, Widths(out & "/A" & i & "_B" & i & "_C" & i & "_D" & i & ".pdf"))
+            Next
+            Assert.Equal(6, Directory.GetFiles(out).Length)
+            w.Answer = Function(text, buttons) DialogResult.OK
+            w.Run("CmbCPdfList_MouseUp", New MouseEventArgs(MouseButtons.Right, 1, 0, 0, 0), w.Ctl(Of ComboBox)("CmbDPdfList"))
+            Assert.Equal("清空D列表？", w.Said.Last())
+            Assert.Equal(0, w.Ctl(Of ComboBox)("CmbDPdfList").Items.Count)
+            Assert.Equal(7, w.Ctl(Of ComboBox)("CmbCPdfList").Items.Count)
         End Using
     End Sub
 End Class

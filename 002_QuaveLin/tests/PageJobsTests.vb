@@ -45,9 +45,9 @@ Friend NotInheritable Class QuaveWindow
     End Property
 
     ''' <summary>Runs one of the window's event handlers (a menu item's or a button's Click) as the event would.</summary>
-    Public Sub Run(handler As String, Optional e As EventArgs = Nothing)
+    Public Sub Run(handler As String, Optional e As EventArgs = Nothing, Optional sender As Object = Nothing)
         Dim m As MethodInfo = GetType(QuaveLin.Form1).GetMethod(handler, BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public)
-        m.Invoke(Form, New Object() {Form, If(e, EventArgs.Empty)})
+        m.Invoke(Form, New Object() {If(sender, Form), If(e, EventArgs.Empty)})
         Application.DoEvents()
     End Sub
 
