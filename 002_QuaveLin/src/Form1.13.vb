@@ -244,7 +244,7 @@ Partial Public Class Form1
                     If CmbPageHandle.SelectedIndex = 2 Or CmbPageHandle.SelectedIndex = 1 And CmbSplitPdf.SelectedIndex = 5 Then
                         '逆向遍历（反向）
                         For j = pagin To 1 Step -1
-                            If CmbPageHandle.SelectedIndex = 1 Then
+                            If CmbPageHandle.SelectedIndex = 2 Then
                                 ' The last two items select by orientation: Count-2 matches
                                 ' landscape (Width > Height), Count-1 matches portrait. Square
                                 ' pages match neither.

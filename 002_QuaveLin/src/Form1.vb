@@ -230,9 +230,6 @@ Partial Public Class Form1
     Private Shared Function RotatePicture(<MarshalAs(UnmanagedType.VBByRefStr)> ByRef PicFileName As String, <MarshalAs(UnmanagedType.VBByRefStr)> ByRef OutFileName As String, ByVal Angle As Integer, ByVal R As Integer, ByVal g As Integer, ByVal b As Integer, Optional ByVal Quality As Integer = 80) As Boolean
     End Function
     <DllImport("ImageHandle.dll", CharSet:=CharSet.Ansi, ExactSpelling:=True, SetLastError:=True)>
-    Private Shared Function DrawPicZone(<MarshalAs(UnmanagedType.VBByRefStr)> ByRef PicFileName As String, <MarshalAs(UnmanagedType.VBByRefStr)> ByRef OutFileName As String, ByVal X As Integer, ByVal Y As Integer, ByVal Width As Integer, ByVal Height As Integer, Optional ByVal Quality As Integer = 80) As Boolean
-    End Function
-    <DllImport("ImageHandle.dll", CharSet:=CharSet.Ansi, ExactSpelling:=True, SetLastError:=True)>
     Private Shared Function MaskCopy(<MarshalAs(UnmanagedType.VBByRefStr)> ByRef mask As String, <MarshalAs(UnmanagedType.VBByRefStr)> ByRef dst As String, ByVal X As Integer, ByVal Y As Integer, Optional ByVal R As Integer = 0, Optional ByVal g As Integer = 0, Optional ByVal b As Integer = 0,
                                 Optional ByVal Alpha As Integer = 50, Optional ByVal beta As Integer = 50) As Boolean
     End Function

@@ -103,16 +103,19 @@ Friend Module PdfFiles
         Return dir
     End Function
 
-    ''' <summary>Writes a PDF whose page i is widths(i) x 400 points with a black band, so each page is known by its width.</summary>
+    ''' <summary>Writes a PDF whose page i is widths(i) x 400 points with a black band (none when the width
+    ''' ends in 5: a blank page), so each page is known by its width.</summary>
     Public Function MakePdf(file As String, ParamArray widths As Integer()) As String
         Directory.CreateDirectory(Path.GetDirectoryName(file))
         Using pdf As New PdfDocument()
             For Each w As Integer In widths
                 Dim page As PdfPage = pdf.AddPage()
                 page.Width = PdfSharp.Drawing.XUnit.FromPoint(w) : page.Height = PdfSharp.Drawing.XUnit.FromPoint(400)
-                Using g As XGraphics = XGraphics.FromPdfPage(page)
-                    g.DrawRectangle(XBrushes.Black, 0, 150, w, 100)
-                End Using
+                If w Mod 10 <> 5 Then
+                    Using g As XGraphics = XGraphics.FromPdfPage(page)
+                        g.DrawRectangle(XBrushes.Black, 0, 150, w, 100)
+                    End Using
+                End If
             Next
             pdf.Save(file)
         End Using
@@ -145,3 +148,40 @@ Friend Module PdfFiles
         End Using
     End Function
 End Module
+
+<Collection("QuaveLin window")>
+Public Class PageJobsTests
+    Private Shared Function Setup(op As Integer, output As String, ParamArray files As String()) As QuaveWindow
+        Dim w As New QuaveWindow()
+        w.Ctl(Of ComboBox)("CmbFunction").SelectedIndex = 3
+        w.Ctl(Of ComboBox)("CmbPageHandle").SelectedIndex = op
+        w.Ctl(Of TextBox)("TOutputDir").Text = output
+        w.AddFiles(files)
+        Return w
+    End Function
+
+    ''' <summary>Extract (1) and delete (2): chosen ranges, blank pages; a non-member's run stops after 6 pages.</summary>
+    <Fact>
+    Public Sub ExtractAndDeletePages()
+        Dim dir As String = NewFolder(), o1 As String = NewFolder(), o2 As String = NewFolder(), o3 As String = NewFolder()
+        Dim doc As String = MakePdf(dir & "/doc.pdf", 300, 310, 320, 330, 345, 350, 360, 370)
+        Using w As QuaveWindow = Setup(1, o1, doc)
+            w.Ctl(Of TextBox)("TPdfToImagesRange").Text = "2-3,6"
+            w.Run("CmdPagesHandle_Click")
+            Assert.Equal({310.0, 320, 350}, Widths(o1 & "/doc.pdf"))
+            w.Ctl(Of TextBox)("TPdfToImagesRange").Text = "1-0"
+            w.Ctl(Of TextBox)("TOutputDir").Text = o2
+            w.Run("CmdPagesHandle_Click")
+            Assert.Equal({300.0, 310, 320, 330, 345, 350}, Widths(o2 & "/doc.pdf"))
+        End Using
+        Using w As QuaveWindow = Setup(2, o3, doc)
+            w.Ctl(Of TextBox)("TPdfToImagesRange").Text = "2-3,6"
+            w.Run("CmdPagesHandle_Click")
+            Assert.Equal({300.0, 330, 345, 360, 370}, Widths(o3 & "/doc.pdf"))
+            w.Ctl(Of ComboBox)("CmbSplitPdf").SelectedIndex = 5   ' blank pages
+            w.Ctl(Of TextBox)("TOutputDir").Text = o1
+            w.Run("CmdPagesHandle_Click")
+            Assert.Equal({300.0, 310, 320, 330, 350, 360, 370}, Widths(o1 & "/doc.pdf"))
+        End Using
+    End Sub
+End Class
