@@ -197,13 +197,13 @@ RetryPage:
                                         If CmbSplitPdf.SelectedIndex = 9 Then
                                             MergeSplitPdf(OpdfD, newDoc.Pages(1), g + 1, NewPdfDoc.Pages(PgIndex).PageInfo.Height)
                                         Else
-                                            ' Pieces after the first go in at position 1, so for
-                                            ' a single page the top band ends up before the
-                                            ' bottom band.
+                                            ' Pieces after the first go in before this page's
+                                            ' earlier pieces, so each page's top band ends up
+                                            ' before its bottom band.
                                             If kk = 0 Then
                                                 OpdfD.Pages.Add(newDoc.Pages(1))
                                             Else
-                                                OpdfD.Pages.Insert(1, newDoc.Pages(1))
+                                                OpdfD.Pages.Insert(OpdfD.Pages.Count - kk + 1, newDoc.Pages(1))
                                             End If
                                         End If
 
@@ -234,6 +234,8 @@ RetryPage:
                         b(i) = TmpFile
                         i += 1
                     End If
+                    ' The range is done once: its other pages would extract and cut it again.
+                    I_PdfPagesToSplit = Val(RG(1))
                 End If
             End If
             Application.DoEvents()

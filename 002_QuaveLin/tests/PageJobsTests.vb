@@ -184,4 +184,33 @@ Public Class PageJobsTests
             Assert.Equal({300.0, 310, 320, 330, 350, 360, 370}, Widths(o1 & "/doc.pdf"))
         End Using
     End Sub
+
+    ''' <summary>
+    ''' Split (3): by ranges, every n pages (the last short group comes from Extract raising), horizontal
+    ''' strips as crop boxes, and rows × columns.
+    ''' </summary>
+    <Fact>
+    Public Sub SplitPages()
+        Dim dir As String = NewFolder(), out As String = NewFolder()
+        Dim doc As String = MakePdf(dir & "/doc.pdf", 300, 310, 320, 330, 340, 350, 360, 370)
+        Using w As QuaveWindow = Setup(3, out, doc)
+            Dim mode As ComboBox = w.Ctl(Of ComboBox)("CmbSplitPdf"), range As TextBox = w.Ctl(Of TextBox)("TPdfToImagesRange"), n As NumericUpDown = w.Ctl(Of NumericUpDown)("NPdfSplitN")
+            range.Text = "1-2,5-6"
+            w.Run("CmdPagesHandle_Click")
+            Assert.Equal({300.0, 310}, Widths(out & "/doc/doc-1--2.pdf"))
+            Assert.Equal({340.0, 350}, Widths(out & "/doc/doc-5--6.pdf"))
+            mode.SelectedIndex = 4 : n.Value = 3
+            w.Run("CmdPagesHandle_Click")
+            Assert.Equal({330.0, 340, 350}, Widths(out & "/doc/doc-4--6.pdf"))
+            Assert.Equal({360.0, 370}, Widths(out & "/doc/doc-7--8.pdf"))
+            mode.SelectedIndex = 7 : n.Value = 1 : range.Text = "1-2"
+            w.Run("CmdPagesHandle_Click")
+            Assert.Equal({(300.0, "0.00 200.00 300.00 400.00"), (300.0, "0.00 0.00 300.00 200.00"), (310.0, "0.00 200.00 310.00 400.00"), (310.0, "0.00 0.00 310.00 200.00")},
+                         Pages(out & "/doc.pdf").Select(Function(p) (p.W, p.Crop)))
+            mode.SelectedIndex = 9 : n.Value = 2 : w.Ctl(Of NumericUpDown)("NPdfSplitCol").Value = 2 : range.Text = "3"
+            w.Run("CmdPagesHandle_Click")
+            Assert.Equal({"0.00 200.00 160.00 400.00", "160.00 200.00 320.00 400.00", "0.00 0.00 160.00 200.00", "160.00 0.00 320.00 200.00"},
+                         Pages(out & "/doc.pdf").Select(Function(p) p.Crop))
+        End Using
+    End Sub
 End Class
