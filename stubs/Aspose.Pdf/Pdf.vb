@@ -297,7 +297,12 @@ Namespace Global.Aspose.Pdf
                 Return ToRect(If(PdfPage.HasCropBox, PdfPage.CropBox, PdfPage.MediaBox))
             End Get
             Set(value As Rectangle)
-                Live().CropBox = ToPdfRect(value)
+                ' A crop box reaching outside the media box would be cut by it, so the media box grows to take it in.
+                Dim pp As PdfPage = Live(), m As PdfRectangle = pp.MediaBox
+                If value.LLX < m.X1 OrElse value.LLY < m.Y1 OrElse value.URX > m.X2 OrElse value.URY > m.Y2 Then
+                    pp.MediaBox = New PdfRectangle(New XPoint(Math.Min(m.X1, value.LLX), Math.Min(m.Y1, value.LLY)), New XPoint(Math.Max(m.X2, value.URX), Math.Max(m.Y2, value.URY)))
+                End If
+                pp.CropBox = ToPdfRect(value)
             End Set
         End Property
         Public Property MediaBox As Rectangle
