@@ -141,10 +141,10 @@ Partial Public Class Form1
             If Not (SrcPdfPathStart = 1 And SrcPdfPathEnd = SrcPdfPathCount) Then
                 Dim srcPdfPage As Integer = SrcPdfPathCount
 
-                ' Pages are deleted from the last page down, so deleting one never renumbers the
-                ' pages still to be visited.
+                ' Pages outside the chosen range are deleted from the last page down, so deleting one
+                ' never renumbers the pages still to be visited.
                 For srcPage = srcPdfPage To 1 Step -1
-                    If srcPage >= SrcPdfPathStart And srcPage <= SrcPdfPathEnd Then
+                    If srcPage < SrcPdfPathStart Or srcPage > SrcPdfPathEnd Then
                         On Error Resume Next
                         SrcPdfPath.Pages.Delete(srcPage)
                     End If

@@ -213,4 +213,41 @@ Public Class PageJobsTests
                          Pages(out & "/doc.pdf").Select(Function(p) p.Crop))
         End Using
     End Sub
+
+    ''' <summary>
+    ''' Insert (4), replace (5) and copy (6): the chosen pages 2-3 of a source file go in front of the pages,
+    ''' after each page (half the pages for a non-member) and in place of pages 5-6; pages are doubled, or a
+    ''' range copied to the end.
+    ''' </summary>
+    <Fact>
+    Public Sub InsertReplaceAndCopyPages()
+        Dim dir As String = NewFolder(), out As String = NewFolder()
+        Dim doc As String = MakePdf(dir & "/doc.pdf", 300, 310, 320, 330, 340, 350)
+        Dim src As String = MakePdf(dir & "/src.pdf", 500, 510, 520, 530)
+        Using w As QuaveWindow = Setup(4, out, doc)
+            w.Typed.Enqueue(src)
+            w.Run("LScrPdfFrom_DoubleClick")
+            w.Ctl(Of NumericUpDown)("NPdfInsertStart").Value = 2 : w.Ctl(Of NumericUpDown)("NPdfInsertEnd").Value = 3
+            w.Ctl(Of ComboBox)("CmbPdfInsert").SelectedIndex = 1
+            w.Run("CmdPagesHandle_Click")
+            Assert.Equal({510.0, 520, 300, 310, 320, 330, 340, 350}, Widths(out & "/doc.pdf"))
+            w.Ctl(Of ComboBox)("CmbPdfInsert").SelectedIndex = 4
+            w.Run("CmdPagesHandle_Click")
+            Assert.Equal({300.0, 310, 320, 510, 520, 330, 510, 520, 340, 510, 520, 350, 510, 520}, Widths(out & "/doc.pdf"))
+
+            w.Ctl(Of ComboBox)("CmbPageHandle").SelectedIndex = 5
+            w.Ctl(Of NumericUpDown)("NPdfInsertStart").Value = 2 : w.Ctl(Of NumericUpDown)("NPdfInsertEnd").Value = 3
+            w.Ctl(Of TextBox)("TPdfToImagesRange").Text = "5-6"
+            w.Run("CmdPagesHandle_Click")
+            Assert.Equal({300.0, 310, 320, 330, 510, 520}, Widths(out & "/doc.pdf"))
+
+            w.Ctl(Of ComboBox)("CmbPageHandle").SelectedIndex = 6
+            w.Run("CmdPagesHandle_Click")
+            Assert.Equal({300.0, 310, 310, 320, 320, 330, 330, 340, 340, 350, 350}, Widths(out & "/doc.pdf"))
+            w.Ctl(Of ComboBox)("CmbPageCopy").SelectedIndex = 1
+            w.Ctl(Of TextBox)("TPdfToImagesRange").Text = "2+3+2+0"
+            w.Run("CmdPagesHandle_Click")
+            Assert.Equal({300.0, 310, 320, 330, 340, 350, 310, 320, 310, 320}, Widths(out & "/doc.pdf"))
+        End Using
+    End Sub
 End Class
