@@ -557,7 +557,7 @@ Partial Public Class Form1
                                     End If
                                 Case 8, 9 '隔右 奇数个页面
                                     If j Mod 2 = 1 Then
-                                        If CmbPdfPageRotate.SelectedIndex = 6 Then
+                                        If CmbPdfPageRotate.SelectedIndex = 8 Then
                                             MyPDF.Pages(j).Rotate = Aspose.Pdf.Rotation.on270
                                         Else
                                             MyPDF.Pages(j).Rotate = Aspose.Pdf.Rotation.on90

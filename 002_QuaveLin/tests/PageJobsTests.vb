@@ -30,7 +30,7 @@ Friend NotInheritable Class QuaveWindow
         ' Convert.dll to Convert.exe) is set to the tests' folder, where QuaveLin.exe lies, as its own start makes it.
         Dim program As String = AppDomain.CurrentDomain.BaseDirectory.TrimEnd("/"c)
         GetType(QuaveLin.Form1).Assembly.GetType("QuaveLin.通用").GetField("AppPath").SetValue(Nothing, program)
-        If Not File.Exists(program & "/Convert.exe") Then File.Copy(program & "/Convert.dll", program & "/Convert.exe")
+        File.Copy(program & "/Convert.dll", program & "/Convert.exe", True)
         Clock.Start()
     End Sub
 
@@ -248,6 +248,37 @@ Public Class PageJobsTests
             w.Ctl(Of TextBox)("TPdfToImagesRange").Text = "2+3+2+0"
             w.Run("CmdPagesHandle_Click")
             Assert.Equal({300.0, 310, 320, 330, 340, 350, 310, 320, 310, 320}, Widths(out & "/doc.pdf"))
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' Rotate (7): odd pages one way, all pages the other, and any angle by drawing each page turned (half the
+    ''' pages for a non-member); the angle box shows the turned first page as a preview.
+    ''' </summary>
+    <Fact>
+    Public Sub RotatePages()
+        Dim dir As String = NewFolder(), out As String = NewFolder()
+        Dim doc As String = MakePdf(dir & "/doc.pdf", 300, 310, 320, 330)
+        Using w As QuaveWindow = Setup(7, out, doc)
+            Dim mode As ComboBox = w.Ctl(Of ComboBox)("CmbPdfPageRotate")
+            mode.SelectedIndex = 8
+            w.Run("CmdPagesHandle_Click")
+            Assert.Equal({270, 0, 270, 0}, Pages(out & "/doc/doc.pdf").Select(Function(p) p.Rot))
+            mode.SelectedIndex = 9
+            w.Run("CmdPagesHandle_Click")
+            Assert.Equal({90, 0, 90, 0}, Pages(out & "/doc/doc.pdf").Select(Function(p) p.Rot))
+            mode.SelectedIndex = 1
+            w.Run("CmdPagesHandle_Click")
+            Assert.Equal({90, 90, 90, 0}, Pages(out & "/doc/doc.pdf").Select(Function(p) p.Rot))
+
+            w.Answer = Function(text, buttons) If(text.Contains("仍然启用本模式吗"), DialogResult.Yes, DialogResult.No)
+            w.Ctl(Of CheckBox)("ChRotateAnyAngle").Checked = True
+            w.Ctl(Of NumericUpDown)("NPdfPageRotate").Value = 30
+            Dim preview As PictureBox = w.Ctl(Of PictureBox)("PicPre")
+            Assert.True(preview.Visible)
+            Assert.Equal(New Drawing.Size(460, 496), preview.Image.Size)   ' 300 x 400 turned 30 degrees
+            w.Run("CmdPagesHandle_Click")
+            Assert.Equal({(690.0, 745.0, 0), (703.0, 752.0, 0), (716.0, 760.0, 0)}, Pages(out & "/doc/doc.pdf").Select(Function(p) (p.W, p.H, p.Rot)))
         End Using
     End Sub
 End Class
