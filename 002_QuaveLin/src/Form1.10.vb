@@ -234,7 +234,8 @@ Partial Public Class Form1
                     img.Dispose() : img = Nothing
                 Else
                     If CmbSplitPdf.SelectedIndex >= 5 Then
-                        img.Dispose() : img = Nothing
+                        ' The tiles are cut from the page picture, so they take its size.
+                        W = img.Width : H = img.Height : img.Dispose() : img = Nothing
                         Dim OutFile As String = SavePath & "/" & PdfName & "-" & i & SaveExt
                         ' Splitting runs only if the page image was actually saved.
                         If Dir(OutFile) <> "" Then

@@ -281,4 +281,42 @@ Public Class PageJobsTests
             Assert.Equal({(690.0, 745.0, 0), (703.0, 752.0, 0), (716.0, 760.0, 0)}, Pages(out & "/doc/doc.pdf").Select(Function(p) (p.W, p.H, p.Rot)))
         End Using
     End Sub
+
+    ''' <summary>
+    ''' To images (0): every page a picture at 1.5 times its size; trimmed to the drawn part and merged back
+    ''' into a PDF; a range of pages cut into 2 x 2 tiles. A non-member gets half the pages.
+    ''' </summary>
+    <Fact>
+    Public Sub PagesToImages()
+        Dim dir As String = NewFolder(), out As String = NewFolder()
+        Dim doc As String = MakePdf(dir & "/doc.pdf", 300, 310, 320, 330)
+        Dim size = Function(f As String)
+                       Using b As New Drawing.Bitmap(f)
+                           Return b.Size
+                       End Using
+                   End Function
+        Using w As QuaveWindow = Setup(0, out, doc)
+            w.Run("CmdPagesHandle_Click")
+            Assert.Equal({"doc-1.jpg", "doc-2.jpg", "doc-3.jpg"}, Directory.GetFiles(out & "/doc").Select(Function(f) Path.GetFileName(f)).OrderBy(Function(f) f))
+            Assert.Equal(New Drawing.Size(465, 600), size(out & "/doc/doc-2.jpg"))
+
+            w.Ctl(Of ComboBox)("CmbPdfToImageType").SelectedIndex = 1   ' png
+            w.Ctl(Of CheckBox)("ChAutoTrim").Checked = True
+            w.Ctl(Of CheckBox)("ChTrimAndMerger").Checked = True
+            w.Run("CmdPagesHandle_Click")
+            Assert.Equal(New Drawing.Size(465, 150), size(out & "/doc/doc-2.png"))
+            Assert.Equal({(450.0, 150.0), (465.0, 150.0), (480.0, 150.0)}, Pages(out & "/doc.pdf").Select(Function(p) (p.W, p.H)))
+
+            w.Ctl(Of CheckBox)("ChAutoTrim").Checked = False
+            w.Ctl(Of CheckBox)("ChPdfToImagesAll").Checked = False
+            w.Ctl(Of ComboBox)("CmbSplitPdf").SelectedIndex = 7
+            w.Ctl(Of NumericUpDown)("NPdfSplitN").Value = 1 : w.Ctl(Of NumericUpDown)("NPdfSplitCol").Value = 1
+            w.Ctl(Of TextBox)("TPdfToImagesRange").Text = "4"
+            w.Run("CmdPagesHandle_Click")
+            For Each tile As String In {"1×1", "1×2", "2×1", "2×2"}
+                Assert.Equal(New Drawing.Size(248, 300), size(out & "/doc/doc-4-(" & tile & ").png"))
+            Next
+            Assert.False(File.Exists(out & "/doc/doc-4.png"))
+        End Using
+    End Sub
 End Class
