@@ -4,6 +4,10 @@ Imports System.Text.RegularExpressions
 Imports PdfSharp.Drawing
 Imports PdfSharp.Pdf
 
+' The windows share QuaveLin's module state, and Mono's printer list (read by every window's load) is not safe
+' across threads, so the tests run one at a time.
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
 ''' <summary>
 ''' QuaveLin's main window built in-process as the non-member start makes it, with a clock that answers the
 ''' modal boxes it opens the way a user would: message boxes (each text kept in Said), file dialogs (the next
