@@ -160,7 +160,7 @@ Public Class Form2
             Exit Sub
         End If
         SrcF = IO.Path.GetFileName(LSrcPdf.Text)
-        DestF = LSaveAsDir.Text & "\" & SrcF
+        DestF = LSaveAsDir.Text & "/" & SrcF
         OK = True
         CmdPdfFile.Enabled = False
         CmdSaveAs.Enabled = False
@@ -374,7 +374,7 @@ Public Class Form2
                         Shell("notepad.exe """ & LFromTxt.Text & """", AppWinStyle.NormalFocus)
                     Else
                         Dim F1 As String
-                        F1 = IO.Path.GetDirectoryName(DestF) & "\我的查找替换对.txt"
+                        F1 = IO.Path.GetDirectoryName(DestF) & "/我的查找替换对.txt"
                         IO.File.WriteAllText(F1, SPListOld, System.Text.Encoding.Default)
                         TPairList.Text = SPListOld
                         MsgBox("处理完毕！所给定的源Txt文档中缺失" & Insert & "个商品，请查看最新版的Txt源文件！", vbInformation Or vbOKOnly, "消息")
