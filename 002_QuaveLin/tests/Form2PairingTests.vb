@@ -122,4 +122,27 @@ Public Class Form2PairingTests
         Assert.Equal("red gadget" & vbTab & "red gadget" & vbCrLf & "blue widget" & vbTab & "蓝色小部件" & vbCrLf & "green lamp" & vbTab & "绿灯", File.ReadAllText(pairs))
         Assert.Contains(said, Function(s) s.Contains("缺失1个商品"))
     End Sub
+
+    ''' <summary>
+    ''' Pairs typed in the text box: names with no pair go, before the list, to 我的查找替换对.txt in the output folder.
+    ''' A non-member's run stops after page 4, so of six pages only 1 and 3 are stamped and only 2 and 4 deleted.
+    ''' </summary>
+    <Fact>
+    Public Sub PairsFromTextBoxWriteMissingNamesToTheOutputFolderAndTheTrialStampsPages1And3Only()
+        Dim dir As String = NewFolder()
+        Dim src As String = MakeOrders(Path.Combine(dir, "orders.pdf"), ("Blue Widget", 3), ("Red Gadget", 2), ("Green Lamp", 5))
+        Dim pairs As String = "blue widget、蓝色小部件" & vbCrLf & "green lamp、绿灯" & vbCrLf & "old lamp、旧灯" & vbCrLf & "tea cup、茶杯"
+        RunMode8(Sub(f2)
+                     Find(Of Label)(f2, "LSrcPdf").Text = src
+                     Find(Of Label)(f2, "LSaveAsDir").Text = Path.Combine(dir, "out")
+                     Find(Of RadioButton)(f2, "RFromTextBox").Checked = True
+                     Find(Of TextBox)(f2, "TPairList").Text = pairs
+                 End Sub)
+        Dim dest As String = Path.Combine(dir, "out", "orders.pdf")
+        Assert.Matches("Pages:\s+4\n", Tool("pdfinfo", """" & dest & """"))
+        Assert.Matches("Label 3\s+red gadget\*2", Tool("pdftotext", "-f 2 -l 2 -layout """ & dest & """ -"))
+        Assert.Equal("Label 5", Tool("pdftotext", "-f 3 -l 3 """ & dest & """ -").Trim())
+        Assert.Matches("Qty Total: 5\s+Green Lamp", Tool("pdftotext", "-f 4 -l 4 -layout """ & dest & """ -"))
+        Assert.Equal("red gadget、red gadget" & vbCrLf & pairs, File.ReadAllText(Path.Combine(dir, "out", "我的查找替换对.txt")))
+    End Sub
 End Class
