@@ -8,6 +8,7 @@ Imports PdfSharp.Pdf
 ''' filled in and run; every message box is answered (No to the sign-in, OK otherwise) and its text kept, then the
 ''' window is closed and the main window comes back.
 ''' </summary>
+<Collection("QuaveLin window")>
 Public Class Form2PairingTests
     Private Shared Function Find(Of T As Control)(f As Form, name As String) As T
         Return CType(f.Controls.Find(name, True)(0), T)
@@ -70,9 +71,9 @@ Public Class Form2PairingTests
                                        Find(Of Button)(f2, "CmdDo").PerformClick()
                                        f2.Close()
                                    End Sub
+            answer.Start() : drive.Start()
             f.Show()
             Application.DoEvents()
-            answer.Start() : drive.Start()
             Find(Of ComboBox)(f, "CmbFunction").SelectedIndex = 8
             Assert.True(started)
             Assert.True(f.Visible)
