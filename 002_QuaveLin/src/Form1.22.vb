@@ -152,7 +152,7 @@ Partial Public Class Form1
 
             ' Cells 3, 1 and 2 hold the folder, base name and extension. For example, "C:\Docs",
             ' "a", "pdf" give "C:\Docs\a.pdf".
-            PdfPath = PageGrid.Rows(i1).Cells(3).Value & "\" & PageGrid.Rows(i1).Cells(1).Value & "." & PageGrid.Rows(i1).Cells(2).Value
+            PdfPath = PageGrid.Rows(i1).Cells(3).Value & "/" & PageGrid.Rows(i1).Cells(1).Value & "." & PageGrid.Rows(i1).Cells(2).Value
 
             PdfPages = New Aspose.Pdf.Document(PdfPath)
             ' Decrypt removes the document's encryption so its pages can be changed and saved.
@@ -164,7 +164,7 @@ Partial Public Class Form1
                     Suc = True
                     ' Template outputs go to a folder named after the source file inside the
                     ' output directory. Suc switches the per-entry save and status on.
-                    FilePath = TOutputDir.Text & "\" & PageGrid.Rows(i1).Cells(1).Value
+                    FilePath = TOutputDir.Text & "/" & PageGrid.Rows(i1).Cells(1).Value
                     On Error Resume Next
                     Directory.CreateDirectory(FilePath)
                     TempPages = PdfPages
@@ -173,11 +173,11 @@ Partial Public Class Form1
                 If CmbPdfWaters.SelectedIndex = 7 Then '图片水印模式
                     ' Mode 7 looks for a file with the same base name as the PDF in the same
                     ' folder. It takes the first one whose extension appears in the image list.
-                    FileName = Dir(PageGrid.Rows(i1).Cells(3).Value & "\" & PageGrid.Rows(i1).Cells(1).Value & ".*", FileAttribute.Normal)
+                    FileName = Dir(PageGrid.Rows(i1).Cells(3).Value & "/" & PageGrid.Rows(i1).Cells(1).Value & ".*", FileAttribute.Normal)
                     Do
                         FileType = Path.GetExtension(FileName).ToLower
                         If ".bmp .png .jpg .jpeg .gif .tif .tiff".Contains(FileType) Then
-                            FileName = PageGrid.Rows(i1).Cells(3).Value & "\" & FileName
+                            FileName = PageGrid.Rows(i1).Cells(3).Value & "/" & FileName
                             Exit Do
                         End If
                         FileName = Dir()
@@ -288,14 +288,14 @@ Partial Public Class Form1
                             TextStamp.Opacity = CDec(NSYOpacity.Value) / 100
                             TextStamp.RotateAngle = NRotateAngle.Value
                             TextStamp.Background = Not ChSYTextOnly.Checked
-                            PdfDemoPath = FilePath & "\" & CmbPdfPairedWater.Items.Item(i).ToString & ".pdf"
+                            PdfDemoPath = FilePath & "/" & CmbPdfPairedWater.Items.Item(i).ToString & ".pdf"
                             i = i + 1
                         Case 6
                             ' Mode 6 writes each paired image to a separate PDF named after the
                             ' image file without its extension.
                             ImageStamp = New Aspose.Pdf.ImageStamp(CmbPdfPairedWater.Items.Item(i).ToString)
                             Dim tfn As String = Path.GetFileNameWithoutExtension(CmbPdfPairedWater.Items.Item(i).ToString)
-                            PdfDemoPath = FilePath & "\" & tfn & ".pdf"
+                            PdfDemoPath = FilePath & "/" & tfn & ".pdf"
                             ImageStamp.Background = True
                             ImageStamp.Opacity = CDec(NSYOpacity.Value) / 100
                             ImageStamp.RotateAngle = NRotateAngle.Value
@@ -834,10 +834,10 @@ Partial Public Class Form1
                                 For Each stmInfo In StampInfos
                                     Facades.DeleteStampById(stmInfo.StampId)
                                 Next
-                                Facades.Save(AppPath & "\Tmp.pdf")
+                                Facades.Save(AppPath & "/Tmp.pdf")
                                 Facades.Dispose()
                                 Facades = Nothing
-                                TempSave = New Aspose.Pdf.Document(AppPath & "\Tmp.pdf")
+                                TempSave = New Aspose.Pdf.Document(AppPath & "/Tmp.pdf")
                                 PdfPages.Pages.Delete(i2)
                                 PdfPages.Pages.Insert(i2, TempSave.Pages(1))
 
@@ -866,10 +866,10 @@ Partial Public Class Form1
                                 For Each stmInfo In StampInfos
                                     If stmInfo.Text = "" Then Facades.DeleteStampById(stmInfo.StampId)
                                 Next
-                                Facades.Save(AppPath & "\Tmp.pdf")
+                                Facades.Save(AppPath & "/Tmp.pdf")
                                 Facades.Dispose()
                                 Facades = Nothing
-                                TempSave = New Aspose.Pdf.Document(AppPath & "\Tmp.pdf")
+                                TempSave = New Aspose.Pdf.Document(AppPath & "/Tmp.pdf")
                                 PdfPages.Pages.Delete(i2)
                                 PdfPages.Pages.Insert(i2, TempSave.Pages(1))
 
@@ -895,10 +895,10 @@ Partial Public Class Form1
                                 For Each stmInfo In StampInfos
                                     If stmInfo.Text <> "" Then Facades.DeleteStampById(stmInfo.StampId)
                                 Next
-                                Facades.Save(AppPath & "\Tmp.pdf")
+                                Facades.Save(AppPath & "/Tmp.pdf")
                                 Facades.Dispose()
                                 Facades = Nothing
-                                TempSave = New Aspose.Pdf.Document(AppPath & "\Tmp.pdf")
+                                TempSave = New Aspose.Pdf.Document(AppPath & "/Tmp.pdf")
                                 PdfPages.Pages.Delete(i2)
                                 PdfPages.Pages.Insert(i2, TempSave.Pages(1))
 
@@ -928,10 +928,10 @@ Partial Public Class Form1
                                 For Each stmInfo In StampInfos
                                     If stmInfo.Rectangle.LLY > TempSave.Pages(1).PageInfo.Height - 100 Then Facades.DeleteStampById(stmInfo.StampId)
                                 Next
-                                Facades.Save(AppPath & "\Tmp.pdf")
+                                Facades.Save(AppPath & "/Tmp.pdf")
                                 Facades.Dispose()
                                 Facades = Nothing
-                                TempSave = New Aspose.Pdf.Document(AppPath & "\Tmp.pdf")
+                                TempSave = New Aspose.Pdf.Document(AppPath & "/Tmp.pdf")
                                 PdfPages.Pages.Delete(i2)
                                 PdfPages.Pages.Insert(i2, TempSave.Pages(1))
 
@@ -958,10 +958,10 @@ Partial Public Class Form1
                                 For Each stmInfo In StampInfos
                                     If stmInfo.Rectangle.LLY < 100 Then Facades.DeleteStampById(stmInfo.StampId)
                                 Next
-                                Facades.Save(AppPath & "\Tmp.pdf")
+                                Facades.Save(AppPath & "/Tmp.pdf")
                                 Facades.Dispose()
                                 Facades = Nothing
-                                TempSave = New Aspose.Pdf.Document(AppPath & "\Tmp.pdf")
+                                TempSave = New Aspose.Pdf.Document(AppPath & "/Tmp.pdf")
                                 PdfPages.Pages.Delete(i2)
                                 PdfPages.Pages.Insert(i2, TempSave.Pages(1))
 
@@ -1009,10 +1009,10 @@ Partial Public Class Form1
 
                                     If stmInfo.Text = TDelWaterText.Text Then Facades.DeleteStampById(stmInfo.StampId)
                                 Next
-                                Facades.Save(AppPath & "\Tmp.pdf")
+                                Facades.Save(AppPath & "/Tmp.pdf")
                                 Facades.Dispose()
                                 Facades = Nothing
-                                TempSave = New Aspose.Pdf.Document(AppPath & "\Tmp.pdf")
+                                TempSave = New Aspose.Pdf.Document(AppPath & "/Tmp.pdf")
                                 PdfPages.Pages.Delete(i2)
                                 PdfPages.Pages.Insert(i2, TempSave.Pages(1))
 
@@ -1098,11 +1098,11 @@ Partial Public Class Form1
                                 For Each stmInfo In StampInfos
                                     If stmInfo.Rectangle.LLY > TempSave.Pages(1).PageInfo.Height - 100 Or stmInfo.Rectangle.LLY < 100 Then Facades.DeleteStampById(stmInfo.StampId)
                                 Next
-                                Facades.Save(AppPath & "\Tmp.pdf")
+                                Facades.Save(AppPath & "/Tmp.pdf")
 
                                 Facades.Dispose()
                                 Facades = Nothing
-                                TempSave = New Aspose.Pdf.Document(AppPath & "\Tmp.pdf")
+                                TempSave = New Aspose.Pdf.Document(AppPath & "/Tmp.pdf")
                                 PdfPages.Pages.Delete(i2)
                                 PdfPages.Pages.Insert(i2, TempSave.Pages(1))
 
@@ -1128,7 +1128,7 @@ Partial Public Class Form1
                 Else
                     SavePath = TOutputDir.Text
                     On Error Resume Next
-                    PdfPages.Save(TOutputDir.Text & "\" & PageGrid.Rows(i1).Cells(1).Value & ".pdf")
+                    PdfPages.Save(TOutputDir.Text & "/" & PageGrid.Rows(i1).Cells(1).Value & ".pdf")
                 End If
                 If Err.Number = 61 And GetPrintingInfos.Abort = False Then
                     ResultCode = MsgBox(SavePath.Substring(0, 1) & "盘空间不足，请释放磁盘空间后重试保存！", MsgBoxStyle.Exclamation + MsgBoxStyle.RetryCancel, "消息")

@@ -65,7 +65,7 @@ Partial Public Class Form1
             ' From here on errors are skipped, e.g. when no grid row is current, so the handler
             ' still reaches the resets at the end.
             On Error Resume Next
-            Dim tfn As String = PageGrid.CurrentRow.Cells(3).Value & "\" & PageGrid.CurrentRow.Cells(1).Value & "." & PageGrid.CurrentRow.Cells(2).Value
+            Dim tfn As String = PageGrid.CurrentRow.Cells(3).Value & "/" & PageGrid.CurrentRow.Cells(1).Value & "." & PageGrid.CurrentRow.Cells(2).Value
             Select Case CmbWaterText.SelectedIndex
                 Case 0
                     tWText = "机密"
@@ -195,7 +195,7 @@ Partial Public Class Form1
         LWaterPre.Text = TDelWaterText.Text
         CmdWaterPre.Enabled = False
 
-        Dim ifn As String = PageGrid.CurrentRow.Cells(3).Value & "\" & PageGrid.CurrentRow.Cells(1).Value & ".pdf"
+        Dim ifn As String = PageGrid.CurrentRow.Cells(3).Value & "/" & PageGrid.CurrentRow.Cells(1).Value & ".pdf"
         Dim doc As New Aspose.Pdf.Document(ifn)
 
         Dim cpg As Integer
@@ -382,7 +382,7 @@ Partial Public Class Form1
             MenuSubAddFiles_Click(sender, e)
         Else
             CmdPickImg.Enabled = False
-            Dim ifn As String = PageGrid.CurrentRow.Cells(3).Value & "\" & PageGrid.CurrentRow.Cells(1).Value & "." & PageGrid.CurrentRow.Cells(2).Value
+            Dim ifn As String = PageGrid.CurrentRow.Cells(3).Value & "/" & PageGrid.CurrentRow.Cells(1).Value & "." & PageGrid.CurrentRow.Cells(2).Value
             Dim doc As New Aspose.Pdf.Document(ifn)
             Dim cpg As Integer
             Dim tt As Integer = doc.Pages.Count
@@ -391,7 +391,7 @@ Partial Public Class Form1
             ' Errors are skipped so that a failed folder creation or image save does not end the
             ' pick.
             On Error Resume Next
-            Directory.CreateDirectory(AppPath & "\DelPics")
+            Directory.CreateDirectory(AppPath & "/DelPics")
             Dim imgPlacementAbsorber As New Aspose.Pdf.ImagePlacementAbsorber()
             imgPlacementAbsorber.Visit(doc.Pages(cpg))
             ' cpg now counts images on the page. Image n is saved as n.jpg, and its rectangle is
@@ -400,7 +400,7 @@ Partial Public Class Form1
             Dim tPos As String = ""
             For Each placement As Aspose.Pdf.ImagePlacement In imgPlacementAbsorber.ImagePlacements
                 cpg += 1
-                Dim fs As New FileStream(AppPath & "\" & cpg & ".jpg", FileMode.Create)
+                Dim fs As New FileStream(AppPath & "/" & cpg & ".jpg", FileMode.Create)
                 placement.Save(fs)
                 fs.Close()
                 ' The rectangle is stored as LLX,LLY,URX,URY with each value truncated to a whole

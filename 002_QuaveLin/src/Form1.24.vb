@@ -186,7 +186,7 @@ Partial Public Class Form1
         On Error Resume Next
         ' Preview files are named by the 1-based list index in AppPath. If loading fails,
         ' Err.Number is nonzero and the preview stays hidden.
-        PicPre.Image = Image.FromFile(AppPath & "\" & (CmbDelPicIndex.SelectedIndex + 1) & ".jpg")
+        PicPre.Image = Image.FromFile(AppPath & "/" & (CmbDelPicIndex.SelectedIndex + 1) & ".jpg")
         If Err.Number = 0 Then PicPre.Visible = True
     End Sub
 
