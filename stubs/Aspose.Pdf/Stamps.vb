@@ -29,12 +29,15 @@ Namespace Global.Aspose.Pdf
             stream.Elements(Facades.PdfContentEditor.StampKey) = info
         End Sub
 
-        ''' <summary>Opens XGraphics on the page, turned by RotateAngle about the centre of the box (x, yTop, w, h) in XGraphics' top-down coordinates.</summary>
+        ''' <summary>Opens XGraphics on the page, turned by RotateAngle about the centre of the box (x, yTop, w, h) in XGraphics' top-down coordinates;
+        ''' the turned box's bounding box has its lower-left corner at XIndent, YIndent.</summary>
         Friend Function Open(page As Page, w As Double, h As Double, ByRef x As Double, ByRef yTop As Double) As XGraphics
             Dim pp As PdfPage = page.Live()
             Dim gfx As XGraphics = XGraphics.FromPdfPage(pp, If(Background, XGraphicsPdfPageOptions.Prepend, XGraphicsPdfPageOptions.Append))
-            x = XIndent
-            yTop = gfx.PageSize.Height - YIndent - h
+            Dim a As Double = RotateAngle * Math.PI / 180
+            Dim turnedW As Double = Math.Abs(w * Math.Cos(a)) + Math.Abs(h * Math.Sin(a)), turnedH As Double = Math.Abs(w * Math.Sin(a)) + Math.Abs(h * Math.Cos(a))
+            x = XIndent + (turnedW - w) / 2
+            yTop = gfx.PageSize.Height - YIndent - turnedH + (turnedH - h) / 2
             If RotateAngle <> 0 Then gfx.RotateAtTransform(-RotateAngle, New XPoint(x + w / 2, yTop + h / 2))
             Return gfx
         End Function
