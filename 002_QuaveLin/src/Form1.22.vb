@@ -150,8 +150,8 @@ Partial Public Class Form1
             PageGrid.FirstDisplayedScrollingRowIndex = i1
 
 
-            ' Cells 3, 1 and 2 hold the folder, base name and extension. For example, "C:\Docs",
-            ' "a", "pdf" give "C:\Docs\a.pdf".
+            ' Cells 3, 1 and 2 hold the folder, base name and extension. For example, "/docs",
+            ' "a", "pdf" give "/docs/a.pdf".
             PdfPath = PageGrid.Rows(i1).Cells(3).Value & "/" & PageGrid.Rows(i1).Cells(1).Value & "." & PageGrid.Rows(i1).Cells(2).Value
 
             PdfPages = New Aspose.Pdf.Document(PdfPath)
