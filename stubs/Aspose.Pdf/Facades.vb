@@ -74,7 +74,8 @@ Namespace Global.Aspose.Pdf.Facades
         End Function
 
         ' Deletes the stamps with this id from every page. A stamp's stream is emptied but for the q and Q that PDFsharp put
-        ' around earlier content, so the page's graphics states stay balanced, and a space (PDFsharp compresses an empty stream to a broken one).
+        ' around earlier content, so the page's graphics states stay balanced, and a space (PDFsharp writes an empty stream
+        ' as a broken flate stream).
         Public Sub DeleteStampById(stampId As Integer)
             Dim pdf As PdfDocument = _doc.Live()
             For Each pp As PdfPage In pdf.Pages
