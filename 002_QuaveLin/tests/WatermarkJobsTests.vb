@@ -154,11 +154,10 @@ Public Class WatermarkJobsTests
         End Using
     End Sub
 
-    ''' <summary>A picture of one colour, w x h pixels at 72 dpi (so as many points).</summary>
+    ''' <summary>A picture of one colour, w x h pixels.</summary>
     Private Function MakePicture(name As String, w As Integer, h As Integer, c As Color) As String
         Dim file As String = Path.Combine(Work, name)
         Using bmp As New Bitmap(w, h)
-            bmp.SetResolution(72, 72)
             Using g As Graphics = Graphics.FromImage(bmp)
                 g.Clear(c)
             End Using
