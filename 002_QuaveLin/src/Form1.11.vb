@@ -101,32 +101,32 @@ Partial Public Class Form1
         ' The merge menu stays hidden, with Tag 0, until this run yields media again.
         MenuOpMergerMedia.Visible = False : MenuOpMergerMedia.Tag = 0
 
-        If ChDrawAudios.Checked And ChMergeAfter.Checked And Dir(通用.AppPath & "\CutMedia32.exe", vbNormal) = "" Then
+        If ChDrawAudios.Checked And ChMergeAfter.Checked And Dir(通用.AppPath & "/CutMedia32.exe", vbNormal) = "" Then
             On Error Resume Next
-            FileCopy(通用.AppPath & "\CutMedia32.dll", 通用.AppPath & "\CutMedia32.exe")
+            FileCopy(通用.AppPath & "/CutMedia32.dll", 通用.AppPath & "/CutMedia32.exe")
         End If
 
         Dim AnnotFilter As String = ""
 
-        ' Preset 7 builds one combined pattern from the digits in the selected item's text. Each
-        ' digit adds one alternative, and every alternative after the e-mail one is prefixed with
-        ' "|".
+        ' Preset 7 builds one combined pattern from the numbers chosen in the pattern box (e.g.
+        ' "2|3|4"). Each number adds one alternative, joined by "|".
         If ChDrawData.Checked And CmbDataPattern.SelectedIndex = 7 Then
-            If CmbDataPattern.Text.Contains(2) Then
+            If TDrawDataPattern.Text.Contains(2) Then
                 AnnotFilter = "\b[A-Za-z0-9._%+-]+@[A-Za-z0-9.-]+\.[A-Z|a-z]{2,}\b|\w+([-+.]\w+)*@\w+([-.]\w+)* .w+([-.]\w+)*"
             End If
-            If CmbDataPattern.Text.Contains(6) Then
+            If TDrawDataPattern.Text.Contains(6) Then
                 AnnotFilter = AnnotFilter & "|[1-9][0-9]{16}[0-9X]"
             End If
-            If CmbDataPattern.Text.Contains(5) Then
+            If TDrawDataPattern.Text.Contains(5) Then
                 AnnotFilter = AnnotFilter & "|(qq|QQ|扣扣)?\d{5,13}"
             End If
-            If CmbDataPattern.Text.Contains(4) Then
+            If TDrawDataPattern.Text.Contains(4) Then
                 AnnotFilter = AnnotFilter & "|\d{10,}|\d{10}|0\d{2}([\- ])?\d{8}|0\d{3}([\- ])?\d{7,8}|0\d{9,10}"
             End If
-            If CmbDataPattern.Text.Contains(7) Then
+            If TDrawDataPattern.Text.Contains(7) Then
                 AnnotFilter = AnnotFilter & "|(https\:\/\/|http\:\/\/|ftp\:\/\/)?([a-zA-Z0-9]+)\.([a-zA-Z0-9]+)(\.[a-zA-Z0-9]+)?(\/[^\s\,，；; ]+)?"
             End If
+            If AnnotFilter.StartsWith("|") Then AnnotFilter = Mid(AnnotFilter, 2)
         Else
             ' For any other preset, or when no data is extracted, the text box content is used as
             ' the pattern unchanged.
@@ -146,32 +146,32 @@ Partial Public Class Form1
             CN7 = 0
 
             ' Cell 3 is the folder, cell 1 the base name and cell 2 the extension.
-            SRC = PageGrid.Rows(N).Cells(3).Value & "\" & PageGrid.Rows(N).Cells(1).Value & "." & PageGrid.Rows(N).Cells(2).Value 'Pdf文档源
+            SRC = PageGrid.Rows(N).Cells(3).Value & "/" & PageGrid.Rows(N).Cells(1).Value & "." & PageGrid.Rows(N).Cells(2).Value 'Pdf文档源
 
             If ChMergeAfter.Checked And ChDrawAudios.Checked Then ListBox1.Items.Clear()
 
             If ChSaveInSameFold.Checked Then
                 ' Each PDF gets a subfolder named after its base name, either beside the source or
                 ' under the chosen output folder.
-                OutputDir = PageGrid.Rows(N).Cells(3).Value & "\" & PageGrid.Rows(N).Cells(1).Value & "\"
+                OutputDir = PageGrid.Rows(N).Cells(3).Value & "/" & PageGrid.Rows(N).Cells(1).Value & "/"
             Else
-                OutputDir = TOutputDir.Text & "\" & PageGrid.Rows(N).Cells(1).Value & "\"
+                OutputDir = TOutputDir.Text & "/" & PageGrid.Rows(N).Cells(1).Value & "/"
             End If
 
             '在每个Pdf文档目录下新建资源目录：
             If ChDrawAudios.Checked Then
                 ' Folders are deleted and recreated so files from an earlier run do not mix in.
                 ' Manual Acrobat mode only writes audio, so it recreates just the audio folder.
-                On Error Resume Next : IO.Directory.Delete(OutputDir & "提取的音频集\", True)
-                On Error Resume Next : IO.Directory.CreateDirectory(OutputDir & "提取的音频集\")
+                On Error Resume Next : IO.Directory.Delete(OutputDir & "提取的音频集/", True)
+                On Error Resume Next : IO.Directory.CreateDirectory(OutputDir & "提取的音频集/")
             End If
             If ChDrawVideos.Checked And Not ChMamalDrawByAdobe.Checked Then
-                On Error Resume Next : IO.Directory.Delete(OutputDir & "提取的视频集\", True)
-                On Error Resume Next : IO.Directory.CreateDirectory(OutputDir & "提取的视频集\")
+                On Error Resume Next : IO.Directory.Delete(OutputDir & "提取的视频集/", True)
+                On Error Resume Next : IO.Directory.CreateDirectory(OutputDir & "提取的视频集/")
             End If
             If ChDrawPics.Checked And Not ChMamalDrawByAdobe.Checked Then
-                On Error Resume Next : IO.Directory.Delete(OutputDir & "提取的图片集\", True)
-                On Error Resume Next : IO.Directory.CreateDirectory(OutputDir & "提取的图片集\")
+                On Error Resume Next : IO.Directory.Delete(OutputDir & "提取的图片集/", True)
+                On Error Resume Next : IO.Directory.CreateDirectory(OutputDir & "提取的图片集/")
             End If
 
             ' The document is decrypted before any pages or embedded files are read.
@@ -276,7 +276,7 @@ Partial Public Class Form1
 
                         If F2 <> "" Then TP = TP & F2 & vbCrLf
                         If F2 <> "" Then
-                            F1 = OutputDir & "提取的音频集\" & Format(CN6 + 1, "0000") & AF
+                            F1 = OutputDir & "提取的音频集/" & Format(CN6 + 1, "0000") & AF
 
                             FileCopy(SD & "\" & F2, F1) : CN6 += 1
 
@@ -326,11 +326,11 @@ Partial Public Class Form1
 
                                 Select Case CmbDrawRenameMode.SelectedIndex
                                     Case 0 '按页码和页内序号命名
-                                        F1 = OutputDir & "提取的图片集\第" & CN7 & "页的第" & Format(M + 1, "0000") & "." & CmbDrawAsImgType.Text
+                                        F1 = OutputDir & "提取的图片集/第" & CN7 & "页的第" & Format(M + 1, "0000") & "." & CmbDrawAsImgType.Text
                                     Case 1 '按序号命名
-                                        F1 = OutputDir & "提取的图片集\" & Format(M + 1, "0000") & "." & CmbDrawAsImgType.Text
+                                        F1 = OutputDir & "提取的图片集/" & Format(M + 1, "0000") & "." & CmbDrawAsImgType.Text
                                     Case 2 '按页码、序号和页面位置命名
-                                        F1 = OutputDir & "提取的图片集\第" & CN7 & "页_" & Format(M + 1, "0000") & "_(" & YQ & "%," & XQ & "%)." & CmbDrawAsImgType.Text
+                                        F1 = OutputDir & "提取的图片集/第" & CN7 & "页_" & Format(M + 1, "0000") & "_(" & YQ & "%," & XQ & "%)." & CmbDrawAsImgType.Text
                                 End Select
 
                                 Dim FS As FileStream = New FileStream(F1, FileMode.Create) : Img.Save(FS)
@@ -484,6 +484,7 @@ Partial Public Class Form1
                                     End If
                                 End If
                                 If Cf Or Mf Then
+                                    CX1 += 1
 
                                     ANNX = IO.Path.GetExtension(ANC.Name)
 
@@ -498,25 +499,25 @@ Partial Public Class Form1
                                             ' "mp4".
                                             If PageGrid.Rows(N).Cells(5).Value = "" Then PageGrid.Rows(N).Cells(5).Value = Mid(ANNX, 2) & "|" & OutputDir
                                             Select Case CmbDrawRenameMode.SelectedIndex
-                                                Case 0 : F1 = OutputDir & "提取的视频集\" & IO.Path.GetFileName(ANC.Name)
-                                                Case 1 : F1 = OutputDir & "提取的视频集\" & Format(CN4 + 1, "0000") & ANNX
+                                                Case 0 : F1 = OutputDir & "提取的视频集/" & IO.Path.GetFileName(ANC.Name)
+                                                Case 1 : F1 = OutputDir & "提取的视频集/" & Format(CN4 + 1, "0000") & ANNX
                                                 Case 2
                                                     WiC = Doc2.Pages(1).PageInfo.Width : HgC = Doc2.Pages(1).PageInfo.Height
 
                                                     XQ = ANC.Rect.LLX / WiC * 100 : YQ = (HgC - ANC.Rect.LLY) / HgC * 100
-                                                    F1 = OutputDir & "提取的视频集\第" & PageData & "页_" & Format(CN4 + 1, "0000") & "(" & YQ & "%," & XQ & "%)" & ANNX
+                                                    F1 = OutputDir & "提取的视频集/第" & PageData & "页_" & Format(CN4 + 1, "0000") & "(" & YQ & "%," & XQ & "%)" & ANNX
                                             End Select
                                         Else
                                             If PageGrid.Rows(N).Cells(6).Value = "" Then PageGrid.Rows(N).Cells(6).Value = Mid(ANNX, 2) & "|" & OutputDir
 
                                             Select Case CmbDrawRenameMode.SelectedIndex
-                                                Case 0 : F1 = OutputDir & "提取的音频集\" & IO.Path.GetFileName(ANC.Name)
-                                                Case 1 : F1 = OutputDir & "提取的音频集\" & Format(CN6 + 1, "0000") & ANNX
+                                                Case 0 : F1 = OutputDir & "提取的音频集/" & IO.Path.GetFileName(ANC.Name)
+                                                Case 1 : F1 = OutputDir & "提取的音频集/" & Format(CN6 + 1, "0000") & ANNX
                                                 Case 2
                                                     WiC = Doc2.Pages(1).PageInfo.Width : HgC = Doc2.Pages(1).PageInfo.Height
 
                                                     XQ = ANC.Rect.LLX / WiC * 100 : YQ = (HgC - ANC.Rect.LLY) / HgC * 100
-                                                    F1 = OutputDir & "提取的音频集\第" & PageData & "页_" & Format(CN6 + 1, "0000") & "(" & YQ & "%," & XQ & "%)" & ANNX
+                                                    F1 = OutputDir & "提取的音频集/第" & PageData & "页_" & Format(CN6 + 1, "0000") & "(" & YQ & "%," & XQ & "%)" & ANNX
                                             End Select
                                         End If
 
@@ -570,13 +571,13 @@ Partial Public Class Form1
                                         If PageGrid.Rows(N).Cells(6).Value = "" Then PageGrid.Rows(N).Cells(6).Value = Mid(ANNX, 2) & "|" & OutputDir
 
                                         Select Case CmbDrawRenameMode.SelectedIndex
-                                            Case 0 : F1 = OutputDir & "提取的音频集\" & IO.Path.GetFileName(ANC.Name)
-                                            Case 1 : F1 = OutputDir & "提取的音频集\" & Format(CN6 + 1, "0000") & ANNX
+                                            Case 0 : F1 = OutputDir & "提取的音频集/" & IO.Path.GetFileName(ANC.Name)
+                                            Case 1 : F1 = OutputDir & "提取的音频集/" & Format(CN6 + 1, "0000") & ANNX
                                             Case 2
                                                 WiC = Doc2.Pages(1).PageInfo.Width : HgC = Doc2.Pages(1).PageInfo.Height
 
                                                 XQ = RRect.LLX / WiC * 100 : YQ = (HgC - RRect.LLY) / HgC * 100
-                                                F1 = OutputDir & "提取的音频集\第" & PageData & "页_ " & Format(CN6 + 1, "0000") & "(" & YQ & "%," & XQ & "%)" & ANNX
+                                                F1 = OutputDir & "提取的音频集/第" & PageData & "页_ " & Format(CN6 + 1, "0000") & "(" & YQ & "%," & XQ & "%)" & ANNX
                                         End Select
 
                                         Dim RMS As New MemoryStream
@@ -610,13 +611,13 @@ Partial Public Class Form1
                                         If PageGrid.Rows(N).Cells(6).Value = "" Then PageGrid.Rows(N).Cells(6).Value = Mid(ANNX, 2) & "|" & OutputDir
 
                                         Select Case CmbDrawRenameMode.SelectedIndex
-                                            Case 0 : F1 = OutputDir & "提取的音频集\" & IO.Path.GetFileName(MCD.Data.Name)
-                                            Case 1 : F1 = OutputDir & "提取的音频集\" & Format(CN6 + 1, "0000") & ANNX
+                                            Case 0 : F1 = OutputDir & "提取的音频集/" & IO.Path.GetFileName(MCD.Data.Name)
+                                            Case 1 : F1 = OutputDir & "提取的音频集/" & Format(CN6 + 1, "0000") & ANNX
                                             Case 2
                                                 WiC = Doc2.Pages(1).PageInfo.Width : HgC = Doc2.Pages(1).PageInfo.Height
 
                                                 XQ = SRect.LLX / WiC * 100 : YQ = (HgC - SRect.LLY) / HgC * 100
-                                                F1 = OutputDir & "提取的音频集\第" & PageData & "页_" & Format(CN6 + 1, "0000") & "(" & XQ & "%," & YQ & "%)" & ANNX
+                                                F1 = OutputDir & "提取的音频集/第" & PageData & "页_" & Format(CN6 + 1, "0000") & "(" & XQ & "%," & YQ & "%)" & ANNX
                                         End Select
 
                                         Dim SFS As New FileStream(F1, FileMode.CreateNew)
@@ -674,15 +675,15 @@ Partial Public Class Form1
                     ' The merged file takes the extension of the first listed clip.
                     AD = IO.Path.GetExtension(ListBox1.Items(0))
 
-                    Dim MuF_ As String = AppPath & "\MyMute" & AD
+                    Dim MuF_ As String = AppPath & "/MyMute" & AD
                     ' "0" means no silence clip is made or inserted. Example: "2.5" gives a
                     ' 2.5-second clip.
                     Dim MoS_ As String = Val(CmbMuteTime.Text)
 
                     ' The silence clip is the first MoS_ seconds of Mute.mp3.
-                    TP = "-ss 0 -t " & MoS_ & " -i " & """" & 通用.AppPath & "\Mute.mp3" & """" & " -y -q:a 0 """ & MuF_ & """"
+                    TP = "-ss 0 -t " & MoS_ & " -i " & """" & 通用.AppPath & "/Mute.mp3" & """" & " -y -q:a 0 """ & MuF_ & """"
 
-                    Dim MuteX As New Process : MuteX.StartInfo.WindowStyle = ProcessWindowStyle.Hidden : MuteX.StartInfo.Arguments = TP : MuteX.StartInfo.CreateNoWindow = True : MuteX.StartInfo.FileName = 通用.AppPath & "\CutMedia32.exe"
+                    Dim MuteX As New Process : MuteX.StartInfo.WindowStyle = ProcessWindowStyle.Hidden : MuteX.StartInfo.Arguments = TP : MuteX.StartInfo.CreateNoWindow = True : MuteX.StartInfo.FileName = 通用.AppPath & "/CutMedia32.exe"
 
                     If Not MoS_ = "0" Then
                         MuteX.Start()
@@ -697,16 +698,16 @@ Partial Public Class Form1
                         MS_T = MS_T & "file '" & ListBox1.Items(N4) & "'" & vbCrLf : If ChInsertMute.Checked And Not MoS_ = "0" Then MS_T = MS_T & "file '" & MuF_ & "'" & vbCrLf
                     Next
 
-                    System.IO.File.WriteAllText(AppPath & "\List.txt", MS_T)
+                    System.IO.File.WriteAllText(AppPath & "/List.txt", MS_T)
                     AF = IO.Path.GetDirectoryName(F1)
 
                     ' The merged file sits beside the per-PDF folder. Example:
                     ' "D:\Out\Report\提取的音频集\0003.mp3" gives "D:\Out\Report(合并的音频).mp3".
-                    AF = Replace(AF, "\提取的音频集", "(合并的音频)") & AD
+                    AF = Replace(AF, "/提取的音频集", "(合并的音频)") & AD
 
-                    TP = "-f concat -i """ & 通用.AppPath & "\List.txt"" -c copy -y -q:a 0 """ & AF & """"
+                    TP = "-f concat -safe 0 -i """ & 通用.AppPath & "/List.txt"" -c copy -y -q:a 0 """ & AF & """"
 
-                    MuteX.StartInfo.WindowStyle = ProcessWindowStyle.Hidden : MuteX.StartInfo.Arguments = TP : MuteX.StartInfo.CreateNoWindow = True : MuteX.StartInfo.FileName = 通用.AppPath & "\CutMedia32.exe"
+                    MuteX.StartInfo.WindowStyle = ProcessWindowStyle.Hidden : MuteX.StartInfo.Arguments = TP : MuteX.StartInfo.CreateNoWindow = True : MuteX.StartInfo.FileName = 通用.AppPath & "/CutMedia32.exe"
 
                     MuteX.Start() : MB = 0 : MS_T = PageGrid.Rows(N).Cells(8).Value
                     Do
@@ -733,15 +734,15 @@ Partial Public Class Form1
             ' A full-width colon is used because ":" is not allowed in Windows file names.
             F1 = Year(Now) & "-" & Month(Now) & "-" & DateAndTime.Day(Now) & " " & Hour(Now) & "：" & Minute(Now)
 
-            数据输出目录 = TOutputDir.Text & "\我的提取(" & F1 & ").xlsx"
+            数据输出目录 = TOutputDir.Text & "/我的提取(" & F1 & ").xls"
 
-            F1 = TOutputDir.Text & "\我的提取(" & F1 & ").txt"
+            F1 = TOutputDir.Text & "/我的提取(" & F1 & ").txt"
             ' Encoding.Default writes in the system ANSI code page.
             On Error Resume Next : IO.File.WriteAllText(F1, 数据提取行, System.Text.Encoding.Default)
 
             If ChSaveAsXls.Checked Then
 
-                ' Only the name changes, so the .xlsx still holds tab-separated text. If renaming
+                ' Only the name changes: Excel opens the tab-separated text as an .xls. If renaming
                 ' fails, F1 keeps the .txt path.
                 On Error Resume Next : Rename(F1, 数据输出目录)
 
@@ -758,7 +759,7 @@ Partial Public Class Form1
             If ChDrawData.Checked Then
                 Shell("explorer.exe /select," & F1, AppWinStyle.NormalFocus)
             ElseIf WithData > 1 Then
-                Src_dir = PageGrid.Rows(N).Cells(3).Value & "\" & PageGrid.Rows(N).Cells(1).Value
+                Src_dir = PageGrid.Rows(N).Cells(3).Value & "/" & PageGrid.Rows(N).Cells(1).Value
                 If ChDrawAudios.Checked And ChMergeAfter.Checked And ChMergeAndDel.Checked Then
                     If ChSaveInSameFold.Checked Then
                         Shell("explorer.exe /select," & AF, AppWinStyle.NormalFocus)
@@ -805,7 +806,7 @@ Partial Public Class Form1
 
         SetControlsState(False) : ChSaveAs.Enabled = True : MenuNextFile.Visible = False : MenuDel.Visible = False
         If ChDrawAudios.Checked And ChMergeAfter.Checked Then
-            On Error Resume Next : Kill(通用.AppPath & "\CutMedia32.exe")
+            On Error Resume Next : Kill(通用.AppPath & "/CutMedia32.exe")
         End If
     End Sub
 

@@ -203,15 +203,15 @@ Partial Public Class Form1
                 ResultCode = InStr(FileName, "|")
                 MedType = Microsoft.VisualBasic.Left(FileName, ResultCode - 1)
                 TFile = Path.GetDirectoryName(Mid(FileName, ResultCode + 1))
-                FileName = Dir(TFile & "\提取的音频集\*." & MedType)
+                FileName = Dir(TFile & "/提取的音频集/*." & MedType)
                 If FileName = "" Then
-                    TFile = Replace(TFile, "\提取的音频集\", "\", 1, 1)
-                    FileName = Dir(TFile & "\*." & MedType)
+                    TFile = Replace(TFile, "/提取的音频集/", "/", 1, 1)
+                    FileName = Dir(TFile & "/*." & MedType)
                 End If
                 If FileName <> "" And FileName <> "." And FileName <> ".." Then
                     ListBox1.Items.Clear()
                     Do While FileName <> ""
-                        ListBox1.Items.Add(TFile & "\提取的音频集\" & FileName)
+                        ListBox1.Items.Add(TFile & "/提取的音频集/" & FileName)
                         ListBox1.SelectedIndex = ListBox1.Items.Count - 1
                         ' Dir() with no argument continues the last pattern and returns "" when no
                         ' files are left.

@@ -60,9 +60,9 @@ Partial Public Class Form1
     End Sub
 
     Private Sub MenuOpMergerMedia_Click(sender As Object, e As EventArgs) Handles MenuOpMergerMedia.Click
-        If Dir(AppPath & "\CutMedia32.exe") = "" Then
+        If Dir(AppPath & "/CutMedia32.exe") = "" Then
             On Error Resume Next
-            FileCopy(AppPath & "\CutMedia32.dll", AppPath & "\CutMedia32.exe")
+            FileCopy(AppPath & "/CutMedia32.dll", AppPath & "/CutMedia32.exe")
         End If
         SetControlsState(True)
         Dim CellValue, pt, ptExt, ptMute, tMute, Arguments As String
@@ -84,14 +84,14 @@ Partial Public Class Form1
                     ResultCode = InStr(MaudioFiles, "|")
                     MFexts = Strings.Left(MaudioFiles, ResultCode - 1)
                     AudioDir = Mid(MaudioFiles, ResultCode + 1)
-                    MaudioFiles2 = Dir(AudioDir & "\提取的音频集\*." & MFexts) 'files extracted
+                    AudioDir = AudioDir & "/提取的音频集/" : MaudioFiles2 = Dir(AudioDir & "*." & MFexts) 'files extracted
                     If MaudioFiles2 = "" Then
-                        AudioDir = Replace(AudioDir, "\提取的音频集\", "\", 1, 1)
-                        MaudioFiles2 = Dir(AudioDir & "\*." & MFexts)
+                        AudioDir = Replace(AudioDir, "/提取的音频集/", "/", 1, 1)
+                        MaudioFiles2 = Dir(AudioDir & "/*." & MFexts)
                     End If
                     If Not MaudioFiles2 = "" And Not MaudioFiles2 = "." And Not MaudioFiles2 = ".." Then
                         Do
-                            ListBox1.Items.Add(AudioDir & "\" & MaudioFiles2)
+                            ListBox1.Items.Add(AudioDir & "/" & MaudioFiles2)
                             ListBox1.SelectedIndex = ListBox1.Items.Count - 1
                             MaudioFiles2 = Dir() 'explore all audio files before added in listbox
                         Loop Until MaudioFiles2 = ""
@@ -101,14 +101,14 @@ Partial Public Class Form1
                 ptMute = ""
                 ptExt = IO.Path.GetExtension(ListBox1.Items(0))
                 MFname = ListBox1.Items(0)
-                tMute = AppPath & "\MyMute" & ptExt
+                tMute = AppPath & "/MyMute" & ptExt
                 MergeAllTime = Val(CmbMuteTime.Text)
-                Arguments = "-ss 0 -t " & MergeAllTime & " -i """ & AppPath & "\Mute.mp3"" -y -q:a 0 """ & tMute & """"
+                Arguments = "-ss 0 -t " & MergeAllTime & " -i """ & AppPath & "/Mute.mp3"" -y -q:a 0 """ & tMute & """"
                 MyProcess = New Process()
                 MyProcess.StartInfo.WindowStyle = ProcessWindowStyle.Hidden
                 MyProcess.StartInfo.Arguments = Arguments
                 MyProcess.StartInfo.CreateNoWindow = True
-                MyProcess.StartInfo.FileName = AppPath & "\CutMedia32.exe"
+                MyProcess.StartInfo.FileName = AppPath & "/CutMedia32.exe"
                 If MergeAllTime <> "0" Then
                     MyProcess.Start()
                     Do
@@ -119,14 +119,14 @@ Partial Public Class Form1
                     ptMute = ptMute & "file '" & ListBox1.Items(J) & "'" & vbCrLf
                     If ChInsertMute.Checked = True And MergeAllTime <> "0" Then ptMute = ptMute & "file '" & tMute & "'" & vbCrLf
                 Next
-                System.IO.File.WriteAllText(AppPath & "\List.txt", ptMute)
+                System.IO.File.WriteAllText(AppPath & "/List.txt", ptMute)
                 pt = Path.GetDirectoryName(MFname)
-                pt = Replace(pt, "\提取的音频集", "(合并的音频)") & ptExt
-                Arguments = "-f concat -i """ & AppPath & "\List.txt"" -c copy -y -q:a 0 """ & pt & """"
+                pt = Replace(pt, "/提取的音频集", "(合并的音频)") & ptExt
+                Arguments = "-f concat -safe 0 -i """ & AppPath & "/List.txt"" -c copy -y -q:a 0 """ & pt & """"
                 MyProcess.StartInfo.WindowStyle = ProcessWindowStyle.Hidden
                 MyProcess.StartInfo.Arguments = Arguments
                 MyProcess.StartInfo.CreateNoWindow = True
-                MyProcess.StartInfo.FileName = AppPath & "\CutMedia32.exe"
+                MyProcess.StartInfo.FileName = AppPath & "/CutMedia32.exe"
                 MyProcess.Start()
                 MFLen = 0
                 Do
@@ -148,7 +148,7 @@ Partial Public Class Form1
             End If
         Next
         On Error Resume Next
-        Kill(AppPath & "\CutMedia32.exe")
+        Kill(AppPath & "/CutMedia32.exe")
         MsgBox("音频合并完毕！", vbInformation, "消息")
         SetControlsState(False)
         PrintProgressBar.Value = 0

@@ -15,7 +15,7 @@ Partial Public Class Form1
     Private Function FindOrExtractFromParagraph(ByRef Pdf As Document, PageNo As Integer, Optional FindText As String = "*", Optional ByRef ExtractedText As String = "") As String()
         Dim intLink As Integer
         If CmbDataPattern.SelectedIndex = 2 Or
-            (CmbDataPattern.SelectedIndex = 6 And CmbDataPattern.Text.Contains("3")) Then
+            (CmbDataPattern.SelectedIndex = 7 And TDrawDataPattern.Text.Contains("3")) Then
             ' Links come from page 1 of the passed document. Only links with a GoToURIAction are
             ' written.
             For Each pageAnnotation As Annotation In Pdf.Pages(1).Annotations 'Extract link from PDF page
@@ -33,8 +33,8 @@ Partial Public Class Form1
                     End If
                 End If
             Next
-            ' Index 6 with "3" in its text falls through to the text search, and its match count
-            ' starts after the links found here.
+            ' Index 7 with "3" among its chosen numbers falls through to the text search, and its
+            ' match count starts after the links found here.
             If CmbDataPattern.SelectedIndex = 2 Then Return Nothing
         ElseIf CmbDataPattern.SelectedIndex = 8 Then
             Dim TableText As String = ""
