@@ -197,7 +197,7 @@ Partial Public Class Form1
                     MenuStop.Visible = Not (ResultCode = vbCancel)
                     Application.DoEvents()
                     If ResultCode = vbYes Then
-                        MyProcess.StartInfo.FileName = AppPath & "\Acrobat_Set-Up.exe"
+                        MyProcess.StartInfo.FileName = AppPath & "/Acrobat_Set-Up.exe"
                         MyProcess.Start()
                         Do
                             Application.DoEvents()
