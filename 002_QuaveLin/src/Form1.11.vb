@@ -492,7 +492,7 @@ Partial Public Class Form1
                                         VMd = EF_.MIMEType : Nw = EF_.Name : Ms = EF_.Description
                                         If Not EF_.Params Is Nothing Then StC = EF_.Params.Size
 
-                                        Dim R1(EF_.Contents.Length) As Byte : EF_.Contents.Read(R1, 0, R1.Length)
+                                        Dim R1(EF_.Contents.Length - 1) As Byte : EF_.Contents.Read(R1, 0, R1.Length)
 
                                         If Cf Then
                                             ' Mid drops the leading dot. Example: ".mp4" gives
