@@ -11,11 +11,11 @@ Partial Public Class Form1
         ' Without a successful login, later steps limit non-members to partial output.
         If IsValidated = False Then VIPLogin(IsValidated, "请尚未登录VIP会员，将不能完全转换整份Pdf的所有页面！")
         SetControlsState(True)
-        ' Video mode needs CutMedia32.exe. If it is absent, it is created as a copy of
-        ' CutMedia32.dll, and any copy error is ignored.
-        If CmbPdfConvertTo.SelectedIndex = 5 And Dir(AppPath & "\CutMedia32.exe", vbNormal) = "" Then
+        ' Video mode needs Cutmedia32.exe. If it is absent, it is created as a copy of
+        ' Cutmedia32.dll, and any copy error is ignored.
+        If CmbPdfConvertTo.SelectedIndex = 5 And Dir(AppPath & "\Cutmedia32.exe", vbNormal) = "" Then
             On Error Resume Next
-            FileCopy(AppPath & "\CutMedia32.dll", AppPath & "\CutMedia32.exe")
+            FileCopy(AppPath & "\Cutmedia32.dll", AppPath & "\Cutmedia32.exe")
         End If
         Dim PDF As Aspose.Pdf.Document
         Dim WDoc As Aspose.Words.Document
