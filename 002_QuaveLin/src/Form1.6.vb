@@ -256,7 +256,7 @@ Partial Public Class Form1
         If ResultCode = 2 Then e.Cancel = True : Exit Sub
         ' Helper executables are deleted and their errors ignored, so a missing file does not stop
         ' closing.
-        On Error Resume Next : Kill(通用.AppPath & "\CutMedia32.exe")
+        On Error Resume Next : Kill(通用.AppPath & "/CutMedia32.exe")
         On Error Resume Next : SaveSetting("YCEvtarioTools", "Default", "AppOver", 1)
         On Error Resume Next : Kill(通用.AppPath & "\Convert.exe") : HasUnload = True
         Dim ps As Process()
