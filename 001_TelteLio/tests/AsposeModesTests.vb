@@ -1,6 +1,8 @@
 Imports System.Threading.Tasks
 
 ''' <summary>Modes 0, 1 and 2, which draw through Aspose.Imaging: shape cuts on transparent PNGs and the text cut-out layer.</summary>
+' TelteLio and its caller talk through one Mono registry file (JaltaTo\Default), so the runs that use it take turns.
+<Collection("JaltaTo registry")>
 Public Class AsposeModesTests
     ''' <summary>Left half red, right half green.</summary>
     Private Shared Function MakePicture(folder As String) As String

@@ -3,6 +3,8 @@ Imports System.Threading.Tasks
 
 ' Mode 4 fields: 4, GIF, canvas, delay ms, CR/LF file list, folder, extensions, IsVLD, NoTip, MultiImages, Suc.
 ' One class, so that the runs that use the registry value GifMake never overlap.
+' TelteLio and its caller talk through one Mono registry file (JaltaTo\Default), so the runs that use it take turns.
+<Collection("JaltaTo registry")>
 Public Class CreateGifTests
     Private Shared Function Picture(file As String, w As Integer, h As Integer, c As Color) As String
         Using b As New Bitmap(w, h), g As Graphics = Graphics.FromImage(b)
