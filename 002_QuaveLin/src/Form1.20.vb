@@ -286,7 +286,7 @@ Partial Public Class Form1
 
             ' The full path is folder (cell 3), then a backslash, the name (cell 1), a dot and the
             ' extension (cell 2).
-            Dim TPdfFileName As String = PageGrid.Rows(K).Cells(3).Value & "\" & PageGrid.Rows(K).Cells(1).Value & "." & PageGrid.Rows(K).Cells(2).Value
+            Dim TPdfFileName As String = PageGrid.Rows(K).Cells(3).Value & "/" & PageGrid.Rows(K).Cells(1).Value & "." & PageGrid.Rows(K).Cells(2).Value
             Dim PdfDoc As New Aspose.Pdf.Document(TPdfFileName)
 
             Dim TotalPages As Integer = PdfDoc.Pages.Count
@@ -311,13 +311,19 @@ Partial Public Class Form1
             End If
 
             ' Rename-by-title reads only page 1 and disposes the document, so this file gets no
-            ' search or edit.
+            ' search or edit. The first line of page 1 becomes the file's name.
             If ChPdfRanameByTitle.Checked Then
                 '获取标题样式重命名Pdf
                 Dim tfa As Aspose.Pdf.Text.ParagraphAbsorber = New Aspose.Pdf.Text.ParagraphAbsorber()
                 tfa.Visit(PdfDoc.Pages(1))
+                Dim Title As String = ""
+                Title = String.Join(" ", tfa.PageMarkups(0).Sections(0).Paragraphs(0).Lines(0).Select(Function(t) t.Text)).Trim
                 PdfDoc.Dispose()
                 PdfDoc = Nothing
+                If Title <> "" Then
+                    Rename(TPdfFileName, PageGrid.Rows(K).Cells(3).Value & "/" & Title & "." & PageGrid.Rows(K).Cells(2).Value)
+                    PageGrid.Rows(K).Cells(1).Value = Title
+                End If
             Else
                 For J As Integer = 1 To TotalPages
                     RCount = 0
@@ -546,6 +552,12 @@ Partial Public Class Form1
 
                     End If
                 Next
+                ' The file's report goes to its status cell, and an edited document is saved: as name.pdf in
+                ' the output folder, or over the source when "save as" is off.
+                PageGrid.Rows(K).Cells(8).Value = Rt1
+                If ChPdfSearchAndDel.Checked Or ChPdfSearchAndReplace.Checked Or ChPdfSearchAndHighLight.Checked Then
+                    If ChSaveAs.Checked Then PdfDoc.Save(TOutputDir.Text & "/" & PageGrid.Rows(K).Cells(1).Value & ".pdf") Else PdfDoc.Save(TPdfFileName)
+                End If
             End If
 
             Application.DoEvents()

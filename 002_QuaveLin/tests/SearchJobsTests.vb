@@ -1,0 +1,121 @@
+Imports System.IO
+Imports System.Reflection
+Imports System.Text.RegularExpressions
+Imports PdfSharp.Pdf
+
+''' <summary>
+''' Mode 6 (search) run from the main window as the non-member start makes it: the list is filled as "add files" fills it,
+''' Grp6 and GrpDel are set as a user sets them, and CmdPdfLook is clicked; message boxes are answered "no" (the sign-in)
+''' or closed. The PDFs are made here with PDFsharp (Helvetica text) and read back with poppler-utils and PDFsharp.
+''' </summary>
+Public Class SearchJobsTests
+    Private NotInheritable Class SearchWindow
+        Implements IDisposable
+        Public ReadOnly Form As New QuaveLin.Form1()
+        Private WithEvents Clock As New Timer With {.Interval = 30}
+
+        Public Sub New(folder As String, mode As Integer, ParamArray files As String())
+            Form.Show()
+            Application.DoEvents()
+            Clock.Start()
+            Ctl(Of ComboBox)("CmbFunction").SelectedIndex = 6
+            Ctl(Of TextBox)("TOutputDir").Text = folder
+            For Each f As String In files
+                Ctl(Of DataGridView)("PageGrid").Rows.Add("√", Path.GetFileNameWithoutExtension(f), "pdf", Path.GetDirectoryName(f))
+            Next
+            Ctl(Of ComboBox)("CmbPdfDataMode").SelectedIndex = mode
+            Ctl(Of CheckBox)("ChPdfSearchAllPage").Checked = True
+        End Sub
+
+        Public Function Ctl(Of T As Control)(name As String) As T
+            Return CType(Form.Controls.Find(name, True)(0), T)
+        End Function
+
+        Public Sub Check(ParamArray boxes As String())
+            For Each b As String In boxes
+                Ctl(Of CheckBox)(b).Checked = True
+            Next
+        End Sub
+
+        ''' <summary>Types the key and clicks the menu's "查找"; returns the list's status cells.</summary>
+        Public Function Look(key As String) As String()
+            Ctl(Of TextBox)("TPdfSearchKey").Text = key
+            CType(Form.MainMenuStrip.Items("MenuOperations"), ToolStripMenuItem).DropDownItems("MenuOpRun").PerformClick()
+            Application.DoEvents()
+            Return Ctl(Of DataGridView)("PageGrid").Rows.Cast(Of DataGridViewRow)().Select(Function(r) CStr(r.Cells(8).Value)).ToArray()
+        End Function
+
+        Private Sub Clock_Tick(sender As Object, e As EventArgs) Handles Clock.Tick
+            For Each open As Form In Application.OpenForms.Cast(Of Form)().ToList()
+                If open IsNot Form AndAlso open.Visible AndAlso open.GetType().Name = "MessageBoxForm" Then open.DialogResult = DialogResult.No
+            Next
+        End Sub
+
+        Public Sub Dispose() Implements IDisposable.Dispose
+            Clock.Stop()
+            Form.Dispose()
+        End Sub
+    End Class
+
+    Private Shared Function NewFolder() As String
+        Dim dir As String = Path.Combine(Path.GetTempPath(), "quave-search-" & Guid.NewGuid().ToString("N").Substring(0, 8))
+        Directory.CreateDirectory(dir)
+        Return dir
+    End Function
+
+    ''' <summary>A PDF of 595 x 842 pages, each holding its lines of Helvetica 14 text, one below the other from the top.</summary>
+    Private Shared Function MakePdf(file As String, ParamArray pages As String()()) As PdfDocument
+        Dim pdf As New PdfDocument()
+        Dim font As New PdfDictionary(pdf)
+        font.Elements.SetName("/Type", "/Font") : font.Elements.SetName("/Subtype", "/Type1")
+        font.Elements.SetName("/BaseFont", "/Helvetica") : font.Elements.SetName("/Encoding", "/WinAnsiEncoding")
+        pdf.Internals.AddObject(font)
+        For Each lines As String() In pages
+            Dim page As PdfPage = pdf.AddPage()
+            page.Width = PdfSharp.Drawing.XUnit.FromPoint(595) : page.Height = PdfSharp.Drawing.XUnit.FromPoint(842)
+            Dim fonts As New PdfDictionary(pdf), resources As New PdfDictionary(pdf)
+            fonts.Elements("/F1") = font.Reference
+            resources.Elements("/Font") = fonts
+            page.Elements("/Resources") = resources
+            Dim ops As String = String.Concat(lines.Select(Function(l, i) "BT /F1 14 Tf 72 " & (800 - 30 * i) & " Td (" & l & ") Tj ET" & vbLf))
+            Dim content As New PdfDictionary(pdf)
+            content.CreateStream(Text.Encoding.ASCII.GetBytes(ops))
+            pdf.Internals.AddObject(content)
+            page.Elements("/Contents") = content.Reference
+        Next
+        pdf.Save(file)
+        Return pdf
+    End Function
+
+    Private Shared Function Tool(name As String, args As String) As String
+        Using p As Process = Process.Start(New ProcessStartInfo(name, args) With {.UseShellExecute = False, .RedirectStandardOutput = True})
+            Dim text As String = p.StandardOutput.ReadToEnd()
+            p.WaitForExit()
+            Return text
+        End Using
+    End Function
+
+    ''' <summary>The text of page n as pdftotext reads it.</summary>
+    Private Shared Function PageText(file As String, n As Integer) As String
+        Return Tool("pdftotext", "-f " & n & " -l " & n & " """ & file & """ -")
+    End Function
+
+    <Fact>
+    Public Sub SearchReportsEachHitWithItsPageInTheStatusCell()
+        Dim dir As String = NewFolder()
+        Dim src As String = Path.Combine(dir, "a.pdf")
+        MakePdf(src, {"Invoice 1001", "Total due"}, {"No match here"}, {"invoice 1002", "INVOICE copy"}, {"Invoice 4"}, {"Invoice 5"}, {"Invoice 6"})
+        Using w As New SearchWindow(dir, 0, src)
+            ' A non-member search stops at half the pages: pages 4 to 6 are not searched.
+            Dim report As String = w.Look("invoice")(0)
+            Assert.Equal("第1页" & vbCrLf & "命中1" & vbCrLf & "命中0" & vbCrLf & "第3页" & vbCrLf & "命中2" & vbCrLf, report)
+            Dim grid As DataGridView = w.Ctl(Of DataGridView)("PageGrid")
+            grid.CurrentCell = grid.Rows(0).Cells(8)
+            w.Ctl(Of TextBox)("TPdfSearchReport").Text = ""
+            GetType(QuaveLin.Form1).GetMethod("DG_CellContentClick", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(w.Form, {grid, New DataGridViewCellEventArgs(8, 0)})
+            Assert.Equal(report, w.Ctl(Of TextBox)("TPdfSearchReport").Text)
+        End Using
+        ' A search alone writes nothing.
+        Assert.Equal({src}, Directory.GetFiles(dir))
+    End Sub
+End Class
