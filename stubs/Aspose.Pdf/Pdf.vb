@@ -83,6 +83,7 @@ Namespace Global.Aspose.Pdf
         ''' <summary>The document as PDF bytes, as it stands now. PDFsharp saves a document only once, so the
         ''' saved bytes are opened again and the Page objects handed out are moved onto the reopened pages.</summary>
         Friend Function Snapshot() As Byte()
+            Text.TextFragment.Strike(TextEdits)
             For Each fragment As Text.TextFragment In TextEdits.ToArray()
                 fragment.Apply()
             Next

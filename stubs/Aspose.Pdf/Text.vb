@@ -41,16 +41,26 @@ Namespace Global.Aspose.Pdf.Text
         Private _page As Page
         Private _drawnText As String
         Private _drawnForeground, _drawnBackground As Color
+        Private _glyphs As Dictionary(Of Integer, Double)   ' the page's glyphs behind the text, by their number, with their widths
+        Private _letterCount As Integer                     ' the glyphs the page had when they were numbered
+        Private _struck As Boolean                          ' its old glyphs are out of the page, so it needs no cover
 
         Public Sub New()
         End Sub
         Public Sub New(text As String)
             Me.Text = text
         End Sub
-        Friend Sub New(page As Page, text As String, letters As List(Of Letter))
+        Friend Sub New(page As Page, text As String, letters As List(Of Letter), Optional source As PageText = Nothing)
             Me.Text = text
             _page = page
             _drawnText = text
+            If source IsNot Nothing Then
+                _letterCount = source.LetterCount
+                _glyphs = New Dictionary(Of Integer, Double)
+                For Each l As Letter In letters
+                    If l.PointSize > 0 Then _glyphs(source.Order(l)) = 1000 * Math.Sqrt((l.EndBaseLine.X - l.StartBaseLine.X) ^ 2 + (l.EndBaseLine.Y - l.StartBaseLine.Y) ^ 2) / l.PointSize
+                Next
+            End If
             Dim first As Letter = letters(0)
             Position = New Position(first.StartBaseLine.X, first.StartBaseLine.Y)
             Rectangle = New Rectangle(letters.Min(Function(l) l.GlyphRectangle.Left), letters.Min(Function(l) l.GlyphRectangle.Bottom),
@@ -69,26 +79,57 @@ Namespace Global.Aspose.Pdf.Text
             End Get
         End Property
 
-        ''' <summary>Draws a change: new text over a box (its background colour, else white) that hides the old, or a highlight behind the old text.</summary>
+        ''' <summary>True when Apply draws the text again: its text or its colour changed.</summary>
+        Private ReadOnly Property Redrawn As Boolean
+            Get
+                Return Text <> _drawnText OrElse TextState.ForegroundColor IsNot _drawnForeground
+            End Get
+        End Property
+
+        ''' <summary>Takes the old glyphs of the fragments to be drawn again out of their pages' content, a page at a time, before
+        ''' they are drawn; the other fragments read from such a page are no longer matched to its glyphs.</summary>
+        Friend Shared Sub Strike(edits As List(Of TextFragment))
+            For Each group In edits.Where(Function(f) f._glyphs IsNot Nothing AndAlso f.Redrawn).GroupBy(Function(f) f._page).ToList()
+                Dim glyphs As New Dictionary(Of Integer, Double)
+                For Each f As TextFragment In group
+                    For Each g In f._glyphs
+                        glyphs(g.Key) = g.Value
+                    Next
+                Next
+                Dim struck As Boolean = TextStrike.Strike(group.Key.Live(), glyphs, group.First()._letterCount)
+                For Each f As TextFragment In group
+                    f._struck = struck
+                Next
+                For Each f As TextFragment In edits.Where(Function(x) x._page Is group.Key)
+                    f._glyphs = Nothing
+                Next
+            Next
+        End Sub
+
+        ''' <summary>Draws a change: new text over a box (its background colour; white where the old glyphs could not be struck out) that hides the old, or a highlight behind the old text.</summary>
         Friend Sub Apply()
             Dim fg As Color = TextState.ForegroundColor, bg As Color = TextState.BackgroundColor
-            Dim textChanged As Boolean = Text <> _drawnText OrElse fg IsNot _drawnForeground
+            Dim textChanged As Boolean = Redrawn
             If Not textChanged AndAlso bg Is _drawnBackground Then Return
+            Dim cover As Boolean = (textChanged AndAlso Not _struck) OrElse bg IsNot Nothing
             Dim pp As PdfSharp.Pdf.PdfPage = _page.Live()
-            Using gfx As XGraphics = XGraphics.FromPdfPage(pp, If(textChanged, XGraphicsPdfPageOptions.Append, XGraphicsPdfPageOptions.Prepend))
-                Dim h As Double = gfx.PageSize.Height
-                Dim box As New XRect(Rectangle.LLX - 1, h - Rectangle.URY - 1, Rectangle.Width + 2, Rectangle.Height + 2)
-                If textChanged OrElse bg IsNot Nothing Then
-                    Dim fill As Color = If(bg, Color.FromRgb(System.Drawing.Color.White))
-                    gfx.DrawRectangle(New XSolidBrush(XColor.FromArgb(fill.R, fill.G, fill.B)), box)
-                End If
-                If textChanged AndAlso Not String.IsNullOrEmpty(Text) Then
-                    Dim c As Color = If(fg, Color.Black)
-                    Dim font As XFont = FcFontResolver.FontFor(TextState.Font?.FontName, TextState.FontSize, Text)
-                    gfx.DrawString(Text, font, New XSolidBrush(XColor.FromArgb(c.R, c.G, c.B)), Position.XIndent, h - Position.YIndent, XStringFormats.BaseLineLeft)
-                End If
-            End Using
-            _drawnText = Text : _drawnForeground = fg : _drawnBackground = bg
+            ' A struck-out fragment deleted leaves nothing to draw (and PDFsharp writes an empty drawing as a broken stream).
+            If cover OrElse (textChanged AndAlso Not String.IsNullOrEmpty(Text)) Then
+                Using gfx As XGraphics = XGraphics.FromPdfPage(pp, If(textChanged, XGraphicsPdfPageOptions.Append, XGraphicsPdfPageOptions.Prepend))
+                    Dim h As Double = gfx.PageSize.Height
+                    Dim box As New XRect(Rectangle.LLX - 1, h - Rectangle.URY - 1, Rectangle.Width + 2, Rectangle.Height + 2)
+                    If cover Then
+                        Dim fill As Color = If(bg, Color.FromRgb(System.Drawing.Color.White))
+                        gfx.DrawRectangle(New XSolidBrush(XColor.FromArgb(fill.R, fill.G, fill.B)), box)
+                    End If
+                    If textChanged AndAlso Not String.IsNullOrEmpty(Text) Then
+                        Dim c As Color = If(fg, Color.Black)
+                        Dim font As XFont = FcFontResolver.FontFor(TextState.Font?.FontName, TextState.FontSize, Text)
+                        gfx.DrawString(Text, font, New XSolidBrush(XColor.FromArgb(c.R, c.G, c.B)), Position.XIndent, h - Position.YIndent, XStringFormats.BaseLineLeft)
+                    End If
+                End Using
+            End If
+            _drawnText = Text : _drawnForeground = fg : _drawnBackground = bg : _struck = False
         End Sub
     End Class
 
@@ -108,13 +149,20 @@ Namespace Global.Aspose.Pdf.Text
         Friend ReadOnly Lines As New List(Of List(Of TextFragment))
         Private ReadOnly _text As New System.Text.StringBuilder()
         Private ReadOnly _letterAt As New List(Of Letter)   ' the letter behind each character of _text (Nothing for added spaces and breaks)
+        Friend ReadOnly Order As New Dictionary(Of Letter, Integer)   ' each letter's number in the order PdfPig read them, as drawn
+        Friend LetterCount As Integer
 
         Friend Sub New(page As Page)
             Me.Page = page
             Dim number As Integer = page.Index + 1
             Dim letters As List(Of Letter)
             Using pig As UglyToad.PdfPig.PdfDocument = UglyToad.PdfPig.PdfDocument.Open(page.Doc.Snapshot())
-                letters = pig.GetPage(number).Letters.Where(Function(l) Not String.IsNullOrWhiteSpace(l.Value)).
+                Dim all As IReadOnlyList(Of Letter) = pig.GetPage(number).Letters
+                For i As Integer = 0 To all.Count - 1
+                    Order(all(i)) = i
+                Next
+                LetterCount = all.Count
+                letters = all.Where(Function(l) Not String.IsNullOrWhiteSpace(l.Value)).
                     OrderByDescending(Function(l) l.StartBaseLine.Y).ToList()
             End Using
             Dim rows As New List(Of List(Of Letter))
@@ -150,7 +198,7 @@ Namespace Global.Aspose.Pdf.Text
         End Sub
 
         Private Sub AddRun(line As List(Of TextFragment), run As List(Of Letter), runText As System.Text.StringBuilder)
-            line.Add(New TextFragment(Page, runText.ToString(), run))
+            line.Add(New TextFragment(Page, runText.ToString(), run, Me))
             _text.Append(vbLf) : _letterAt.Add(Nothing)
         End Sub
 
@@ -169,7 +217,7 @@ Namespace Global.Aspose.Pdf.Text
                 For i As Integer = m.Index To m.Index + m.Length - 1
                     If _letterAt(i) IsNot Nothing AndAlso Not used.Contains(_letterAt(i)) Then used.Add(_letterAt(i))
                 Next
-                If used.Count > 0 Then result.Add(New TextFragment(Page, m.Value, used))
+                If used.Count > 0 Then result.Add(New TextFragment(Page, m.Value, used, Me))
             Next
             Return result
         End Function
