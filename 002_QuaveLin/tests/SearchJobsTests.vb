@@ -118,4 +118,46 @@ Public Class SearchJobsTests
         ' A search alone writes nothing.
         Assert.Equal({src}, Directory.GetFiles(dir))
     End Sub
+
+    <Fact>
+    Public Sub DeleteReplaceAndHighlightWriteTheHitsChanged()
+        Dim dir As String = NewFolder()
+        Dim src As String = Path.Combine(dir, "a.pdf")
+        MakePdf(src, {"Draft copy of the plan", "Second line"}, {"Draft copy on page two"})
+        Dim out As New Dictionary(Of String, String)
+        Using w As New SearchWindow(dir, 0, src)
+            For Each job As String In {"ChPdfSearchAndDel", "ChPdfSearchAndReplace", "ChPdfSearchAndHighLight"}
+                out(job) = Path.Combine(dir, job, "a.pdf")
+                Directory.CreateDirectory(Path.GetDirectoryName(out(job)))
+                w.Ctl(Of TextBox)("TOutputDir").Text = Path.GetDirectoryName(out(job))
+                w.Check(job)
+                If job = "ChPdfSearchAndReplace" Then
+                    Dim typed As ComboBox = w.Ctl(Of ComboBox)("CmbPdfSearchAndReplaceText")
+                    typed.SelectedIndex = -1
+                    typed.Text = "FINAL"
+                End If
+                w.Look("draft")
+                w.Ctl(Of CheckBox)(job).Checked = False
+            Next
+        End Using
+        ' Page 1 of 2 is changed; page 2 is past the non-member's half.
+        Assert.Equal("copy of the plan" & vbLf & "Second line", PageText(out("ChPdfSearchAndDel"), 1).Trim())
+        Assert.Equal("FINALcopy of the plan" & vbLf & "Second line", PageText(out("ChPdfSearchAndReplace"), 1).Trim())
+        Assert.Equal("Draftcopy of the plan" & vbLf & "Second line", PageText(out("ChPdfSearchAndHighLight"), 1).Trim())
+        For Each f As String In out.Values
+            Assert.Equal("Draft copy on page two", PageText(f, 2).Trim())
+        Next
+        ' The highlight is yellow behind the word: at 72 dpi the word is about x 72 to 105, y 30 to 45.
+        Tool("pdftoppm", "-r 72 -f 1 -l 1 -png -singlefile """ & out("ChPdfSearchAndHighLight") & """ """ & Path.Combine(dir, "lit") & """")
+        Using page As New Drawing.Bitmap(Path.Combine(dir, "lit.png"))
+            Dim yellow As Integer = 0
+            For x As Integer = 70 To 105
+                For y As Integer = 28 To 46
+                    Dim c As Drawing.Color = page.GetPixel(x, y)
+                    If c.R > 200 AndAlso c.G > 200 AndAlso c.B < 100 Then yellow += 1
+                Next
+            Next
+            Assert.True(yellow > 200, yellow & " yellow pixels")
+        End Using
+    End Sub
 End Class
