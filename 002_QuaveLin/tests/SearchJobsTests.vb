@@ -160,4 +160,25 @@ Public Class SearchJobsTests
             Assert.True(yellow > 200, yellow & " yellow pixels")
         End Using
     End Sub
+
+    <Fact>
+    Public Sub DeleteModeCropsHeaderAndFooterAndKeepsThePageNumber()
+        Dim dir As String = NewFolder()
+        Dim src As String = Path.Combine(dir, "a.pdf")
+        ' The header line is at y 800, the body at 410 and the footer at 20 (the page is 842 high).
+        Dim lines As String() = {"Header ACME"}.Concat(Enumerable.Repeat("", 12)).Concat({"Body text"}).Concat(Enumerable.Repeat("", 12)).Concat({"Footer note"}).ToArray()
+        MakePdf(src, lines, lines)
+        Dim out As String = Path.Combine(dir, "out", "a.pdf")
+        Directory.CreateDirectory(Path.GetDirectoryName(out))
+        Using w As New SearchWindow(Path.GetDirectoryName(out), 1, src)
+            w.Check("ChPdfDelHeader", "ChPdfDelFooter")
+            w.Look("no such text")
+        End Using
+        Dim boxes As String = Tool("pdfinfo", "-box -f 1 -l 2 """ & out & """")
+        Assert.Matches("Page +1 CropBox: +0\.00 +70\.00 +595\.00 +772\.00", boxes)
+        Assert.Matches("Page +2 CropBox: +0\.00 +0\.00 +595\.00 +842\.00", boxes)
+        ' Page 1 gets its number drawn above the new bottom edge; page 2 is past the non-member's half.
+        Assert.Equal("Header ACME" & vbLf & vbLf & "Body text" & vbLf & vbLf & "1" & vbLf & vbLf & "Footer note", PageText(out, 1).Trim())
+        Assert.Equal("Header ACME" & vbLf & vbLf & "Body text" & vbLf & vbLf & "Footer note", PageText(out, 2).Trim())
+    End Sub
 End Class
