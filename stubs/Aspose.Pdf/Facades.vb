@@ -74,7 +74,8 @@ Namespace Global.Aspose.Pdf.Facades
         End Function
 
         ' Deletes the stamps with this id from every page. A stamp's stream is emptied but for the q and Q that PDFsharp put
-        ' around earlier content, so the page's graphics states stay balanced.
+        ' around earlier content, so the page's graphics states stay balanced, and a space (PDFsharp writes an empty stream
+        ' as a broken flate stream).
         Public Sub DeleteStampById(stampId As Integer)
             Dim pdf As PdfDocument = _doc.Live()
             For Each pp As PdfPage In pdf.Pages
@@ -86,7 +87,7 @@ Namespace Global.Aspose.Pdf.Facades
                                              System.Text.RegularExpressions.Regex.Matches(ops, "(?<![^\s])Q(?![^\s])").Count
                     stream.Elements.Remove("/Filter")
                     stream.Elements.Remove(StampKey)
-                    stream.Stream.Value = System.Text.Encoding.ASCII.GetBytes(String.Concat(Enumerable.Repeat(If(balance > 0, "q ", "Q "), Math.Abs(balance))))
+                    stream.Stream.Value = System.Text.Encoding.ASCII.GetBytes(String.Concat(Enumerable.Repeat(If(balance > 0, "q ", "Q "), Math.Abs(balance))) & " ")
                 Next
             Next
         End Sub
