@@ -63,8 +63,8 @@ Public Class SearchJobsTests
         Return dir
     End Function
 
-    ''' <summary>A PDF of 595 x 842 pages, each holding its lines of Helvetica 14 text, one below the other from the top.</summary>
-    Private Shared Function MakePdf(file As String, ParamArray pages As String()()) As PdfDocument
+    ''' <summary>A new PDF (to be saved) of 595 x 842 pages, each holding its lines of Helvetica 14 text, one below the other from the top.</summary>
+    Private Shared Function NewPdf(ParamArray pages As String()()) As PdfDocument
         Dim pdf As New PdfDocument()
         Dim font As New PdfDictionary(pdf)
         font.Elements.SetName("/Type", "/Font") : font.Elements.SetName("/Subtype", "/Type1")
@@ -83,7 +83,6 @@ Public Class SearchJobsTests
             pdf.Internals.AddObject(content)
             page.Elements("/Contents") = content.Reference
         Next
-        pdf.Save(file)
         Return pdf
     End Function
 
@@ -104,7 +103,7 @@ Public Class SearchJobsTests
     Public Sub SearchReportsEachHitWithItsPageInTheStatusCell()
         Dim dir As String = NewFolder()
         Dim src As String = Path.Combine(dir, "a.pdf")
-        MakePdf(src, {"Invoice 1001", "Total due"}, {"No match here"}, {"invoice 1002", "INVOICE copy"}, {"Invoice 4"}, {"Invoice 5"}, {"Invoice 6"})
+        NewPdf({"Invoice 1001", "Total due"}, {"No match here"}, {"invoice 1002", "INVOICE copy"}, {"Invoice 4"}, {"Invoice 5"}, {"Invoice 6"}).Save(src)
         Using w As New SearchWindow(dir, 0, src)
             ' A non-member search stops at half the pages: pages 4 to 6 are not searched.
             Dim report As String = w.Look("invoice")(0)
@@ -123,7 +122,7 @@ Public Class SearchJobsTests
     Public Sub DeleteReplaceAndHighlightWriteTheHitsChanged()
         Dim dir As String = NewFolder()
         Dim src As String = Path.Combine(dir, "a.pdf")
-        MakePdf(src, {"Draft copy of the plan", "Second line"}, {"Draft copy on page two"})
+        NewPdf({"Draft copy of the plan", "Second line"}, {"Draft copy on page two"}).Save(src)
         Dim out As New Dictionary(Of String, String)
         Using w As New SearchWindow(dir, 0, src)
             For Each job As String In {"ChPdfSearchAndDel", "ChPdfSearchAndReplace", "ChPdfSearchAndHighLight"}
@@ -167,7 +166,7 @@ Public Class SearchJobsTests
         Dim src As String = Path.Combine(dir, "a.pdf")
         ' The header line is at y 800, the body at 410 and the footer at 20 (the page is 842 high).
         Dim lines As String() = {"Header ACME"}.Concat(Enumerable.Repeat("", 12)).Concat({"Body text"}).Concat(Enumerable.Repeat("", 12)).Concat({"Footer note"}).ToArray()
-        MakePdf(src, lines, lines)
+        NewPdf(lines, lines).Save(src)
         Dim out As String = Path.Combine(dir, "out", "a.pdf")
         Directory.CreateDirectory(Path.GetDirectoryName(out))
         Using w As New SearchWindow(Path.GetDirectoryName(out), 1, src)
@@ -180,5 +179,55 @@ Public Class SearchJobsTests
         ' Page 1 gets its number drawn above the new bottom edge; page 2 is past the non-member's half.
         Assert.Equal("Header ACME" & vbLf & vbLf & "Body text" & vbLf & vbLf & "1" & vbLf & vbLf & "Footer note", PageText(out, 1).Trim())
         Assert.Equal("Header ACME" & vbLf & vbLf & "Body text" & vbLf & vbLf & "Footer note", PageText(out, 2).Trim())
+    End Sub
+
+    <Fact>
+    Public Sub DeleteModeRemovesWatermarksStampsBookmarksAndLinks()
+        Dim dir As String = NewFolder()
+        Dim src As String = Path.Combine(dir, "a.pdf")
+        Dim pdf As PdfDocument = NewPdf({"Body one"}, {"Body two"})
+        For Each page As PdfPage In pdf.Pages
+            Dim annots As New PdfArray(pdf)
+            page.Elements("/Annots") = annots
+            For Each subtype As String In {"/Watermark", "/Link"}
+                Dim a As New PdfDictionary(pdf)
+                a.Elements.SetName("/Type", "/Annot")
+                a.Elements.SetName("/Subtype", subtype)
+                a.Elements("/Rect") = New PdfRectangle(New PdfSharp.Drawing.XPoint(72, 500), New PdfSharp.Drawing.XPoint(300, 530))
+                If subtype = "/Link" Then
+                    Dim uri As New PdfDictionary(pdf)
+                    uri.Elements.SetName("/S", "/URI")
+                    uri.Elements.SetString("/URI", "http://example.com/")
+                    a.Elements("/A") = uri
+                End If
+                pdf.Internals.AddObject(a)
+                annots.Elements.Add(a.Reference)
+            Next
+        Next
+        pdf.Outlines.Add("Chapter one", pdf.Pages(0))
+        pdf.Save(src)
+        Dim stamped As New Aspose.Pdf.Document(src)
+        stamped.Pages(1).AddStamp(New Aspose.Pdf.TextStamp("CONFIDENTIAL") With {.XIndent = 72, .YIndent = 300})
+        stamped.Save(src)
+
+        Dim out As String = Path.Combine(dir, "out", "a.pdf")
+        Directory.CreateDirectory(Path.GetDirectoryName(out))
+        Using w As New SearchWindow(Path.GetDirectoryName(out), 1, src)
+            w.Ctl(Of CheckBox)("ChPdfDelHeader").Checked = False
+            w.Check("ChPdfDelStampTextWater", "ChPdfDelStampAnno", "ChPdfDelBookmark", "ChPdfDelUrl", "ChPdfDelHyper")
+            w.Look("no such text")
+        End Using
+        Assert.Equal("Body one", PageText(out, 1).Trim())
+        Using result As PdfDocument = PdfSharp.Pdf.IO.PdfReader.Open(out, PdfSharp.Pdf.IO.PdfDocumentOpenMode.Import)
+            Assert.Equal(0, result.Outlines.Count)
+            Dim subtypes = Function(n As Integer) As String()
+                               Dim annots As PdfArray = result.Pages(n).Elements.GetArray("/Annots")
+                               If annots Is Nothing Then Return {}
+                               Return annots.Elements.Select(Function(a) CType(CType(a, PdfSharp.Pdf.Advanced.PdfReference).Value, PdfDictionary).Elements.GetName("/Subtype")).ToArray()
+                           End Function
+            Assert.Empty(subtypes(0))
+            ' Page 2 is past the non-member's half.
+            Assert.Equal({"/Watermark", "/Link"}, subtypes(1))
+        End Using
     End Sub
 End Class
