@@ -230,4 +230,19 @@ Public Class SearchJobsTests
             Assert.Equal({"/Watermark", "/Link"}, subtypes(1))
         End Using
     End Sub
+
+    <Fact>
+    Public Sub RenameByTitleNamesTheFileAfterPageOnesFirstLine()
+        Dim dir As String = NewFolder()
+        Dim src As String = Path.Combine(dir, "scan0001.pdf")
+        NewPdf({"Annual Budget 2024", "Prepared by the office"}, {"Annex"}).Save(src)
+        Dim bytes As Byte() = File.ReadAllBytes(src)
+        Using w As New SearchWindow(dir, 0, src)
+            w.Check("ChPdfRanameByTitle")
+            w.Look("budget")
+            Assert.Equal("Annual Budget 2024", w.Ctl(Of DataGridView)("PageGrid").Rows(0).Cells(1).Value)
+        End Using
+        Assert.Equal({Path.Combine(dir, "Annual Budget 2024.pdf")}, Directory.GetFiles(dir))
+        Assert.Equal(bytes, File.ReadAllBytes(Path.Combine(dir, "Annual Budget 2024.pdf")))
+    End Sub
 End Class
