@@ -8,6 +8,7 @@ Imports PdfSharp.Pdf
 ''' Grp6 and GrpDel are set as a user sets them, and CmdPdfLook is clicked; message boxes are answered "no" (the sign-in)
 ''' or closed. The PDFs are made here with PDFsharp (Helvetica text) and read back with poppler-utils and PDFsharp.
 ''' </summary>
+<Collection("QuaveLin window")>
 Public Class SearchJobsTests
     Private NotInheritable Class SearchWindow
         Implements IDisposable
