@@ -284,7 +284,7 @@ Partial Public Class Form1
                 Exit For
             End If
 
-            ' The full path is folder (cell 3), then a backslash, the name (cell 1), a dot and the
+            ' The full path is folder (cell 3), then a slash, the name (cell 1), a dot and the
             ' extension (cell 2).
             Dim TPdfFileName As String = PageGrid.Rows(K).Cells(3).Value & "/" & PageGrid.Rows(K).Cells(1).Value & "." & PageGrid.Rows(K).Cells(2).Value
             Dim PdfDoc As New Aspose.Pdf.Document(TPdfFileName)

@@ -1,12 +1,11 @@
 Imports System.IO
 Imports System.Reflection
-Imports System.Text.RegularExpressions
 Imports PdfSharp.Pdf
 
 ''' <summary>
 ''' Mode 6 (search) run from the main window as the non-member start makes it: the list is filled as "add files" fills it,
-''' Grp6 and GrpDel are set as a user sets them, and CmdPdfLook is clicked; message boxes are answered "no" (the sign-in)
-''' or closed. The PDFs are made here with PDFsharp (Helvetica text) and read back with poppler-utils and PDFsharp.
+''' Grp6 and GrpDel are set as a user sets them, and the menu's "查找" (MenuOpRun, which runs CmdPdfLook_Click) is clicked;
+''' message boxes are answered "no" (the sign-in) or closed. The PDFs are made here with PDFsharp (Helvetica text) and read back with poppler-utils and PDFsharp.
 ''' </summary>
 <Collection("QuaveLin window")>
 Public Class SearchJobsTests
