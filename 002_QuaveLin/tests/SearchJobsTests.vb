@@ -141,8 +141,10 @@ Public Class SearchJobsTests
         End Using
         ' Page 1 of 2 is changed; page 2 is past the non-member's half.
         Assert.Equal("copy of the plan" & vbLf & "Second line", PageText(out("ChPdfSearchAndDel"), 1).Trim())
-        Assert.Equal("FINALcopy of the plan" & vbLf & "Second line", PageText(out("ChPdfSearchAndReplace"), 1).Trim())
-        Assert.Equal("Draftcopy of the plan" & vbLf & "Second line", PageText(out("ChPdfSearchAndHighLight"), 1).Trim())
+        ' The new word is drawn in a font of the machine's, so its run may join the next word's.
+        Dim replaced As String = PageText(out("ChPdfSearchAndReplace"), 1), lit As String = PageText(out("ChPdfSearchAndHighLight"), 1)
+        Assert.True(replaced.StartsWith("FINAL") AndAlso replaced.Contains("copy of the plan") AndAlso Not replaced.Contains("Draft"), replaced)
+        Assert.True(lit.StartsWith("Draft") AndAlso lit.Contains("copy of the plan") AndAlso lit.IndexOf("Draft", 1) < 0, lit)
         For Each f As String In out.Values
             Assert.Equal("Draft copy on page two", PageText(f, 2).Trim())
         Next
