@@ -185,6 +185,7 @@ Partial Public Class Form1
         ' GetPrinterStatusMessage reports as 就绪. A printer that cannot be opened also returns 0.
         On Error Resume Next
         If OpenPrinter(PrinterName, PrinterHandle, 0) Then
+            GetPrintingInfos.ThisPrinterHanlde = PrinterHandle
             Dim pcbNeededValue As Integer = 0
             Dim GetPrinterResult As Boolean = GetPrinter(PrinterHandle, 2, 0, 0, pcbNeededValue)
             If pcbNeededValue > 0 Then

@@ -89,58 +89,6 @@ Partial Public Class Form1
     End Function
 
     ''' <summary>
-    ''' GetPrinter is called twice. First call it with cbBuf 0 to learn the size in pcbNeeded, then
-    ''' allocate at least that many bytes and call again. dwLevel decides which PRINTER_INFO
-    ''' structure the buffer receives, and the caller owns and frees that buffer.
-    ''' </summary>
-    <DllImport("winspool.drv", SetLastError:=True,
-    EntryPoint:="GetPrinter")>
-    Private Shared Function GetPrinter(ByVal hPrinter As IntPtr, ByVal dwLevel As Integer, ByVal pPrinter As IntPtr, ByVal cbBuf As Integer, ByRef pcbNeeded As Integer) As Boolean
-    End Function
-
-    ''' <summary>
-    ''' With Command 0, SetPrinter applies the structure passed for the given Level. Other Command
-    ''' values pause, resume or purge the printer. Changing settings requires a handle opened with
-    ''' administer access.
-    ''' </summary>
-    <DllImport("winspool.drv", SetLastError:=True, ExactSpelling:=True, CallingConvention:=CallingConvention.StdCall)>
-    Public Shared Function SetPrinter(ByVal hPrinter As IntPtr, ByVal Level As Integer, ByVal pPrinter As Byte, ByVal Command As Integer) As Integer
-    End Function
-    ''' <summary>
-    ''' Every handle returned by OpenPrinter must be passed here exactly once. Closing a handle
-    ''' twice, or using it after closing, is undefined. SetLastError lets Marshal.GetLastWin32Error
-    ''' report why a call failed.
-    ''' </summary>
-    <DllImport("winspool.drv", SetLastError:=True, ExactSpelling:=True, CallingConvention:=CallingConvention.StdCall)>
-    Public Shared Function ClosePrinter(ByVal hPrinter As IntPtr) As Boolean
-    End Function
-
-    ''' <summary>
-    ''' The explicit ANSI entry point converts the printer name to the system code page. A name with
-    ''' characters outside that code page will not match any installed printer. Passing IntPtr.Zero
-    ''' as pDefault opens the printer with default access.
-    ''' </summary>
-    <DllImport("winspool.drv", EntryPoint:="OpenPrinterA", SetLastError:=True, CharSet:=System.Runtime.InteropServices.CharSet.Ansi, ExactSpelling:=True, CallingConvention:=CallingConvention.StdCall)>
-    Public Shared Function OpenPrinter(ByVal pPrinterName As String, ByRef phPrinter As IntPtr, ByVal pDefault As IntPtr) As Boolean
-    End Function
-
-    ''' <summary>
-    ''' EnumJobs follows the same two-call sizing as GetPrinter: a first call with cdBuf 0 fills
-    ''' pcbNeeded, and a second call with a buffer that large fills it. FirstJob is the zero-based
-    ''' queue position to start from, and NoJobs is the most jobs to return. pcReturned says how
-    ''' many records were written, and it can be 0 for an empty queue.
-    ''' </summary>
-    <DllImport("winspool.drv", EntryPoint:="EnumJobsA", SetLastError:=True, CharSet:=System.Runtime.InteropServices.CharSet.Ansi, ExactSpelling:=True, CallingConvention:=CallingConvention.StdCall)>
-    Public Shared Function EnumJobs(ByVal hPrinter As IntPtr, ByVal FirstJob As Integer, ByVal NoJobs As Integer, ByVal Level As Integer, ByVal pInfo As IntPtr, ByVal cdBuf As Integer, ByRef pcbNeeded As Integer, ByRef pcReturned As Integer) As Integer
-    End Function
-
-    ''The SetDefaultPrinter function sets the specified printer as the default printer for the current user.
-    ''SetDefaultPrinter() is used to set default printer for the current user.
-    <DllImport("winspool.drv")>
-    Private Shared Function SetDefaultPrinter(ByVal Name As String) As Boolean
-    End Function
-
-    ''' <summary>
     ''' Either argument may be Nothing to match any class or any title. The result is IntPtr.Zero
     ''' when no top-level window matches. Only the first match is returned when several windows
     ''' share a title.
@@ -196,15 +144,6 @@ Partial Public Class Form1
     <System.Runtime.InteropServices.DllImport("kernel32.dll", EntryPoint:="RtlMoveMemory", CharSet:=CharSet.Ansi, ExactSpelling:=True, SetLastError:=True)>
     Private Shared Sub CopyMem(ByVal pTo As VariantType, ByVal uFrom As VariantType, ByVal lSize As Integer)
     End Sub
-
-    ''' <summary>
-    ''' This overload binds the same OpenPrinterA entry point as the one above. A call picks between
-    ''' them by its argument types, so passing an IntPtr or an Integer for the handle chooses a
-    ''' different declaration.
-    ''' </summary>
-    <System.Runtime.InteropServices.DllImport("winspool.drv", EntryPoint:="OpenPrinterA", CharSet:=CharSet.Ansi, ExactSpelling:=True, SetLastError:=True)>
-    Private Shared Function OpenPrinter(<MarshalAs(UnmanagedType.VBByRefStr)> ByRef pPrinterName As String, ByVal phPrinter As Integer, ByVal pDefault As GetPrintingInfos.PRINTER_DEFAULTS) As Integer
-    End Function
 
 
     ''' <summary>

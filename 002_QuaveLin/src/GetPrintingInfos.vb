@@ -224,8 +224,6 @@ Module GetPrintingInfos
     Public ThisJobID As String
     Public ThisJobDateTime As String
     ' 打印"队列"中“"打印文件任务"的状态
-    Public Declare Function ClosePrinter Lib "winspool.drv" (ByVal hPrinter As IntPtr) As Boolean
-    Public Declare Function OpenPrinter Lib "winspool.drv" (ByVal pPrinterName As String, ByRef phPrinter As IntPtr, ByVal pDefault As IntPtr) As Boolean
     Private Declare Function OpenPrinter Lib "winspool.drv" Alias "OpenPrinterA" (ByVal pPrinterName As String, ByVal phPrinter As Integer, ByVal pDefault As PRINTER_DEFAULTS) As Integer
     Private Declare Function EnumJobs Lib "winspool.drv" Alias "EnumJobsA" (ByVal hPrinter As Integer, ByVal FirstJob As Integer, ByVal NoJobs As Integer, ByVal Level As Integer, ByVal pJob As Integer, ByVal cdBuf As Integer, ByVal pcbNeeded As Integer, ByVal pcReturned As Integer) As Integer
     Private Declare Function CloseHandle Lib "kernel32.dll" (ByVal hObject As Integer) As Integer
