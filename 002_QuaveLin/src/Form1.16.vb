@@ -118,6 +118,7 @@ found:
         Dim job As Integer
         ' With one printer or none there is nothing to switch to, so it only beeps.
         If CmbPrinters.Items.Count > 1 Then
+            On Error Resume Next '更改失败，是因为没有管理员权限
             ' Names with quotes or cmd metacharacters are left out, because they would end the
             ' quoted WQL string or be read by cmd.
             If CmbPrinters.Text.IndexOfAny("'""&|<>^%".ToCharArray()) < 0 Then
@@ -125,7 +126,6 @@ found:
                 ' called; job only receives the process id.
                 job = Shell("cmd.exe /c wmic printer where name='" & CmbPrinters.Text & "' set default='TRUE'", AppWinStyle.Hide)
             End If
-            On Error Resume Next '更改失败，是因为没有管理员权限
             If SetDefaultPrinter(CmbPrinters.Text) Then
                 MsgBox("已成功将【" & CmbPrinters.Text & "】设置为默认打印机！", Microsoft.VisualBasic.MsgBoxStyle.Information, "消息")
             Else
@@ -165,8 +165,8 @@ found:
         If ResultCode = 6 Then
             Dim Joba As Integer
             ' The spooler is started without waiting, in case it was stopped.
-            Joba = Shell("cmd.exe /c net start spooler", AppWinStyle.Hide, False)
             On Error Resume Next
+            Joba = Shell("cmd.exe /c net start spooler", AppWinStyle.Hide, False)
             Dim ThisPrinterInfos As Byte
             Dim Rec As Integer = SetPrinter(GetPrintingInfos.ThisPrinterHanlde, 6, ThisPrinterInfos, 2)
             ' On failure Resume stays visible and Pause hidden, so the user can try again.

@@ -396,9 +396,9 @@ Partial Public Class Form1
                 Dim DO_W_BackPage As New Aspose.Words.Document(LBackPage.Text)
                 ' Uses its own file name, separate from TmpPrint.pdf and PrintPdf.pdf written
                 ' below.
-                DO_W_BackPage.Save(AppPath & "\Print.pdf", Aspose.Words.SaveFormat.Pdf)
+                DO_W_BackPage.Save(AppPath & "/Print.pdf", Aspose.Words.SaveFormat.Pdf)
                 DO_W_BackPage = Nothing
-                AsInvertDoc = New Aspose.Pdf.Document(AppPath & "\Print.pdf")
+                AsInvertDoc = New Aspose.Pdf.Document(AppPath & "/Print.pdf")
             Else
                 AsInvertDoc = New Aspose.Pdf.Document(LBackPage.Text)
             End If
@@ -462,7 +462,7 @@ Partial Public Class Form1
             On Error Resume Next
             PageGrid.Rows(RI - 1).Selected = False : PageGrid.Rows(RI).Selected = True
             PageGrid.FirstDisplayedScrollingRowIndex = RI
-            DocSrcFileFullPath = PageGrid.Rows(RI).Cells(3).Value & "\" & PageGrid.Rows(RI).Cells(1).Value & "." & PageGrid.Rows(RI).Cells(2).Value
+            DocSrcFileFullPath = PageGrid.Rows(RI).Cells(3).Value & "/" & PageGrid.Rows(RI).Cells(1).Value & "." & PageGrid.Rows(RI).Cells(2).Value
             DocSrcFileExtName = PageGrid.Rows(RI).Cells(2).Value
 
             ' Any extension containing "doc" goes through Aspose.Words to a temporary PDF; in
@@ -476,7 +476,7 @@ Partial Public Class Form1
                     ' abort flag and leaves the loop, and any other error also ends it.
                     Do
                         On Error Resume Next
-                        doc.Save(TOutputDir.Text & "\" & PageGrid.Rows(RI).Cells(1).Value & ".pdf", Aspose.Words.SaveFormat.Pdf)
+                        doc.Save(TOutputDir.Text & "/" & PageGrid.Rows(RI).Cells(1).Value & ".pdf", Aspose.Words.SaveFormat.Pdf)
                         If Err.Number = 61 And GetPrintingInfos.Abort = False Then
                             ResultCode = MsgBox(TOutputDir.Text.Substring(0, 1) & "盘磁盘空间不足，请释放磁盘空间后重试保存！", vbCritical + vbQuestion + vbOKCancel + vbYesNo, "消息")
                             If ResultCode = vbCancel Then GetPrintingInfos.Abort = True : Exit Do
@@ -488,9 +488,9 @@ Partial Public Class Form1
 
                 End If
                 On Error Resume Next
-                doc.Save(AppPath & "\TmpPrint.pdf", Aspose.Words.SaveFormat.Pdf)
+                doc.Save(AppPath & "/TmpPrint.pdf", Aspose.Words.SaveFormat.Pdf)
 
-                DocSrcFileFullPath = AppPath & "\TmpPrint.pdf"
+                DocSrcFileFullPath = AppPath & "/TmpPrint.pdf"
                 doc = Nothing
 
             End If
@@ -908,7 +908,7 @@ Partial Public Class Form1
                 End If
                 ' Blank or 0 copies count as 1.
                 If ChCustomCopies.Checked Then
-                    ThisCopies = Val(PageGrid.Rows(RI).Cells(5).Value)
+                    ThisCopies = Val(PageGrid.Rows(RI).Cells(6).Value)
                     If ThisCopies = 0 Then ThisCopies = 1
                 Else
                     ThisCopies = NPrintCopies.Value
@@ -946,7 +946,7 @@ Partial Public Class Form1
                     On Error Resume Next
                     ' All three parts are written to the same PrintPdf.pdf, so each Save replaces
                     ' the file the previous StartPrint was given.
-                    AsBackDoc.Save(AppPath + "\PrintPdf.pdf")
+                    AsBackDoc.Save(AppPath + "/PrintPdf.pdf")
                     StartPrint(psPrint.PrinterName, AsBackDoc.Pages.Count, RI, ThisCopies, ChCollate.Checked, ChDualPage.Checked, NPrintPrice.Value)
                     vSkipped = False
 
@@ -965,7 +965,7 @@ Partial Public Class Form1
                     End If
 
                     On Error Resume Next
-                    AsDualDoc.Save(AppPath + "\PrintPdf.pdf")
+                    AsDualDoc.Save(AppPath + "/PrintPdf.pdf")
                     StartPrint(psPrint.PrinterName, AsDualDoc.Pages.Count, RI, ThisCopies, ChCollate.Checked, ChDualPage.Checked, NPrintPrice.Value)
                     On Error Resume Next
                     PrtTaskCount = PrtTaskCount + AsDualDoc.Pages.Count * ThisCopies
@@ -977,7 +977,7 @@ Partial Public Class Form1
 
                     psPrint.Duplex = Duplex.Simplex
                     On Error Resume Next
-                    AsOutDoc.Save(AppPath + "\PrintPdf.pdf")
+                    AsOutDoc.Save(AppPath + "/PrintPdf.pdf")
                     StartPrint(psPrint.PrinterName, AsOutDoc.Pages.Count, RI, ThisCopies, ChCollate.Checked, ChDualPage.Checked, NPrintPrice.Value)
                     On Error Resume Next
                     PrtTaskCount = PrtTaskCount + AsOutDoc.Pages.Count * ThisCopies
@@ -1002,7 +1002,7 @@ Partial Public Class Form1
                 PageGrid.Rows(RI).Cells(8).Value = "打印任务部署中..."
                 vSkipped = True
                 On Error Resume Next
-                AsTitleDoc.Save(AppPath + "\PrintPdf.pdf")
+                AsTitleDoc.Save(AppPath + "/PrintPdf.pdf")
 
                 StartPrint(psPrint.PrinterName, AsTitleDoc.Pages.Count, RI, ThisCopies, ChCollate.Checked, ChDualPage.Checked, NPrintPrice.Value)
                 vSkipped = False
@@ -1022,9 +1022,9 @@ FileOpendAndPrintedLabel:
                 ' out by the same rule and billed at the colour price.
                 If ChWhiteBlackPrint.Checked Then
 
-                    AsInsertDoc.Save(AppPath & "\PrintPdf.pdf")
+                    AsInsertDoc.Save(AppPath & "/PrintPdf.pdf")
                     If ChCustomCopies.Checked Then
-                        ThisCopies = Val(PageGrid.Rows(RI).Cells(5).Value)
+                        ThisCopies = Val(PageGrid.Rows(RI).Cells(6).Value)
                         If ThisCopies = 0 Then ThisCopies = 1
                     Else
                         ThisCopies = NPrintCopies.Value

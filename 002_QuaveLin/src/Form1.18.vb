@@ -29,13 +29,13 @@ Partial Public Class Form1
         Dim Refused As Boolean = False
         ' Tab-separated positional fields: app folder, PDF path, printer, copies, collate, duplex,
         ' total pages.
-        CmdLine = AppPath & vbTab & AppPath & "\" & "PrintPdf.pdf" & vbTab & PrinterName & vbTab & Copies & vbTab & Collate & vbTab & Duplex & vbTab & TotalPages
+        CmdLine = AppPath & vbTab & AppPath & "/" & "PrintPdf.pdf" & vbTab & PrinterName & vbTab & Copies & vbTab & Collate & vbTab & Duplex & vbTab & TotalPages
         ' Recreates each helper executable from its .dll copy when the .exe is missing; copy
         ' errors are ignored.
-        If Dir(AppPath & "\YCBackPrintController.exe") = "" Then On Error Resume Next : FileCopy(AppPath & "\YCBackPrintController.dll", AppPath & "\YCBackPrintController.exe")
-        If Dir(AppPath & "\YCBackPrint.exe") = "" Then On Error Resume Next : FileCopy(AppPath & "\YCBackPrint.dll", AppPath & "\YCBackPrint.exe")
+        If Dir(AppPath & "/YCBackPrintController.exe") = "" Then On Error Resume Next : FileCopy(AppPath & "/YCBackPrintController.dll", AppPath & "/YCBackPrintController.exe")
+        If Dir(AppPath & "/YCBackPrint.exe") = "" Then On Error Resume Next : FileCopy(AppPath & "/YCBackPrint.dll", AppPath & "/YCBackPrint.exe")
         With oProcess
-            .StartInfo.FileName = AppPath & "\YCBackPrintController.exe"
+            .StartInfo.FileName = AppPath & "/YCBackPrintController.exe"
             .StartInfo.Arguments = CmdLine
             .StartInfo.CreateNoWindow = True
             .StartInfo.UseShellExecute = False

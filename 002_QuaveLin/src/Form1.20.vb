@@ -143,8 +143,8 @@ Partial Public Class Form1
         ResultCode = MsgBox("暂停操作？", vbYesNo + vbExclamation + vbDefaultButton2, "消息")
         Dim PrinterInfo As Byte
         If ResultCode = vbYes Then
-            Dim Pid As Integer = Shell("cmd.exe /c net stop spooler", vbHide)
             On Error Resume Next
+            Dim Pid As Integer = Shell("cmd.exe /c net stop spooler", vbHide)
             ' The menu switches to the resumed state only when SetPrinter returns nonzero.
             Dim Rt As Integer = SetPrinter(GetPrintingInfos.ThisPrinterHanlde, 6, PrinterInfo, 1)
             If Rt <> 0 Then

@@ -1,0 +1,226 @@
+Imports System.Diagnostics
+Imports System.IO
+Imports System.Reflection
+Imports System.Text.RegularExpressions
+Imports PdfSharp.Drawing
+Imports PdfSharp.Pdf
+Imports PdfSharp.Pdf.IO
+
+''' <summary>
+''' Mode 4 (print) run from the main window as the non-member start makes it, on the cups-pdf printers that
+''' 002_QuaveLin/start-printer.sh sets up: PDF writes each job it gets as a PDF under ~/PDF, PDF2 under ~/PDF2, a job's
+''' copies as its pages over again. The list is filled as "add files" fills it, Grp4 is set as a user sets it and the
+''' menu's run is clicked; a clock answers the message boxes (the sign-in "no", the others as Answer says) and takes
+''' the steps put in During, each once, while the run goes on.
+''' </summary>
+Public Class PrintJobsTests
+    Private Shared ReadOnly Home As String = Environment.GetEnvironmentVariable("HOME")
+
+    Private NotInheritable Class PrintWindow
+        Implements IDisposable
+        Public ReadOnly Form As New QuaveLin.Form1()
+        Public Answer As DialogResult = DialogResult.No
+        Public ReadOnly During As New Queue(Of Func(Of Boolean))
+        Private WithEvents Clock As New Timer With {.Interval = 50}
+        Private Stepping As Boolean
+
+        Public Sub New(printer As String, ParamArray files As String())
+            Form.Show()
+            Application.DoEvents()
+            ' In-process the executable is the test host, so the program's folder (AppPath, where it writes PrintPdf.pdf
+            ' and finds the print helper) is set to the tests' folder, where QuaveLin.exe lies.
+            GetType(QuaveLin.Form1).Assembly.GetType("QuaveLin.通用").GetField("AppPath").SetValue(Nothing, AppDomain.CurrentDomain.BaseDirectory.TrimEnd("/"c))
+            Clock.Start()
+            Ctl(Of ComboBox)("CmbFunction").SelectedIndex = 4
+            Ctl(Of ComboBox)("CmbPrinters").SelectedItem = printer
+            For Each f As String In files
+                Grid.Rows.Add("√", Path.GetFileNameWithoutExtension(f), "pdf", Path.GetDirectoryName(f))
+            Next
+        End Sub
+
+        Public Function Ctl(Of T As Control)(name As String) As T
+            Return CType(Form.Controls.Find(name, True)(0), T)
+        End Function
+
+        Public ReadOnly Property Grid As DataGridView
+            Get
+                Return Ctl(Of DataGridView)("PageGrid")
+            End Get
+        End Property
+
+        Public Function Menu(name As String) As ToolStripMenuItem
+            Return CType(GetType(QuaveLin.Form1).GetProperty(name, BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(Form), ToolStripMenuItem)
+        End Function
+
+        ''' <summary>Runs one of the window's Click handlers as the event would.</summary>
+        Public Sub Run(handler As String)
+            GetType(QuaveLin.Form1).GetMethod(handler, BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(Form, {Form, EventArgs.Empty})
+            Application.DoEvents()
+        End Sub
+
+        ''' <summary>The menu's run (操作 > 执行), the sign-in answered "no".</summary>
+        Public Sub Print()
+            Answer = DialogResult.No
+            Menu("MenuOpRun").PerformClick()
+            Application.DoEvents()
+        End Sub
+
+        Private Sub Clock_Tick(sender As Object, e As EventArgs) Handles Clock.Tick
+            For Each open As Form In Application.OpenForms.Cast(Of Form)().ToList()
+                If open IsNot Form AndAlso open.Visible AndAlso open.GetType().Name = "MessageBoxForm" Then open.DialogResult = Answer
+            Next
+            If Stepping OrElse During.Count = 0 Then Return
+            Stepping = True
+            If During.Peek()() Then During.Dequeue()
+            Stepping = False
+        End Sub
+
+        Public Sub Dispose() Implements IDisposable.Dispose
+            Clock.Stop()
+            Form.Dispose()
+        End Sub
+    End Class
+
+    Private Shared Function Cups(command As String, arguments As String) As String
+        Dim start As New ProcessStartInfo(command, arguments) With {.UseShellExecute = False, .RedirectStandardOutput = True}
+        start.EnvironmentVariables("LC_ALL") = "C"
+        Using p As Process = Process.Start(start)
+            Dim text As String = p.StandardOutput.ReadToEnd()
+            p.WaitForExit()
+            Return text
+        End Using
+    End Function
+
+    ''' <summary>A PDF whose pages are each filled with one colour.</summary>
+    Private Shared Function MakePdf(file As String, ParamArray colours As XColor()) As String
+        Using pdf As New PdfDocument()
+            For Each c As XColor In colours
+                Dim page As PdfPage = pdf.AddPage()
+                page.Width = PdfSharp.Drawing.XUnit.FromPoint(300) : page.Height = PdfSharp.Drawing.XUnit.FromPoint(400)
+                Using g As XGraphics = XGraphics.FromPdfPage(page)
+                    g.DrawRectangle(New XSolidBrush(c), 20, 20, 260, 360)
+                End Using
+            Next
+            pdf.Save(file)
+        End Using
+        Return file
+    End Function
+
+    Private Shared Function NewFolder() As String
+        Dim dir As String = Path.Combine(Path.GetTempPath(), "quave-print-" & Guid.NewGuid().ToString("N").Substring(0, 8))
+        Directory.CreateDirectory(dir)
+        Return dir
+    End Function
+
+    ''' <summary>The files a cups-pdf printer has written so far.</summary>
+    Private Shared Function Outputs(printer As String) As String()
+        Dim dir As String = Home & "/" & printer
+        Return If(Directory.Exists(dir), Directory.GetFiles(dir, "*.pdf"), New String() {})
+    End Function
+
+    ''' <summary>The files the printer has written since "before", in job order, once there are "count" of them (a minute at most).</summary>
+    Private Shared Function NewOutputs(printer As String, before As String(), count As Integer) As String()
+        Dim found As String() = {}
+        For i As Integer = 1 To 600
+            found = Outputs(printer).Except(before).OrderBy(Function(f) CInt(Regex.Match(f, "job_(\d+)").Groups(1).Value)).ToArray()
+            If found.Length >= count Then Exit For
+            Threading.Thread.Sleep(100)
+        Next
+        Threading.Thread.Sleep(300)
+        Return found
+    End Function
+
+    Private Shared Function Pages(file As String) As Integer
+        Return PdfReader.Open(file, PdfDocumentOpenMode.Import).PageCount
+    End Function
+
+    ''' <summary>
+    ''' Two files to one printer with custom copies: the second file's row is given 2 copies with the set-copies
+    ''' button, the first keeps 1. Each file is one job; the 2-page file comes out twice.
+    ''' </summary>
+    <Fact>
+    Public Sub BatchPrintSendsEachFileAsAJobWithItsOwnCopies()
+        Dim dir As String = NewFolder()
+        Dim a As String = MakePdf(dir & "/a.pdf", XColors.Black, XColors.Black, XColors.Black)
+        Dim b As String = MakePdf(dir & "/b.pdf", XColors.Black, XColors.Black)
+        Dim before As String() = Outputs("PDF")
+        Using w As New PrintWindow("PDF", a, b)
+            w.Ctl(Of CheckBox)("ChCustomCopies").Checked = True
+            w.Grid.CurrentCell = w.Grid.Rows(1).Cells(1)
+            w.Ctl(Of NumericUpDown)("NPrintCopies").Value = 2
+            w.Answer = DialogResult.Yes
+            w.Run("CmdSetCopies_Click")
+            w.Ctl(Of NumericUpDown)("NPrintCopies").Value = 1
+            w.Print()
+        End Using
+        Assert.Equal({3, 4}, NewOutputs("PDF", before, 2).Select(AddressOf Pages))
+    End Sub
+
+    ''' <summary>
+    ''' The black-and-white/colour split: of a file with a black, a red, a grey and a blue page, the black and grey
+    ''' pages go to the main printer (PDF) and the red and blue ones to the colour printer (PDF2).
+    ''' </summary>
+    <Fact>
+    Public Sub ColourPagesGoToTheColourPrinterAndTheRestToTheMainOne()
+        Dim c As String = MakePdf(NewFolder() & "/c.pdf", XColors.Black, XColors.Red, XColors.Gray, XColors.Blue)
+        Dim before As String() = Outputs("PDF"), beforeColour As String() = Outputs("PDF2")
+        Using w As New PrintWindow("PDF", c)
+            w.Ctl(Of CheckBox)("ChWhiteBlackPrint").Checked = True
+            w.Ctl(Of ComboBox)("CmbColorPrinter").SelectedItem = "PDF2"
+            w.Print()
+        End Using
+        Dim plain As String() = NewOutputs("PDF", before, 1), colour As String() = NewOutputs("PDF2", beforeColour, 1)
+        Assert.Equal({2}, plain.Select(AddressOf Pages))
+        Assert.Equal({2}, colour.Select(AddressOf Pages))
+        Dim colours As New Aspose.Pdf.Document(colour(0))
+        Assert.All(Enumerable.Range(1, 2), Sub(i) Assert.Equal(Aspose.Pdf.ColorType.Rgb, colours.Pages(i).ColorType))
+        Dim plains As New Aspose.Pdf.Document(plain(0))
+        Assert.All(Enumerable.Range(1, 2), Sub(i) Assert.NotEqual(Aspose.Pdf.ColorType.Rgb, plains.Pages(i).ColorType))
+    End Sub
+
+    ''' <summary>
+    ''' Printer control on PDF2: "set as default" makes it CUPS' default; during a print run the menu's pause
+    ''' stops the printer, so the job waits in its queue, the menu's delete purges that queue and ends the run
+    ''' (nothing is written), and resume starts the printer again.
+    ''' </summary>
+    <Fact>
+    Public Sub SetDefaultPauseResumeAndPurgeActOnTheCupsPrinter()
+        Dim d As String = MakePdf(NewFolder() & "/d.pdf", XColors.Black)
+        Dim before As String() = Outputs("PDF2")
+        Dim paused As String = "", waiting As String = "", purged As String = Nothing
+        Try
+            Using w As New PrintWindow("PDF2", d)
+                w.Answer = DialogResult.OK
+                w.Run("CmdSetAsDefaultPriner_Click")
+                Assert.Contains("system default destination: PDF2", Cups("lpstat", "-d"))
+                w.During.Enqueue(Function()
+                                     If Not (w.Menu("MenuPause").Available AndAlso w.Menu("MenuPause").Enabled) Then Return False
+                                     w.Answer = DialogResult.Yes
+                                     w.Menu("MenuPause").PerformClick()
+                                     paused = Cups("lpstat", "-p PDF2")
+                                     Return True
+                                 End Function)
+                w.During.Enqueue(Function()
+                                     waiting = Cups("lpstat", "-o PDF2")
+                                     If waiting = "" OrElse Not w.Menu("MenuDel").Available Then Return False
+                                     w.Menu("MenuDel").PerformClick()
+                                     purged = Cups("lpstat", "-o PDF2")
+                                     Return True
+                                 End Function)
+                w.Print()
+                Assert.Contains("disabled", paused)
+                Assert.StartsWith("PDF2-", waiting)
+                Assert.Equal("", purged)
+                Assert.Contains("disabled", Cups("lpstat", "-p PDF2"))
+                w.Answer = DialogResult.Yes
+                w.Run("MenuResume_Click")
+                Assert.Contains("enabled", Cups("lpstat", "-p PDF2"))
+                Assert.DoesNotContain("disabled", Cups("lpstat", "-p PDF2"))
+            End Using
+            Assert.Empty(Outputs("PDF2").Except(before))
+        Finally
+            Cups("cupsenable", "PDF2")
+            Cups("lpoptions", "-d PDF")
+        End Try
+    End Sub
+End Class
