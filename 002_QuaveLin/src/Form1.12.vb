@@ -168,7 +168,7 @@ Partial Public Class Form1
         Dim SW As Byte
         Dim Rcx As Integer
 
-        If ListBox1.Items.Count = 0 Then
+        If ListBox1.Items.Count = 0 And CmbFunction.SelectedIndex <> 4 Then
             Exit Sub
         End If
         ' Function index 4 is the printer queue mode. There, the delete command acts on print jobs

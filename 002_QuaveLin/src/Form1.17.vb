@@ -452,7 +452,7 @@ Partial Public Class Form1
             SncTo1 = 0 : SncTo2 = TTokenToolsWords.GetUpperBound(0)
         End If
         MenuPause.Enabled = True : MenuResume.Enabled = False
-        MenuPause.Visible = True : MenuResume.Visible = True
+        MenuPause.Visible = True : MenuResume.Visible = True : MenuDel.Visible = True
         For RI = NN To MM Step DD
             Dim TaskTotalPageCount As Integer = 0
 
@@ -1069,7 +1069,7 @@ NextDocFile:
         Next
         SetControlsState(False)
         MenuPause.Enabled = True : MenuResume.Enabled = False
-        MenuPause.Visible = False : MenuResume.Visible = False
+        MenuPause.Visible = False : MenuResume.Visible = False : MenuDel.Visible = False
     End Sub
 
 

@@ -22,7 +22,7 @@ Public Class PrintJobsTests
         Public Answer As DialogResult = DialogResult.No
         Public ReadOnly During As New Queue(Of Func(Of Boolean))
         Private WithEvents Clock As New Timer With {.Interval = 50}
-        Private Stepping As Boolean
+        Private Deadline As Date = Date.MaxValue
 
         Public Sub New(printer As String, ParamArray files As String())
             Form.Show()
@@ -58,21 +58,34 @@ Public Class PrintJobsTests
             Application.DoEvents()
         End Sub
 
-        ''' <summary>The menu's run (操作 > 执行), the sign-in answered "no".</summary>
+        ''' <summary>The menu's run (操作 > 执行), the sign-in answered "no". A run still going after two minutes is
+        ''' ended by starting the printers and purging their queues, so a stuck run fails the test instead of hanging it.</summary>
         Public Sub Print()
             Answer = DialogResult.No
+            Deadline = Now.AddMinutes(2)
             Menu("MenuOpRun").PerformClick()
             Application.DoEvents()
         End Sub
+
+        ''' <summary>A step of During: clicks the menu item once the window offers it. The click comes after the
+        ''' clock's turn (a box opened inside it would never be answered), and the clock answers its message box so.</summary>
+        Public Function Click(item As String, answer As DialogResult) As Boolean
+            If Not (Menu(item).Available AndAlso Menu(item).Enabled) Then Return False
+            Me.Answer = answer
+            Form.BeginInvoke(New Action(AddressOf Menu(item).PerformClick))
+            Return True
+        End Function
 
         Private Sub Clock_Tick(sender As Object, e As EventArgs) Handles Clock.Tick
             For Each open As Form In Application.OpenForms.Cast(Of Form)().ToList()
                 If open IsNot Form AndAlso open.Visible AndAlso open.GetType().Name = "MessageBoxForm" Then open.DialogResult = Answer
             Next
-            If Stepping OrElse During.Count = 0 Then Return
-            Stepping = True
-            If During.Peek()() Then During.Dequeue()
-            Stepping = False
+            If Now > Deadline Then
+                Deadline = Date.MaxValue
+                Cups("cupsenable", "PDF PDF2")
+                Cups("cancel", "-a PDF PDF2")
+            End If
+            If During.Count > 0 AndAlso During.Peek()() Then During.Dequeue()
         End Sub
 
         Public Sub Dispose() Implements IDisposable.Dispose
@@ -193,19 +206,18 @@ Public Class PrintJobsTests
                 w.Answer = DialogResult.OK
                 w.Run("CmdSetAsDefaultPriner_Click")
                 Assert.Contains("system default destination: PDF2", Cups("lpstat", "-d"))
+                w.During.Enqueue(Function() w.Click("MenuPause", DialogResult.Yes))
                 w.During.Enqueue(Function()
-                                     If Not (w.Menu("MenuPause").Available AndAlso w.Menu("MenuPause").Enabled) Then Return False
-                                     w.Answer = DialogResult.Yes
-                                     w.Menu("MenuPause").PerformClick()
                                      paused = Cups("lpstat", "-p PDF2")
-                                     Return True
+                                     Return paused.Contains("disabled")
                                  End Function)
                 w.During.Enqueue(Function()
                                      waiting = Cups("lpstat", "-o PDF2")
-                                     If waiting = "" OrElse Not w.Menu("MenuDel").Available Then Return False
-                                     w.Menu("MenuDel").PerformClick()
+                                     Return waiting <> "" AndAlso w.Click("MenuDel", DialogResult.Yes)
+                                 End Function)
+                w.During.Enqueue(Function()
                                      purged = Cups("lpstat", "-o PDF2")
-                                     Return True
+                                     Return purged = ""
                                  End Function)
                 w.Print()
                 Assert.Contains("disabled", paused)
