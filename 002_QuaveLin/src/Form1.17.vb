@@ -142,6 +142,8 @@ Partial Public Class Form1
                 Exit Sub
             End If
         End If
+        ' Mono's PrinterSettings throws for a name no printer has (.NET only leaves IsValid false).
+        On Error Resume Next
         Dim vpn As New PrinterSettings
         vpn.PrinterName = CmbPrinters.Text
         ' IsValid is false when the name matches no installed printer.
@@ -159,6 +161,7 @@ Partial Public Class Form1
                 Exit Sub
             End If
         End If
+        On Error GoTo 0
         Dim AsPrinterStatus As String
         AsPrinterStatus = GetPrinterStatusMessage(-1, CmbPrinters.Text)
         If ChWordToPdf.Checked = False Then
@@ -870,12 +873,13 @@ Partial Public Class Form1
                 End If
                 AsInvertDoc.Dispose()
                 AsInvertDoc = Nothing
-                ' The bound back page is appended after the last page of each document sent.
+                ' The bound back page follows every page of each document sent, so that duplex printing puts it
+                ' on the back of each sheet.
                 If ChBindBackPage.Checked Then
                     If ChWhiteBlackPrint.Checked Then
                         On Error Resume Next
                         AsInsertDoc.Pages.Add(AsBackPage)
-                        For IN_Pg = AsInsertDoc.Pages.Count - 1 To 1
+                        For IN_Pg = AsInsertDoc.Pages.Count - 2 To 1 Step -1
                             AsInsertDoc.Pages.Insert(IN_Pg + 1, AsBackPage)
                         Next
                     End If
@@ -883,25 +887,25 @@ Partial Public Class Form1
 
                         On Error Resume Next
                         AsBackDoc.Pages.Add(AsBackPage)
-                        For IN_Pg = AsBackDoc.Pages.Count - 1 To 1
+                        For IN_Pg = AsBackDoc.Pages.Count - 2 To 1 Step -1
                             AsBackDoc.Pages.Insert(IN_Pg + 1, AsBackPage)
                         Next
 
                         On Error Resume Next
                         AsDualDoc.Pages.Add(AsBackPage)
-                        For IN_Pg = AsDualDoc.Pages.Count - 1 To 1
+                        For IN_Pg = AsDualDoc.Pages.Count - 2 To 1 Step -1
                             AsDualDoc.Pages.Insert(IN_Pg + 1, AsBackPage)
                         Next
 
                         On Error Resume Next
                         AsOutDoc.Pages.Add(AsBackPage)
-                        For IN_Pg = AsOutDoc.Pages.Count - 1 To 1
+                        For IN_Pg = AsOutDoc.Pages.Count - 2 To 1 Step -1
                             AsOutDoc.Pages.Insert(IN_Pg + 1, AsBackPage)
                         Next
                     Else
                         On Error Resume Next
                         AsTitleDoc.Pages.Add(AsBackPage)
-                        For IN_Pg = AsTitleDoc.Pages.Count - 1 To 1
+                        For IN_Pg = AsTitleDoc.Pages.Count - 2 To 1 Step -1
                             AsTitleDoc.Pages.Insert(IN_Pg + 1, AsBackPage)
                         Next
                     End If

@@ -110,7 +110,7 @@ Partial Public Class Form1
         ' Totals use the last page count read from the registry before exit, times copies.
         PrintingPage = PrintingPage * Copies
         TotalPrinted = TotalPrinted + PrintingPage
-        If ChRecordSum.Checked Then PrintSum = PrintSum + (PrintingPage * PrintPrice)
+        If ChRecordSum.Checked Then PrintSum = PrintSum + (PrintingPage * PrintPrice / 100)
     End Function
 
     ''' <summary>

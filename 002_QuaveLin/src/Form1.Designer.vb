@@ -2350,7 +2350,7 @@ Partial Class Form1
         Me.LPrintStatus.Name = "LPrintStatus"
         Me.LPrintStatus.Size = New System.Drawing.Size(119, 12)
         Me.LPrintStatus.TabIndex = 26
-        Me.LPrintStatus.Tag = "打印状态：已打印0页"
+        Me.LPrintStatus.Tag = "打印状态：已打印"
         Me.LPrintStatus.Text = "打印状态：已打印0页"
         '
         'Label16
