@@ -28,8 +28,11 @@ Public Class PrintJobsTests
             Form.Show()
             Application.DoEvents()
             ' In-process the executable is the test host, so the program's folder (AppPath, where it writes PrintPdf.pdf
-            ' and finds the print helper) is set to the tests' folder, where QuaveLin.exe lies.
-            GetType(QuaveLin.Form1).Assembly.GetType("QuaveLin.通用").GetField("AppPath").SetValue(Nothing, AppDomain.CurrentDomain.BaseDirectory.TrimEnd("/"c))
+            ' and finds the print helper) is set to the tests' folder, where QuaveLin.exe lies. The helper's .exe, which
+            ' the program makes from its .dll when it is missing, is made afresh from the one just built.
+            Dim program As String = AppDomain.CurrentDomain.BaseDirectory.TrimEnd("/"c)
+            GetType(QuaveLin.Form1).Assembly.GetType("QuaveLin.通用").GetField("AppPath").SetValue(Nothing, program)
+            File.Delete(program & "/YCBackPrintController.exe")
             Clock.Start()
             Ctl(Of ComboBox)("CmbFunction").SelectedIndex = 4
             Ctl(Of ComboBox)("CmbPrinters").SelectedItem = printer
@@ -171,19 +174,22 @@ Public Class PrintJobsTests
 
     ''' <summary>
     ''' The black-and-white/colour split: of a file with a black, a red, a grey and a blue page, the black and grey
-    ''' pages go to the main printer (PDF) and the red and blue ones to the colour printer (PDF2).
+    ''' pages go to the main printer (PDF) and the red and blue ones to the colour printer (PDF2); a black page's file
+    ''' goes to the main printer only.
     ''' </summary>
     <Fact>
     Public Sub ColourPagesGoToTheColourPrinterAndTheRestToTheMainOne()
-        Dim c As String = MakePdf(NewFolder() & "/c.pdf", XColors.Black, XColors.Red, XColors.Gray, XColors.Blue)
+        Dim dir As String = NewFolder()
+        Dim c As String = MakePdf(dir & "/c.pdf", XColors.Black, XColors.Red, XColors.Gray, XColors.Blue)
+        Dim k As String = MakePdf(dir & "/k.pdf", XColors.Black)
         Dim before As String() = Outputs("PDF"), beforeColour As String() = Outputs("PDF2")
-        Using w As New PrintWindow("PDF", c)
+        Using w As New PrintWindow("PDF", c, k)
             w.Ctl(Of CheckBox)("ChWhiteBlackPrint").Checked = True
             w.Ctl(Of ComboBox)("CmbColorPrinter").SelectedItem = "PDF2"
             w.Print()
         End Using
-        Dim plain As String() = NewOutputs("PDF", before, 1), colour As String() = NewOutputs("PDF2", beforeColour, 1)
-        Assert.Equal({2}, plain.Select(AddressOf Pages))
+        Dim plain As String() = NewOutputs("PDF", before, 2), colour As String() = NewOutputs("PDF2", beforeColour, 1)
+        Assert.Equal({2, 1}, plain.Select(AddressOf Pages))
         Assert.Equal({2}, colour.Select(AddressOf Pages))
         Dim colours As New Aspose.Pdf.Document(colour(0))
         Assert.All(Enumerable.Range(1, 2), Sub(i) Assert.Equal(Aspose.Pdf.ColorType.Rgb, colours.Pages(i).ColorType))

@@ -15,6 +15,8 @@ Friend Module PrintController
         Dim pdf As String = fields(1), printer As String = fields(2), copies As Integer = Math.Max(1, CInt(Val(fields(3))))
         Dim total As Integer = CInt(Val(fields(6)))
         SaveSetting("TordeLinTools", "Default", "Printing", "正在打印...0")
+        ' A document of no pages (the colour part of a file without colour pages) leaves the printer alone.
+        If total < 1 Then Return 0
         Dim options As String = "-d " & printer & " -n " & copies
         If Val(fields(4)) <> 0 Then options &= " -o collate=true"
         options &= If(Val(fields(5)) <> 0, " -o sides=two-sided-long-edge", " -o sides=one-sided")
