@@ -454,7 +454,7 @@ Partial Public Class Form1
             ' FileOpendIndex - SncTo1 picks the line for each pass.
             SncTo1 = 0 : SncTo2 = TTokenToolsWords.GetUpperBound(0)
         End If
-        MenuPause.Enabled = True : MenuResume.Enabled = False
+        MenuPause.Enabled = True : MenuResume.Enabled = True
         MenuPause.Visible = True : MenuResume.Visible = True : MenuDel.Visible = True
         For RI = NN To MM Step DD
             Dim TaskTotalPageCount As Integer = 0

@@ -13,6 +13,7 @@ Imports PdfSharp.Pdf.IO
 ''' menu's run is clicked; a clock answers the message boxes (the sign-in "no", the others as Answer says) and takes
 ''' the steps put in During, each once, while the run goes on.
 ''' </summary>
+<Collection("QuaveLin window")>
 Public Class PrintJobsTests
     Private Shared ReadOnly Home As String = Environment.GetEnvironmentVariable("HOME")
 
@@ -21,7 +22,7 @@ Public Class PrintJobsTests
         Public ReadOnly Form As New QuaveLin.Form1()
         Public Answer As DialogResult = DialogResult.No
         Public ReadOnly During As New Queue(Of Func(Of Boolean))
-        Private WithEvents Clock As New Timer With {.Interval = 50}
+        Private WithEvents Clock As New Timer With {.Interval = 50}, Stepper As New Timer With {.Interval = 50}
         Private Deadline As Date = Date.MaxValue
 
         Public Sub New(printer As String, ParamArray files As String())
@@ -34,6 +35,7 @@ Public Class PrintJobsTests
             GetType(QuaveLin.Form1).Assembly.GetType("QuaveLin.通用").GetField("AppPath").SetValue(Nothing, program)
             File.Delete(program & "/YCBackPrintController.exe")
             Clock.Start()
+            Stepper.Start()
             Ctl(Of ComboBox)("CmbFunction").SelectedIndex = 4
             Ctl(Of ComboBox)("CmbPrinters").SelectedItem = printer
             For Each f As String In files
@@ -70,12 +72,12 @@ Public Class PrintJobsTests
             Application.DoEvents()
         End Sub
 
-        ''' <summary>A step of During: clicks the menu item once the window offers it. The click comes after the
-        ''' clock's turn (a box opened inside it would never be answered), and the clock answers its message box so.</summary>
+        ''' <summary>A step of During: clicks the menu item once the window offers it; the clock answers its message box
+        ''' so (the steps have their own timer, as a timer does not tick again inside its own turn).</summary>
         Public Function Click(item As String, answer As DialogResult) As Boolean
             If Not (Menu(item).Available AndAlso Menu(item).Enabled) Then Return False
             Me.Answer = answer
-            Form.BeginInvoke(New Action(AddressOf Menu(item).PerformClick))
+            Menu(item).PerformClick()
             Return True
         End Function
 
@@ -88,11 +90,15 @@ Public Class PrintJobsTests
                 Cups("cupsenable", "PDF PDF2")
                 Cups("cancel", "-a PDF PDF2")
             End If
+        End Sub
+
+        Private Sub Stepper_Tick(sender As Object, e As EventArgs) Handles Stepper.Tick
             If During.Count > 0 AndAlso During.Peek()() Then During.Dequeue()
         End Sub
 
         Public Sub Dispose() Implements IDisposable.Dispose
             Clock.Stop()
+            Stepper.Stop()
             Form.Dispose()
         End Sub
     End Class
@@ -198,44 +204,40 @@ Public Class PrintJobsTests
     End Sub
 
     ''' <summary>
-    ''' Printer control on PDF2: "set as default" makes it CUPS' default; during a print run the menu's pause
-    ''' stops the printer, so the job waits in its queue, the menu's delete purges that queue and ends the run
-    ''' (nothing is written), and resume starts the printer again.
+    ''' Printer control on PDF2: "set as default" makes it CUPS' default. During a run of two files the menu's pause
+    ''' stops the printer, so the first file's job waits in its queue, and the menu's resume starts the printer and
+    ''' the job is printed; paused again, the second file's job waits and the menu's delete purges the queue and
+    ''' ends the run.
     ''' </summary>
     <Fact>
     Public Sub SetDefaultPauseResumeAndPurgeActOnTheCupsPrinter()
-        Dim d As String = MakePdf(NewFolder() & "/d.pdf", XColors.Black)
+        Dim dir As String = NewFolder()
+        Dim d As String = MakePdf(dir & "/d.pdf", XColors.Black), e As String = MakePdf(dir & "/e.pdf", XColors.Black, XColors.Black)
         Dim before As String() = Outputs("PDF2")
-        Dim paused As String = "", waiting As String = "", purged As String = Nothing
+        Dim seen As New List(Of String)
         Try
-            Using w As New PrintWindow("PDF2", d)
+            Using w As New PrintWindow("PDF2", d, e)
                 w.Answer = DialogResult.OK
                 w.Run("CmdSetAsDefaultPriner_Click")
                 Assert.Contains("system default destination: PDF2", Cups("lpstat", "-d"))
-                w.During.Enqueue(Function() w.Click("MenuPause", DialogResult.Yes))
-                w.During.Enqueue(Function()
-                                     paused = Cups("lpstat", "-p PDF2")
-                                     Return paused.Contains("disabled")
-                                 End Function)
-                w.During.Enqueue(Function()
-                                     waiting = Cups("lpstat", "-o PDF2")
-                                     Return waiting <> "" AndAlso w.Click("MenuDel", DialogResult.Yes)
-                                 End Function)
-                w.During.Enqueue(Function()
-                                     purged = Cups("lpstat", "-o PDF2")
-                                     Return purged = ""
-                                 End Function)
+                ' A step that waits until lpstat shows what matches and the menu item can be clicked, and notes what lpstat showed.
+                Dim after = Function(pattern As String, click As Func(Of Boolean)) As Func(Of Boolean)
+                                Return Function()
+                                           Dim shown As String = Cups("lpstat", "-p PDF2 -o PDF2")
+                                           If Not Regex.IsMatch(shown, pattern) OrElse Not click() Then Return False
+                                           seen.Add(shown)
+                                           Return True
+                                       End Function
+                            End Function
+                w.During.Enqueue(after("printer PDF2", Function() w.Click("MenuPause", DialogResult.Yes)))
+                w.During.Enqueue(after("(?s)disabled.*\nPDF2-", Function() w.Click("MenuResume", DialogResult.Yes)))
+                w.During.Enqueue(Function() Outputs("PDF2").Except(before).Any() AndAlso Cups("lpstat", "-o PDF2") = "" AndAlso w.Click("MenuPause", DialogResult.Yes))
+                w.During.Enqueue(after("(?s)disabled.*\nPDF2-", Function() w.Click("MenuDel", DialogResult.Yes)))
+                w.During.Enqueue(after("^printer PDF2 disabled[^\n]*\n\s*Paused\s*$", Function() True))
                 w.Print()
-                Assert.Contains("disabled", paused)
-                Assert.StartsWith("PDF2-", waiting)
-                Assert.Equal("", purged)
-                Assert.Contains("disabled", Cups("lpstat", "-p PDF2"))
-                w.Answer = DialogResult.Yes
-                w.Run("MenuResume_Click")
-                Assert.Contains("enabled", Cups("lpstat", "-p PDF2"))
-                Assert.DoesNotContain("disabled", Cups("lpstat", "-p PDF2"))
             End Using
-            Assert.Empty(Outputs("PDF2").Except(before))
+            Assert.Equal(4, seen.Count)
+            Assert.Equal({1}, NewOutputs("PDF2", before, 1).Select(AddressOf Pages))
         Finally
             Cups("cupsenable", "PDF2")
             Cups("lpoptions", "-d PDF")
