@@ -373,7 +373,7 @@ Partial Public Class Form1
         NPrintCopies.Value = 1
         ChDualPage.Checked = False
         ChColorPrint.Checked = False
-        If CmbPrinters.SelectedIndex > 1 Then
+        If CmbPrinters.SelectedIndex > 0 Then
             ' PrinterSettings queries the driver by name. Duplex and colour are offered only if
             ' the driver reports them.
             Dim ThisPrinter As New System.Drawing.Printing.PrinterSettings
