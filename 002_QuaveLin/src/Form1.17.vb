@@ -142,6 +142,8 @@ Partial Public Class Form1
                 Exit Sub
             End If
         End If
+        ' Mono's PrinterSettings throws for a name no printer has (.NET only leaves IsValid false).
+        On Error Resume Next
         Dim vpn As New PrinterSettings
         vpn.PrinterName = CmbPrinters.Text
         ' IsValid is false when the name matches no installed printer.
@@ -159,6 +161,7 @@ Partial Public Class Form1
                 Exit Sub
             End If
         End If
+        On Error GoTo 0
         Dim AsPrinterStatus As String
         AsPrinterStatus = GetPrinterStatusMessage(-1, CmbPrinters.Text)
         If ChWordToPdf.Checked = False Then
@@ -396,9 +399,9 @@ Partial Public Class Form1
                 Dim DO_W_BackPage As New Aspose.Words.Document(LBackPage.Text)
                 ' Uses its own file name, separate from TmpPrint.pdf and PrintPdf.pdf written
                 ' below.
-                DO_W_BackPage.Save(AppPath & "\Print.pdf", Aspose.Words.SaveFormat.Pdf)
+                DO_W_BackPage.Save(AppPath & "/Print.pdf", Aspose.Words.SaveFormat.Pdf)
                 DO_W_BackPage = Nothing
-                AsInvertDoc = New Aspose.Pdf.Document(AppPath & "\Print.pdf")
+                AsInvertDoc = New Aspose.Pdf.Document(AppPath & "/Print.pdf")
             Else
                 AsInvertDoc = New Aspose.Pdf.Document(LBackPage.Text)
             End If
@@ -451,8 +454,8 @@ Partial Public Class Form1
             ' FileOpendIndex - SncTo1 picks the line for each pass.
             SncTo1 = 0 : SncTo2 = TTokenToolsWords.GetUpperBound(0)
         End If
-        MenuPause.Enabled = True : MenuResume.Enabled = False
-        MenuPause.Visible = True : MenuResume.Visible = True
+        MenuPause.Enabled = True : MenuResume.Enabled = True
+        MenuPause.Visible = True : MenuResume.Visible = True : MenuDel.Visible = True
         For RI = NN To MM Step DD
             Dim TaskTotalPageCount As Integer = 0
 
@@ -462,7 +465,7 @@ Partial Public Class Form1
             On Error Resume Next
             PageGrid.Rows(RI - 1).Selected = False : PageGrid.Rows(RI).Selected = True
             PageGrid.FirstDisplayedScrollingRowIndex = RI
-            DocSrcFileFullPath = PageGrid.Rows(RI).Cells(3).Value & "\" & PageGrid.Rows(RI).Cells(1).Value & "." & PageGrid.Rows(RI).Cells(2).Value
+            DocSrcFileFullPath = PageGrid.Rows(RI).Cells(3).Value & "/" & PageGrid.Rows(RI).Cells(1).Value & "." & PageGrid.Rows(RI).Cells(2).Value
             DocSrcFileExtName = PageGrid.Rows(RI).Cells(2).Value
 
             ' Any extension containing "doc" goes through Aspose.Words to a temporary PDF; in
@@ -476,7 +479,7 @@ Partial Public Class Form1
                     ' abort flag and leaves the loop, and any other error also ends it.
                     Do
                         On Error Resume Next
-                        doc.Save(TOutputDir.Text & "\" & PageGrid.Rows(RI).Cells(1).Value & ".pdf", Aspose.Words.SaveFormat.Pdf)
+                        doc.Save(TOutputDir.Text & "/" & PageGrid.Rows(RI).Cells(1).Value & ".pdf", Aspose.Words.SaveFormat.Pdf)
                         If Err.Number = 61 And GetPrintingInfos.Abort = False Then
                             ResultCode = MsgBox(TOutputDir.Text.Substring(0, 1) & "盘磁盘空间不足，请释放磁盘空间后重试保存！", vbCritical + vbQuestion + vbOKCancel + vbYesNo, "消息")
                             If ResultCode = vbCancel Then GetPrintingInfos.Abort = True : Exit Do
@@ -488,9 +491,9 @@ Partial Public Class Form1
 
                 End If
                 On Error Resume Next
-                doc.Save(AppPath & "\TmpPrint.pdf", Aspose.Words.SaveFormat.Pdf)
+                doc.Save(AppPath & "/TmpPrint.pdf", Aspose.Words.SaveFormat.Pdf)
 
-                DocSrcFileFullPath = AppPath & "\TmpPrint.pdf"
+                DocSrcFileFullPath = AppPath & "/TmpPrint.pdf"
                 doc = Nothing
 
             End If
@@ -870,12 +873,13 @@ Partial Public Class Form1
                 End If
                 AsInvertDoc.Dispose()
                 AsInvertDoc = Nothing
-                ' The bound back page is appended after the last page of each document sent.
+                ' The bound back page follows every page of each document sent, so that duplex printing puts it
+                ' on the back of each sheet.
                 If ChBindBackPage.Checked Then
                     If ChWhiteBlackPrint.Checked Then
                         On Error Resume Next
                         AsInsertDoc.Pages.Add(AsBackPage)
-                        For IN_Pg = AsInsertDoc.Pages.Count - 1 To 1
+                        For IN_Pg = AsInsertDoc.Pages.Count - 2 To 1 Step -1
                             AsInsertDoc.Pages.Insert(IN_Pg + 1, AsBackPage)
                         Next
                     End If
@@ -883,32 +887,32 @@ Partial Public Class Form1
 
                         On Error Resume Next
                         AsBackDoc.Pages.Add(AsBackPage)
-                        For IN_Pg = AsBackDoc.Pages.Count - 1 To 1
+                        For IN_Pg = AsBackDoc.Pages.Count - 2 To 1 Step -1
                             AsBackDoc.Pages.Insert(IN_Pg + 1, AsBackPage)
                         Next
 
                         On Error Resume Next
                         AsDualDoc.Pages.Add(AsBackPage)
-                        For IN_Pg = AsDualDoc.Pages.Count - 1 To 1
+                        For IN_Pg = AsDualDoc.Pages.Count - 2 To 1 Step -1
                             AsDualDoc.Pages.Insert(IN_Pg + 1, AsBackPage)
                         Next
 
                         On Error Resume Next
                         AsOutDoc.Pages.Add(AsBackPage)
-                        For IN_Pg = AsOutDoc.Pages.Count - 1 To 1
+                        For IN_Pg = AsOutDoc.Pages.Count - 2 To 1 Step -1
                             AsOutDoc.Pages.Insert(IN_Pg + 1, AsBackPage)
                         Next
                     Else
                         On Error Resume Next
                         AsTitleDoc.Pages.Add(AsBackPage)
-                        For IN_Pg = AsTitleDoc.Pages.Count - 1 To 1
+                        For IN_Pg = AsTitleDoc.Pages.Count - 2 To 1 Step -1
                             AsTitleDoc.Pages.Insert(IN_Pg + 1, AsBackPage)
                         Next
                     End If
                 End If
                 ' Blank or 0 copies count as 1.
                 If ChCustomCopies.Checked Then
-                    ThisCopies = Val(PageGrid.Rows(RI).Cells(5).Value)
+                    ThisCopies = Val(PageGrid.Rows(RI).Cells(6).Value)
                     If ThisCopies = 0 Then ThisCopies = 1
                 Else
                     ThisCopies = NPrintCopies.Value
@@ -946,7 +950,7 @@ Partial Public Class Form1
                     On Error Resume Next
                     ' All three parts are written to the same PrintPdf.pdf, so each Save replaces
                     ' the file the previous StartPrint was given.
-                    AsBackDoc.Save(AppPath + "\PrintPdf.pdf")
+                    AsBackDoc.Save(AppPath + "/PrintPdf.pdf")
                     StartPrint(psPrint.PrinterName, AsBackDoc.Pages.Count, RI, ThisCopies, ChCollate.Checked, ChDualPage.Checked, NPrintPrice.Value)
                     vSkipped = False
 
@@ -965,7 +969,7 @@ Partial Public Class Form1
                     End If
 
                     On Error Resume Next
-                    AsDualDoc.Save(AppPath + "\PrintPdf.pdf")
+                    AsDualDoc.Save(AppPath + "/PrintPdf.pdf")
                     StartPrint(psPrint.PrinterName, AsDualDoc.Pages.Count, RI, ThisCopies, ChCollate.Checked, ChDualPage.Checked, NPrintPrice.Value)
                     On Error Resume Next
                     PrtTaskCount = PrtTaskCount + AsDualDoc.Pages.Count * ThisCopies
@@ -977,7 +981,7 @@ Partial Public Class Form1
 
                     psPrint.Duplex = Duplex.Simplex
                     On Error Resume Next
-                    AsOutDoc.Save(AppPath + "\PrintPdf.pdf")
+                    AsOutDoc.Save(AppPath + "/PrintPdf.pdf")
                     StartPrint(psPrint.PrinterName, AsOutDoc.Pages.Count, RI, ThisCopies, ChCollate.Checked, ChDualPage.Checked, NPrintPrice.Value)
                     On Error Resume Next
                     PrtTaskCount = PrtTaskCount + AsOutDoc.Pages.Count * ThisCopies
@@ -1002,7 +1006,7 @@ Partial Public Class Form1
                 PageGrid.Rows(RI).Cells(8).Value = "打印任务部署中..."
                 vSkipped = True
                 On Error Resume Next
-                AsTitleDoc.Save(AppPath + "\PrintPdf.pdf")
+                AsTitleDoc.Save(AppPath + "/PrintPdf.pdf")
 
                 StartPrint(psPrint.PrinterName, AsTitleDoc.Pages.Count, RI, ThisCopies, ChCollate.Checked, ChDualPage.Checked, NPrintPrice.Value)
                 vSkipped = False
@@ -1022,9 +1026,9 @@ FileOpendAndPrintedLabel:
                 ' out by the same rule and billed at the colour price.
                 If ChWhiteBlackPrint.Checked Then
 
-                    AsInsertDoc.Save(AppPath & "\PrintPdf.pdf")
+                    AsInsertDoc.Save(AppPath & "/PrintPdf.pdf")
                     If ChCustomCopies.Checked Then
-                        ThisCopies = Val(PageGrid.Rows(RI).Cells(5).Value)
+                        ThisCopies = Val(PageGrid.Rows(RI).Cells(6).Value)
                         If ThisCopies = 0 Then ThisCopies = 1
                     Else
                         ThisCopies = NPrintCopies.Value
@@ -1069,7 +1073,7 @@ NextDocFile:
         Next
         SetControlsState(False)
         MenuPause.Enabled = True : MenuResume.Enabled = False
-        MenuPause.Visible = False : MenuResume.Visible = False
+        MenuPause.Visible = False : MenuResume.Visible = False : MenuDel.Visible = False
     End Sub
 
 
