@@ -11,11 +11,11 @@ Partial Public Class Form1
         ' Without a successful login, later steps limit non-members to partial output.
         If IsValidated = False Then VIPLogin(IsValidated, "请尚未登录VIP会员，将不能完全转换整份Pdf的所有页面！")
         SetControlsState(True)
-        ' Video mode needs Cutmedia32.exe. If it is absent, it is created as a copy of
-        ' Cutmedia32.dll, and any copy error is ignored.
-        If CmbPdfConvertTo.SelectedIndex = 5 And Dir(AppPath & "\Cutmedia32.exe", vbNormal) = "" Then
+        ' Video mode needs CutMedia32.exe. If it is absent, it is created as a copy of
+        ' CutMedia32.dll, and any copy error is ignored.
+        If CmbPdfConvertTo.SelectedIndex = 5 And Dir(AppPath & "/CutMedia32.exe", vbNormal) = "" Then
             On Error Resume Next
-            FileCopy(AppPath & "\Cutmedia32.dll", AppPath & "\Cutmedia32.exe")
+            FileCopy(AppPath & "/CutMedia32.dll", AppPath & "/CutMedia32.exe")
         End If
         Dim PDF As Aspose.Pdf.Document
         Dim WDoc As Aspose.Words.Document
@@ -26,16 +26,16 @@ Partial Public Class Form1
         Dim FW As Integer, FH As Integer
         Dim BmX As Integer, bmY As Integer
         Dim bIsCouple As Boolean = False
-        Dim ImgRow As Integer = 1, ImgCol As Integer = 1, CZImgPath As String = AppPath & "\Canvas.bmp", ITotalImgs As Integer, Cpw As Integer, Cph As Integer
+        Dim ImgRow As Integer = 1, ImgCol As Integer = 1, CZImgPath As String = AppPath & "/Canvas.bmp", ITotalImgs As Integer, Cpw As Integer, Cph As Integer
         Dim FwMargin As Integer = 0, FhMargin As Integer = 0, FwRoundMargin As Integer = 0, IntCR As Integer = 0, IntCho As Integer = 0
         '覆盖排列页模式
         If CmbPdfConvertTo.SelectedIndex = 8 And NImgCoupleRow.Value * NImgCoupleCol.Value > 1 Then
             ImgRow = NImgCoupleRow.Value : ImgCol = NImgCoupleCol.Value : ITotalImgs = ImgRow * ImgCol
-            CimgFile = AppPath & "\Canvas.jpg"
+            CimgFile = AppPath & "/Canvas.jpg"
             ZoomPic(CimgFile, CimgFile, 1654, 2340)
-            CimgFile = AppPath & "\Canvas.jpg"
+            CimgFile = AppPath & "/Canvas.jpg"
             ZoomPic(CimgFile, CZImgPath, 1654, 2340)
-            CZImgPath = AppPath & "\Canvas.bmp"
+            CZImgPath = AppPath & "/Canvas.bmp"
             bIsCouple = True
             ' The same margin value is used for the outer border and for the gap between cells. It
             ' is 0 when ChAddSpace is off.
@@ -56,7 +56,7 @@ Partial Public Class Form1
             PageGrid.FirstDisplayedScrollingRowIndex = A
             ' Row cells hold the folder (3), the name (1) and the extension (2). Cell 4 receives
             ' the page count and cell 8 the status text.
-            FName = PageGrid.Rows(A).Cells(3).Value & "\" & PageGrid.Rows(A).Cells(1).Value & "." & PageGrid.Rows(A).Cells(2).Value
+            FName = PageGrid.Rows(A).Cells(3).Value & "/" & PageGrid.Rows(A).Cells(1).Value & "." & PageGrid.Rows(A).Cells(2).Value
             If PageGrid.Rows(A).Cells(2).Value.ToString.ToLower.Contains("pdf") Then PDF = New Aspose.Pdf.Document(FName)
             PageGrid.Rows(A).Cells(4).Value = PDF.Pages.Count
 RPDF:
@@ -70,8 +70,8 @@ RPDF:
                         For L As Integer = PDF.Pages.Count To PDF.Pages.Count \ 2 Step -1
                             PDF.Pages.Delete(L)
                         Next
-                        PDF.Save(AppPath & "\Tmp.pdf") : PDF.Dispose() : PDF = Nothing
-                        WDoc = New Aspose.Words.Document(AppPath & "\Tmp.pdf")
+                        PDF.Save(AppPath & "/Tmp.pdf") : PDF.Dispose() : PDF = Nothing
+                        WDoc = New Aspose.Words.Document(AppPath & "/Tmp.pdf")
                     Else
                         ' Mode 8 works on image files, so no Words document is loaded for it.
                         If CmbPdfConvertTo.SelectedIndex <> 8 Then WDoc = New Aspose.Words.Document(FName)
@@ -80,32 +80,32 @@ RWDoc:
                     Select Case CmbPdfConvertTo.SelectedIndex
                         Case 1
                             On Error Resume Next
-                            WDoc.Save(TOutputDir.Text & "\" & PageGrid.Rows(A).Cells(1).Value & ".docx", Aspose.Words.SaveFormat.Docx)
+                            WDoc.Save(TOutputDir.Text & "/" & PageGrid.Rows(A).Cells(1).Value & ".docx", Aspose.Words.SaveFormat.Docx)
                             PageGrid.Rows(A).Cells(4).Value = WDoc.PageCount
                         Case 2
                             On Error Resume Next
-                            WDoc.Save(TOutputDir.Text & "\" & PageGrid.Rows(A).Cells(1).Value & ".doc", Aspose.Words.SaveFormat.Doc)
+                            WDoc.Save(TOutputDir.Text & "/" & PageGrid.Rows(A).Cells(1).Value & ".doc", Aspose.Words.SaveFormat.Doc)
                             PageGrid.Rows(A).Cells(4).Value = WDoc.PageCount
                         Case 3
                             On Error Resume Next
-                            WDoc.Save(TOutputDir.Text & "\" & PageGrid.Rows(A).Cells(1).Value & ".txt", Aspose.Words.SaveFormat.Text)
+                            WDoc.Save(TOutputDir.Text & "/" & PageGrid.Rows(A).Cells(1).Value & ".txt", Aspose.Words.SaveFormat.Text)
                         Case 6, 7
                             ' This picks the first free "-n" suffix so an existing PDF is never
                             ' overwritten. If a.pdf and a-1.pdf exist, the output is a-2.pdf.
-                            If Dir(TOutputDir.Text & "\" & PageGrid.Rows(A).Cells(1).Value & ".pdf", vbNormal) <> "" Then
+                            If Dir(TOutputDir.Text & "/" & PageGrid.Rows(A).Cells(1).Value & ".pdf", vbNormal) <> "" Then
                                 IntCR = 0
                                 Do
                                     IntCR += 1
-                                Loop Until Dir(TOutputDir.Text & "\" & PageGrid.Rows(A).Cells(1).Value & "-" & IntCR & ".pdf", vbNormal) = ""
+                                Loop Until Dir(TOutputDir.Text & "/" & PageGrid.Rows(A).Cells(1).Value & "-" & IntCR & ".pdf", vbNormal) = ""
                                 On Error Resume Next
-                                WDoc.Save(TOutputDir.Text & "\" & PageGrid.Rows(A).Cells(1).Value & "-" & IntCR & ".pdf", Aspose.Words.SaveFormat.Pdf)
+                                WDoc.Save(TOutputDir.Text & "/" & PageGrid.Rows(A).Cells(1).Value & "-" & IntCR & ".pdf", Aspose.Words.SaveFormat.Pdf)
                             Else
                                 On Error Resume Next
-                                WDoc.Save(TOutputDir.Text & "\" & PageGrid.Rows(A).Cells(1).Value & ".pdf", Aspose.Words.SaveFormat.Pdf)
+                                WDoc.Save(TOutputDir.Text & "/" & PageGrid.Rows(A).Cells(1).Value & ".pdf", Aspose.Words.SaveFormat.Pdf)
                             End If
                             PageGrid.Rows(A).Cells(4).Value = WDoc.PageCount
                         Case 9
-                            ConvertImgToPdf(FName, TOutputDir.Text & "\" & PageGrid.Rows(A).Cells(1).Value & ".tif")
+                            ConvertImgToPdf(FName, TOutputDir.Text & "/" & PageGrid.Rows(A).Cells(1).Value & ".tif")
                         Case 8
                             BmX = 0 : bmY = 0
                             ' The inner loops move A forward once per cell, so one output page
@@ -122,7 +122,7 @@ RWDoc:
                                         PageGrid.Rows(A - 1).Selected = False
                                         PageGrid.Rows(A).Selected = True
                                         PageGrid.FirstDisplayedScrollingRowIndex = A
-                                        FName = PageGrid.Rows(A).Cells(3).Value & "\" & PageGrid.Rows(A).Cells(1).Value & "." & PageGrid.Rows(A).Cells(2).Value
+                                        FName = PageGrid.Rows(A).Cells(3).Value & "/" & PageGrid.Rows(A).Cells(1).Value & "." & PageGrid.Rows(A).Cells(2).Value
                                         MyImg = System.Drawing.Image.FromFile(FName)
                                         FW = MyImg.Width : FH = MyImg.Height
                                         Lbit = FW / FH
@@ -137,12 +137,12 @@ RWDoc:
                                         If FH > Cph Then FH = Cph : FW = Cph * Lbit
                                         BmX = (Cpw - FW) / 2 : bmY = (Cph - FH) / 2
                                         On Error Resume Next
-                                        ZoomPic(FName, AppPath & "\Tmp.bmp", FW, FH)
+                                        ZoomPic(FName, AppPath & "/Tmp.bmp", FW, FH)
                                         On Error Resume Next
-                                        PicsOverLayer(CZImgPath, AppPath & "\Tmp.bmp", CZImgPath, FwMargin + BmX, FhMargin + bmY, 0, 100)
+                                        PicsOverLayer(CZImgPath, AppPath & "/Tmp.bmp", CZImgPath, FwMargin + BmX, FhMargin + bmY, 0, 100)
                                         ' PicsOverLayer writes the stamped result back to the
                                         ' canvas file, so each cell adds to the same page image.
-                                        CZImgPath = AppPath & "\Canvas.bmp"
+                                        CZImgPath = AppPath & "/Canvas.bmp"
                                         FwMargin += Cpw + FwRoundMargin
                                         ITotalImgs += 1
                                         PageGrid.Rows(A).Cells(8).Value = "Ok!"
@@ -156,23 +156,23 @@ RWDoc:
                                 IntCho += 1
                                 ' IntCho numbers the laid-out pages produced in this run, starting
                                 ' at 1.
-                                ConvertImgToPdf(CZImgPath, TOutputDir.Text & "\我的图片先排版再转Pdf-" & IntCho & ".pdf")
+                                ConvertImgToPdf(CZImgPath, TOutputDir.Text & "/我的图片先排版再转Pdf-" & IntCho & ".pdf")
                                 On Error Resume Next
                                 PageGrid.Rows(A - 1).Selected = False
-                                CimgFile = AppPath & "\Canvas.jpg"
+                                CimgFile = AppPath & "/Canvas.jpg"
                                 ' The blank canvas is rebuilt from Canvas.jpg after each finished
                                 ' page so the next page starts empty.
                                 ZoomPic(CimgFile, CZImgPath, 1654, 2340)
-                                CZImgPath = AppPath & "\Canvas.bmp"
+                                CZImgPath = AppPath & "/Canvas.bmp"
                             Else
-                                If Dir(TOutputDir.Text & "\" & PageGrid.Rows(A).Cells(1).Value & ".pdf", vbNormal) = "" Then
-                                    ConvertImgToPdf(FName, TOutputDir.Text & "\" & PageGrid.Rows(A).Cells(1).Value & ".pdf")
+                                If Dir(TOutputDir.Text & "/" & PageGrid.Rows(A).Cells(1).Value & ".pdf", vbNormal) = "" Then
+                                    ConvertImgToPdf(FName, TOutputDir.Text & "/" & PageGrid.Rows(A).Cells(1).Value & ".pdf")
                                 Else
                                     IntCR = 0
                                     Do
                                         IntCR += 1
-                                    Loop Until Dir(TOutputDir.Text & "\" & PageGrid.Rows(A).Cells(1).Value & "-" & IntCR & ".pdf", vbNormal) = ""
-                                    ConvertImgToPdf(FName, TOutputDir.Text & "\" & PageGrid.Rows(A).Cells(1).Value & "-" & IntCR & ".pdf")
+                                    Loop Until Dir(TOutputDir.Text & "/" & PageGrid.Rows(A).Cells(1).Value & "-" & IntCR & ".pdf", vbNormal) = ""
+                                    ConvertImgToPdf(FName, TOutputDir.Text & "/" & PageGrid.Rows(A).Cells(1).Value & "-" & IntCR & ".pdf")
                                 End If
                             End If
                             PageGrid.Rows(A).Cells(4).Value = 1
@@ -192,12 +192,12 @@ RWDoc:
                     On Error Resume Next
                     ' TmpImages is emptied for each document so page-numbered files from the
                     ' previous one cannot be mixed in.
-                    Directory.Delete(AppPath & "\TmpImages", True) : Directory.CreateDirectory(AppPath & "\TmpImages")
+                    Directory.Delete(AppPath & "/TmpImages", True) : Directory.CreateDirectory(AppPath & "/TmpImages")
                     ' TVideoSize is read as "WxH", for example "1280x720" gives Lw=1280 and
                     ' Lh=720.
                     Dim Sizea() As String = TVideoSize.Text.Split("x")
                     Dim Lw As Integer = Sizea(0), Lh As Integer = Sizea(1)
-                    CimgFile = AppPath & "\Canvas.jpg"
+                    CimgFile = AppPath & "/Canvas.jpg"
                     ' In video mode the canvas is scaled to the video size so smaller frames can
                     ' be centred on it.
                     If CmbPdfConvertTo.SelectedIndex = 5 Then ZoomPic(CimgFile, CimgFile, Lw, Lh)
@@ -233,7 +233,7 @@ RWDoc:
                         If CmbPdfConvertTo.SelectedIndex = 5 Then
 Rs1:
                             On Error Resume Next
-                            Img1.Save(AppPath & "\TmpImages\" & B & ".png", ImageFormat.Png)
+                            Img1.Save(AppPath & "/TmpImages/" & B & ".png", ImageFormat.Png)
                             If Err.Number = 61 And GetPrintingInfos.Abort = False Then
                                 ResultCode = MsgBox(AppPath.Substring(0, 1) & "盘空间不足，请释放磁盘空间之后重试保存！", vbExclamation + vbRetryCancel, "消息")
                                 If ResultCode = vbCancel Then Exit For
@@ -254,10 +254,10 @@ Rs1:
                                 If FW Mod 2 = 1 Then FW += 1
                                 If FH Mod 2 = 1 Then FH += 1
                             End If
-                            ZoomPic(AppPath & "\TmpImages\" & B & ".png", AppPath & "\TmpImages\" & B & ".png", FW, FH)
+                            ZoomPic(AppPath & "/TmpImages/" & B & ".png", AppPath & "/TmpImages/" & B & ".png", FW, FH)
                             If ChSizeNotSame.Checked = True Then
                                 BmX = (Lw - FW) / 2 : bmY = (Lh - FH) / 2
-                                PicsOverLayer(CimgFile, AppPath & "\TmpImages\" & B & ".png", AppPath & "\TmpImages\" & B & ".png", BmX, bmY, 0, 100)
+                                PicsOverLayer(CimgFile, AppPath & "/TmpImages/" & B & ".png", AppPath & "/TmpImages/" & B & ".png", BmX, bmY, 0, 100)
                             End If
                             If ChLogo.Checked = True Then
                                 ' Positions follow a 3x3 grid with a 10 px edge. Index 6, and any
@@ -273,10 +273,10 @@ Rs1:
                                     Case 8 : BmX = (FW - Mwd) / 2 : bmY = FH - MHd - 10
                                     Case Else : BmX = FW - Mwd - 10 : bmY = FH - MHd - 10
                                 End Select
-                                PicsOverLayer(AppPath & "\TmpImages\" & B & ".png", LLogoFile.Text, AppPath & "\TmpImages\" & B & ".png", BmX, bmY, 0, 100)
+                                PicsOverLayer(AppPath & "/TmpImages/" & B & ".png", LLogoFile.Text, AppPath & "/TmpImages/" & B & ".png", BmX, bmY, 0, 100)
                             End If
                             If ChTextLogo.Checked = True Then
-                                Dim MyBb As Bitmap = System.Drawing.Image.FromFile(AppPath & "\TmpImages\" & B & ".png"), g As Graphics = System.Drawing.Graphics.FromImage(MyBb)
+                                Dim MyBb As Bitmap = System.Drawing.Image.FromFile(AppPath & "/TmpImages/" & B & ".png"), g As Graphics = System.Drawing.Graphics.FromImage(MyBb)
                                 Dim MyBrush As New SolidBrush(PColor.BackColor)
                                 Dim MyFont As New Font("微软雅黑", NTextSize.Value, System.Drawing.FontStyle.Bold, GraphicsUnit.Pixel)
                                 Dim S1 As SizeF = g.MeasureString(TTextLogo.Text, MyFont)
@@ -298,22 +298,22 @@ Rs1:
                                 ' Image.FromFile keeps the source file locked until the bitmap is
                                 ' disposed, so the text is saved to a "-bak" copy that then
                                 ' replaces the original page image.
-                                g.Save() : MyBb.Save(AppPath & "\TmpImages\" & B & "-bak.png")
+                                g.Save() : MyBb.Save(AppPath & "/TmpImages/" & B & "-bak.png")
                                 MyBb.Dispose() : MyBb = Nothing : g.Dispose() : g = Nothing
                                 On Error Resume Next
-                                Kill(AppPath & "\TmpImages\" & B & ".png")
+                                Kill(AppPath & "/TmpImages/" & B & ".png")
                                 On Error Resume Next
-                                Rename(AppPath & "\TmpImages\" & B & "-bak.png", AppPath & "\TmpImages\" & B & ".png")
+                                Rename(AppPath & "/TmpImages/" & B & "-bak.png", AppPath & "/TmpImages/" & B & ".png")
                             End If
                             ' PlayTime is the NPdfPlayTime value times 30, the rate given with -r.
                             ' The one-image clip is listed that many times in List.txt, so a value
                             ' of 5 gives 150 lines.
                             Dim MyP4 As New Process(), PlayTime As Integer = NPdfPlayTime.Value * 30, bItem As String = ""
                             Dim MCmd As String, PPId As Integer, B1 As Integer, B2 As Integer
-                            MCmd = "-f image2 -i TmpImages\" & B & ".png  -loop 1 -r 30 -y -q:v 0 -crf 22 -vcodec mpeg4 Tmp.mp4"
+                            MCmd = "-f image2 -i TmpImages/" & B & ".png  -loop 1 -r 30 -y -q:v 0 -crf 22 -vcodec mpeg4 Tmp.mp4"
                             ' Shell returns the process id, and waiting on that process blocks
                             ' until the tool exits.
-                            PPId = Shell(AppPath & "\CutMedia32.exe " & MCmd, AppWinStyle.Hide) : MyP4 = Process.GetProcessById(PPId) : MyP4.WaitForExit() : Sleep(200)
+                            PPId = Shell(AppPath & "/CutMedia32.exe " & MCmd, AppWinStyle.Hide) : MyP4 = Process.GetProcessById(PPId) : MyP4.WaitForExit() : Sleep(200)
                             B1 = 0
                             ' This waits until the file size is the same in two reads 200 ms
                             ' apart. A missing file reads as 0 both times, so the loop also ends
@@ -321,38 +321,38 @@ Rs1:
                             Do
                                 B1 = 0
                                 On Error Resume Next
-                                B1 = FileLen(AppPath & "\Tmp.mp4")
+                                B1 = FileLen(AppPath & "/Tmp.mp4")
                                 Application.DoEvents()
                                 Sleep(200) : B2 = 0
                                 On Error Resume Next
-                                B2 = FileLen(AppPath & "\Tmp.mp4")
+                                B2 = FileLen(AppPath & "/Tmp.mp4")
                             Loop Until B1 = B2
-                            Kill(AppPath & "\TmpImages\" & B & ".png") : bItem = ""
+                            Kill(AppPath & "/TmpImages/" & B & ".png") : bItem = ""
                             For M As Integer = 1 To PlayTime
                                 bItem = bItem & "file 'Tmp.mp4'" & vbCrLf
                             Next
-                            File.WriteAllText(AppPath & "\List.txt", bItem)
-                            MCmd = "-f concat -i List.txt -y -q:v 0 -crf 22 TmpImages\" & B & ".mp4"
-                            PPId = Shell(AppPath & "\CutMedia32.exe " & MCmd, AppWinStyle.Hide) : MyP4 = Process.GetProcessById(PPId) : MyP4.WaitForExit() : Sleep(200)
+                            File.WriteAllText(AppPath & "/List.txt", bItem)
+                            MCmd = "-f concat -i List.txt -y -q:v 0 -crf 22 TmpImages/" & B & ".mp4"
+                            PPId = Shell(AppPath & "/CutMedia32.exe " & MCmd, AppWinStyle.Hide) : MyP4 = Process.GetProcessById(PPId) : MyP4.WaitForExit() : Sleep(200)
                             B1 = 0
                             Do
                                 B1 = 0
                                 On Error Resume Next
-                                B1 = FileLen(AppPath & "\TmpImages\" & B & ".mp4")
+                                B1 = FileLen(AppPath & "/TmpImages/" & B & ".mp4")
                                 Application.DoEvents()
                                 Sleep(200) : B2 = 0
                                 On Error Resume Next
-                                B2 = FileLen(AppPath & "\TmpImages\" & B & ".mp4")
+                                B2 = FileLen(AppPath & "/TmpImages/" & B & ".mp4")
                             Loop Until B1 = B2
                             ' Each page clip is added to VidString, which becomes the concat list
                             ' for the final video.
-                            VidString &= "file 'TmpImages\" & B & ".mp4'" & vbCrLf
+                            VidString &= "file 'TmpImages/" & B & ".mp4'" & vbCrLf
                         ElseIf CmbPdfConvertTo.SelectedIndex = 4 Then
                             On Error Resume Next
-                            Img1.Save(AppPath & "\Tmp.png", ImageFormat.Png)
+                            Img1.Save(AppPath & "/Tmp.png", ImageFormat.Png)
                             Img1.Dispose() : Img1 = Nothing
-                            ConvertImgToPdf(AppPath & "\Tmp.png", AppPath & "\Tmp.pdf")
-                            PDFMp41 = New Aspose.Pdf.Document(AppPath & "\Tmp.pdf")
+                            ConvertImgToPdf(AppPath & "/Tmp.png", AppPath & "/Tmp.pdf")
+                            PDFMp41 = New Aspose.Pdf.Document(AppPath & "/Tmp.pdf")
                             ' Each page is rendered to an image and wrapped back into a PDF, so
                             ' the pages in PDFBuffer are images.
                             PDFBuffer.Pages.Add(PDFMp41.Pages)
@@ -372,7 +372,7 @@ Rs1:
 RMp4:
                         If ChSaveAs.Checked = True Then
                             On Error Resume Next
-                            PDFBuffer.Save(TOutputDir.Text & "\" & PageGrid.Rows(A).Cells(1).Value & ".pdf")
+                            PDFBuffer.Save(TOutputDir.Text & "/" & PageGrid.Rows(A).Cells(1).Value & ".pdf")
                             If Err.Number = 61 And GetPrintingInfos.Abort = False Then
                                 ResultCode = MsgBox(TOutputDir.Text.Substring(0, 1) & "盘空间不足，请释放磁盘空间之后重试保存！", vbExclamation + vbRetryCancel, "消息")
                                 If ResultCode = vbCancel Then GoTo RMp4End
@@ -391,23 +391,23 @@ RMp4End:
                     ElseIf CmbPdfConvertTo.SelectedIndex = 5 Then
                         Dim MyP41 As New Process(), PlayTime As Integer = NPdfPlayTime.Value * 30, bItem As String = ""
                         Dim MCmd As String, PPId As Integer, B1 As Integer, B2 As Integer
-                        File.WriteAllText(AppPath & "\List.txt", VidString)
+                        File.WriteAllText(AppPath & "/List.txt", VidString)
                         ' The output path is quoted so folders or names with spaces still form a
                         ' single argument.
-                        MCmd = "-f concat -i List.txt -y -c copy """ & TOutputDir.Text & "\" & PageGrid.Rows(A).Cells(1).Value & ".mp4"""
+                        MCmd = "-f concat -i List.txt -y -c copy """ & TOutputDir.Text & "/" & PageGrid.Rows(A).Cells(1).Value & ".mp4"""
                         PageGrid.Rows(A).Cells(8).Value = "视频生成中..."
-                        PPId = Shell(AppPath & "\CutMedia32.exe " & MCmd, AppWinStyle.Hide) : MyP41 = Process.GetProcessById(PPId) : MyP41.WaitForExit() : Sleep(200)
+                        PPId = Shell(AppPath & "/CutMedia32.exe " & MCmd, AppWinStyle.Hide) : MyP41 = Process.GetProcessById(PPId) : MyP41.WaitForExit() : Sleep(200)
                         B1 = 0
                         Do
                             B1 = 0
                             On Error Resume Next
-                            B1 = FileLen(TOutputDir.Text & "\" & PageGrid.Rows(A).Cells(1).Value & ".mp4")
+                            B1 = FileLen(TOutputDir.Text & "/" & PageGrid.Rows(A).Cells(1).Value & ".mp4")
                             Application.DoEvents()
                             Sleep(200) : B2 = 0
                             On Error Resume Next
-                            B2 = FileLen(TOutputDir.Text & "\" & PageGrid.Rows(A).Cells(1).Value & ".mp4")
+                            B2 = FileLen(TOutputDir.Text & "/" & PageGrid.Rows(A).Cells(1).Value & ".mp4")
                         Loop Until B1 = B2
-                        PageGrid.Rows(A).Cells(8).Value = "Ok!" & Math.Round((FileLen(TOutputDir.Text & "\" & PageGrid.Rows(A).Cells(1).Value & ".mp4") / 1024 / 1024), 3) & "Mb"
+                        PageGrid.Rows(A).Cells(8).Value = "Ok!" & Math.Round((FileLen(TOutputDir.Text & "/" & PageGrid.Rows(A).Cells(1).Value & ".mp4") / 1024 / 1024), 3) & "Mb"
                     End If
                     PageGrid.Rows(A).Cells(8).Value = "Ok!"
             End Select
