@@ -141,10 +141,10 @@ Partial Public Class Form1
             If Not (SrcPdfPathStart = 1 And SrcPdfPathEnd = SrcPdfPathCount) Then
                 Dim srcPdfPage As Integer = SrcPdfPathCount
 
-                ' Pages are deleted from the last page down, so deleting one never renumbers the
-                ' pages still to be visited.
+                ' Pages outside the chosen range are deleted from the last page down, so deleting one
+                ' never renumbers the pages still to be visited.
                 For srcPage = srcPdfPage To 1 Step -1
-                    If srcPage >= SrcPdfPathStart And srcPage <= SrcPdfPathEnd Then
+                    If srcPage < SrcPdfPathStart Or srcPage > SrcPdfPathEnd Then
                         On Error Resume Next
                         SrcPdfPath.Pages.Delete(srcPage)
                     End If
@@ -244,7 +244,7 @@ Partial Public Class Form1
                     If CmbPageHandle.SelectedIndex = 2 Or CmbPageHandle.SelectedIndex = 1 And CmbSplitPdf.SelectedIndex = 5 Then
                         '逆向遍历（反向）
                         For j = pagin To 1 Step -1
-                            If CmbPageHandle.SelectedIndex = 1 Then
+                            If CmbPageHandle.SelectedIndex = 2 Then
                                 ' The last two items select by orientation: Count-2 matches
                                 ' landscape (Width > Height), Count-1 matches portrait. Square
                                 ' pages match neither.
@@ -557,7 +557,7 @@ Partial Public Class Form1
                                     End If
                                 Case 8, 9 '隔右 奇数个页面
                                     If j Mod 2 = 1 Then
-                                        If CmbPdfPageRotate.SelectedIndex = 6 Then
+                                        If CmbPdfPageRotate.SelectedIndex = 8 Then
                                             MyPDF.Pages(j).Rotate = Aspose.Pdf.Rotation.on270
                                         Else
                                             MyPDF.Pages(j).Rotate = Aspose.Pdf.Rotation.on90
