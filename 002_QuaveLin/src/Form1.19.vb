@@ -61,7 +61,7 @@ Partial Public Class Form1
             PageGrid.Rows(A).Cells(4).Value = PDF.Pages.Count
 RPDF:
             Select Case CmbPdfConvertTo.SelectedIndex
-                Case 1, 2, 3, 6, 7, 8 'Word,Doc,Txt,Pdf
+                Case 1, 2, 3, 6, 7, 8, 9 'Word,Doc,Txt,Pdf
                     PageGrid.Rows(A).Cells(8).Value = "转换中..."
                     If IsValidated = False And CmbPdfConvertTo.SelectedIndex <= 3 Then
                         ' Non-members keep only the first part of the PDF. Pages are deleted from
@@ -73,8 +73,8 @@ RPDF:
                         PDF.Save(AppPath & "/Tmp.pdf") : PDF.Dispose() : PDF = Nothing
                         WDoc = New Aspose.Words.Document(AppPath & "/Tmp.pdf")
                     Else
-                        ' Mode 8 works on image files, so no Words document is loaded for it.
-                        If CmbPdfConvertTo.SelectedIndex <> 8 Then WDoc = New Aspose.Words.Document(FName)
+                        ' Modes 8 and 9 work on image files, so no Words document is loaded for them.
+                        If CmbPdfConvertTo.SelectedIndex < 8 Then WDoc = New Aspose.Words.Document(FName)
                     End If
 RWDoc:
                     Select Case CmbPdfConvertTo.SelectedIndex
@@ -105,7 +105,7 @@ RWDoc:
                             End If
                             PageGrid.Rows(A).Cells(4).Value = WDoc.PageCount
                         Case 9
-                            ConvertImgToPdf(FName, TOutputDir.Text & "/" & PageGrid.Rows(A).Cells(1).Value & ".tif")
+                            ConvertImgToPdf(FName, TOutputDir.Text & "/" & PageGrid.Rows(A).Cells(1).Value & ".pdf")
                         Case 8
                             BmX = 0 : bmY = 0
                             ' The inner loops move A forward once per cell, so one output page
@@ -163,7 +163,7 @@ RWDoc:
                                 ' The blank canvas is rebuilt from Canvas.jpg after each finished
                                 ' page so the next page starts empty.
                                 ZoomPic(CimgFile, CZImgPath, 1654, 2340)
-                                CZImgPath = AppPath & "/Canvas.bmp"
+                                CZImgPath = AppPath & "/Canvas.bmp" : A -= 1 ' back to the last row laid out, so Next goes on from the first one not laid out
                             Else
                                 If Dir(TOutputDir.Text & "/" & PageGrid.Rows(A).Cells(1).Value & ".pdf", vbNormal) = "" Then
                                     ConvertImgToPdf(FName, TOutputDir.Text & "/" & PageGrid.Rows(A).Cells(1).Value & ".pdf")

@@ -223,10 +223,6 @@ Partial Public Class Form1
     Private Shared Function GetWidHeight(<MarshalAs(UnmanagedType.VBByRefStr)> ByRef PicFileName As String, ByRef Width As Integer, ByRef Hight As Integer) As Boolean
     End Function
     <DllImport("ImageHandle.dll", CharSet:=CharSet.Ansi, ExactSpelling:=True, SetLastError:=True)>
-    Private Shared Function PicsOverLayer(<MarshalAs(UnmanagedType.VBByRefStr)> ByRef BackPicFilename As String, <MarshalAs(UnmanagedType.VBByRefStr)> ByRef ForPicFilename As String, <MarshalAs(UnmanagedType.VBByRefStr)> ByRef OutPicFilename As String,
-                                          ByVal Left As Integer, ByVal Top As Integer, Optional ByVal Alpha As Integer = 0, Optional ByVal Transperance As Integer = 100) As Boolean
-    End Function
-    <DllImport("ImageHandle.dll", CharSet:=CharSet.Ansi, ExactSpelling:=True, SetLastError:=True)>
     Private Shared Function RotatePicture(<MarshalAs(UnmanagedType.VBByRefStr)> ByRef PicFileName As String, <MarshalAs(UnmanagedType.VBByRefStr)> ByRef OutFileName As String, ByVal Angle As Integer, ByVal R As Integer, ByVal g As Integer, ByVal b As Integer, Optional ByVal Quality As Integer = 80) As Boolean
     End Function
     <DllImport("ImageHandle.dll", CharSet:=CharSet.Ansi, ExactSpelling:=True, SetLastError:=True)>

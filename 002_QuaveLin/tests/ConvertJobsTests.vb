@@ -15,8 +15,21 @@ Public Class ConvertJobsTests
     Private Shared Sub Prepare(w As QuaveWindow, target As Integer, out As String, ParamArray files As String())
         w.Ctl(Of ComboBox)("CmbFunction").SelectedIndex = 5
         w.Ctl(Of ComboBox)("CmbPdfConvertTo").SelectedIndex = target   ' clears the list
-        w.AddFiles(files)
+        If target = 8 Then
+            For Each f As String In files   ' pictures are listed as the add dialog lists them (see OpenInEmptyFolder)
+                w.Grid.Rows.Add("√", Path.GetFileNameWithoutExtension(f), Path.GetExtension(f).Substring(1), Path.GetDirectoryName(f))
+            Next
+        Else
+            OpenInEmptyFolder(w)
+            w.AddFiles(files)
+        End If
         w.Ctl(Of TextBox)("TOutputDir").Text = out
+    End Sub
+
+    ''' <summary>Opens the window's file dialog in an empty folder, where the names are typed in full: Mono's dialog draws
+    ''' thumbnails of the pictures it lists on a thread, and Open clicked before they are done can hang on it.</summary>
+    Private Shared Sub OpenInEmptyFolder(w As QuaveWindow)
+        CType(GetType(QuaveLin.Form1).GetProperty("FileOpen", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(w.Form), OpenFileDialog).InitialDirectory = NewFolder()
     End Sub
 
     ''' <summary>PDF to docx, doc and txt: a non-member keeps the pages before the last half (1 of 4).</summary>
@@ -70,6 +83,7 @@ Public Class ConvertJobsTests
             Prepare(w, 5, out, src)
             w.Ctl(Of NumericUpDown)("NPdfPlayTime").Value = 1
             w.Typed.Enqueue(logo)
+            OpenInEmptyFolder(w)
             w.Ctl(Of CheckBox)("ChLogo").Checked = True   ' the logo picker: too big, "No" shrinks it
             Assert.Contains("600x600", w.Said.Last())
             Dim shrunk As String = w.Ctl(Of Label)("LLogoFile").Text
@@ -145,7 +159,7 @@ Public Class ConvertJobsTests
             Prepare(w, 9, out, tiff)
             w.Run("MenuOpRun_Click")
         End Using
-        Assert.Equal({"我的图片先排版再转Pdf-1.pdf", "我的图片先排版再转Pdf-2.pdf", "three.pdf"}, Directory.GetFiles(out).Select(Function(f) Path.GetFileName(f)).OrderBy(Function(f) f, StringComparer.Ordinal))
+        Assert.Equal({"three.pdf", "我的图片先排版再转Pdf-1.pdf", "我的图片先排版再转Pdf-2.pdf"}, Directory.GetFiles(out).Select(Function(f) Path.GetFileName(f)).OrderBy(Function(f) f, StringComparer.Ordinal))
         ' Each laid-out page is the 1654 x 2340 canvas; the pictures sit centred in the left and right halves.
         For page As Integer = 1 To 2
             Dim pdf As String = out & "/我的图片先排版再转Pdf-" & page & ".pdf"
@@ -195,12 +209,9 @@ Friend Module ConvertFiles
         Return name
     End Function
 
-    ''' <summary>A picture of one colour, in the format its extension names.</summary>
+    ''' <summary>A PNG picture of one colour, drawn by ImageMagick.</summary>
     Public Function MakePicture(name As String, width As Integer, height As Integer, colour As Color) As String
-        Using b As New Bitmap(width, height), g As Graphics = Graphics.FromImage(b)
-            g.Clear(colour)
-            b.Save(name, Imaging.ImageFormat.Png)
-        End Using
+        Tool("convert", String.Format("-size {0}x{1} xc:#{2:X2}{3:X2}{4:X2} PNG24:""{5}""", width, height, colour.R, colour.G, colour.B, name))
         Return name
     End Function
 
