@@ -358,12 +358,12 @@ Rs1:
                             PDFBuffer.Pages.Add(PDFMp41.Pages)
                             PDFMp41.Dispose() : PDFMp41 = Nothing
                         End If
-                        ' In video mode, non-members stop after half the pages. The clips made so
-                        ' far are still joined into the output video below.
+                        ' Non-members stop after half the pages. The clips made so far are still
+                        ' joined into the output video below, and the pages so far saved as a PDF.
                         If IsValidated = False And B > PDF.Pages.Count / 2 Or GetPrintingInfos.Abort = True Then
                             If CmbPdfConvertTo.SelectedIndex = 5 Then Exit For
                             PDFBuffer.Pages.Add(PDF.Pages(B))
-                            GoTo RNext
+                            Exit For
                         End If
                         Application.DoEvents()
                     Next

@@ -67,9 +67,12 @@ Public Class ConvertJobsTests
         End Using
         Assert.Equal(4, Pages(src).Count)   ' the source is kept
         Dim images As String() = Tool("pdfimages", "-list """ & out & "/four.pdf""").Split({vbLf}, StringSplitOptions.RemoveEmptyEntries).Skip(2).ToArray()
-        Assert.Equal(3, images.Length)   ' pages 1 to 3 as pictures, the page size at 72 dpi
+        ' Pages 1 to 3 as pictures of the page size at 72 dpi, then the page it stopped at as it was.
         Assert.All(images, Sub(l) Assert.Matches("^\s+\d+\s+\d+\s+image\s+612\s+792 ", l))
         Assert.Equal({"1", "2", "3"}, images.Select(Function(l) l.Split({" "c}, StringSplitOptions.RemoveEmptyEntries)(0)))
+        Assert.Equal(4, Pages(out & "/four.pdf").Count)
+        Assert.Equal("", Tool("pdftotext", "-l 3 """ & out & "/four.pdf"" -").Trim(ChrW(12), " "c, ChrW(10)))
+        Assert.Equal("Page 3", Tool("pdftotext", "-f 4 """ & out & "/four.pdf"" -").Trim(ChrW(12), " "c, ChrW(10)))
     End Sub
 
     ''' <summary>PDF to MP4 with a picture logo (shrunk to 600 pixels when picked) and a text logo in a picked colour:
