@@ -386,12 +386,12 @@ Label01:
                 GoTo Label01
             ElseIf ResultCode = 7 Then
                 Dim DoWD As Single = LogoPic.Width / LogoPic.Height
-                Dim NWidth As Int32 = LogoPic.Width
+                Dim NWidth As Int32 = Math.Min(600, 600 * DoWD)
                 Dim NHight As Int32 = NWidth / DoWD
                 ' The resized copy is written to a fixed file in AppPath and is used in place of
                 ' the chosen file.
-                ZoomPic(FileOpen.FileName, AppPath & "\临时Logo图片文件.png", NWidth, NHight)
-                LLogoFile.Text = AppPath & "\临时Logo图片文件.png"
+                ZoomPic(FileOpen.FileName, AppPath & "/临时Logo图片文件.png", NWidth, NHight)
+                LLogoFile.Text = AppPath & "/临时Logo图片文件.png"
             End If
         Else
             LLogoFile.Text = FileOpen.FileName
