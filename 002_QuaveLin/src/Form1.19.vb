@@ -193,6 +193,7 @@ RWDoc:
                     ' TmpImages is emptied for each document so page-numbered files from the
                     ' previous one cannot be mixed in.
                     Directory.Delete(AppPath & "/TmpImages", True) : Directory.CreateDirectory(AppPath & "/TmpImages")
+                    ChDir(AppPath) ' CutMedia32 is given the TmpImages, Tmp.mp4 and List.txt paths relative to the program's folder
                     ' TVideoSize is read as "WxH", for example "1280x720" gives Lw=1280 and
                     ' Lh=720.
                     Dim Sizea() As String = TVideoSize.Text.Split("x")
