@@ -48,8 +48,10 @@ Public Class ConvertJobsTests
         Dim docx As String = Regex.Replace(Tool("unzip", "-p """ & out & "/four.docx"" word/document.xml"), "<[^>]+>", " ")
         Assert.Contains("Page 1", docx)
         Assert.DoesNotContain("Page 2", docx)
-        Assert.Equal(&HE011CFD0UI, BitConverter.ToUInt32(File.ReadAllBytes(out & "/four.doc"), 0))   ' an OLE compound file
-        Assert.Contains("Page 1", Encoding.GetEncoding(28591).GetString(File.ReadAllBytes(out & "/four.doc")))
+        Dim doc As Byte() = File.ReadAllBytes(out & "/four.doc")   ' its text is stored as 8-bit or UTF-16 characters
+        Assert.Equal(&HE011CFD0UI, BitConverter.ToUInt32(doc, 0))   ' an OLE compound file
+        Assert.Contains("Page 1", Encoding.GetEncoding(28591).GetString(doc) & Encoding.Unicode.GetString(doc))
+        Assert.DoesNotContain("Page 2", Encoding.GetEncoding(28591).GetString(doc) & Encoding.Unicode.GetString(doc))
         Dim txt As String = File.ReadAllText(out & "/four.txt")
         Assert.Contains("Page 1", txt)
         Assert.DoesNotContain("Page 2", txt)
