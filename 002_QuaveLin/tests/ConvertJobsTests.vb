@@ -11,12 +11,13 @@ Imports System.Text.RegularExpressions
 ''' </summary>
 <Collection("QuaveLin window")>
 Public Class ConvertJobsTests
-    ''' <summary>Picks convert mode and the target, lists the files through the add dialog and names the output folder.</summary>
+    ''' <summary>Picks convert mode and the target, lists the files and names the output folder.</summary>
     Private Shared Sub Prepare(w As QuaveWindow, target As Integer, out As String, ParamArray files As String())
         w.Ctl(Of ComboBox)("CmbFunction").SelectedIndex = 5
         w.Ctl(Of ComboBox)("CmbPdfConvertTo").SelectedIndex = target   ' clears the list
         If target = 8 Then
-            For Each f As String In files   ' pictures are listed as the add dialog lists them (see OpenInEmptyFolder)
+            ' Rows as the add dialog writes them: Mono's dialog, given several picture names, now and then hangs on Open.
+            For Each f As String In files
                 w.Grid.Rows.Add("√", Path.GetFileNameWithoutExtension(f), Path.GetExtension(f).Substring(1), Path.GetDirectoryName(f))
             Next
         Else
@@ -45,7 +46,9 @@ Public Class ConvertJobsTests
             Next
             Assert.Contains("转换完毕", w.Said.Last())
         End Using
-        Dim docx As String = Regex.Replace(Tool("unzip", "-p """ & out & "/four.docx"" word/document.xml"), "<[^>]+>", " ")
+        Dim parts As String = NewFolder()
+        ZipFile.ExtractToDirectory(out & "/four.docx", parts)
+        Dim docx As String = Regex.Replace(File.ReadAllText(parts & "/word/document.xml"), "<[^>]+>", " ")
         Assert.Contains("Page 1", docx)
         Assert.DoesNotContain("Page 2", docx)
         Dim doc As Byte() = File.ReadAllBytes(out & "/four.doc")   ' its text is stored as 8-bit or UTF-16 characters
