@@ -81,15 +81,6 @@ Public Class Form2PairingTests
         Return said
     End Function
 
-    ''' <summary>What a poppler tool (pdftotext, pdfinfo, pdffonts) prints for the arguments.</summary>
-    Private Shared Function Tool(name As String, args As String) As String
-        Using p As Process = Process.Start(New ProcessStartInfo(name, args) With {.UseShellExecute = False, .RedirectStandardOutput = True})
-            Dim text As String = p.StandardOutput.ReadToEnd()
-            p.WaitForExit()
-            Return text
-        End Using
-    End Function
-
     Private Shared Function NewFolder() As String
         Dim dir As String = Path.Combine(Path.GetTempPath(), "form2-" & Guid.NewGuid().ToString("N").Substring(0, 8))
         Directory.CreateDirectory(Path.Combine(dir, "out"))

@@ -86,14 +86,6 @@ Public Class SearchJobsTests
         Return pdf
     End Function
 
-    Private Shared Function Tool(name As String, args As String) As String
-        Using p As Process = Process.Start(New ProcessStartInfo(name, args) With {.UseShellExecute = False, .RedirectStandardOutput = True})
-            Dim text As String = p.StandardOutput.ReadToEnd()
-            p.WaitForExit()
-            Return text
-        End Using
-    End Function
-
     ''' <summary>The text of page n as pdftotext reads it.</summary>
     Private Shared Function PageText(file As String, n As Integer) As String
         Return Tool("pdftotext", "-f " & n & " -l " & n & " """ & file & """ -")

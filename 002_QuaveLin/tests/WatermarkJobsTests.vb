@@ -168,19 +168,10 @@ Public Class WatermarkJobsTests
 
     ' ---- reading back ----
 
-    Private Shared Function Run(program As String, args As String) As String
-        Dim info As New ProcessStartInfo(program, args) With {.UseShellExecute = False, .RedirectStandardOutput = True}
-        Using p As Process = Process.Start(info)
-            Dim output As String = p.StandardOutput.ReadToEnd()
-            p.WaitForExit()
-            Return output
-        End Using
-    End Function
-
     ''' <summary>A page rendered at 36 dpi: one pixel is two points.</summary>
     Private Function Render(pdf As String, page As Integer) As Bitmap
         Dim stem As String = Path.Combine(Work, "render-" & Guid.NewGuid().ToString("N"))
-        Run("pdftoppm", $"-png -r 36 -f {page} -l {page} -singlefile ""{pdf}"" ""{stem}""")
+        Tool("pdftoppm", $"-png -r 36 -f {page} -l {page} -singlefile ""{pdf}"" ""{stem}""")
         Using fs As New FileStream(stem & ".png", FileMode.Open)
             Return New Bitmap(fs)
         End Using
@@ -206,7 +197,7 @@ Public Class WatermarkJobsTests
     Private Shared Function Words(pdf As String) As List(Of Tuple(Of Integer, String, RectangleF))
         Dim result As New List(Of Tuple(Of Integer, String, RectangleF))
         Dim page As Integer = 0
-        For Each line As String In Run("pdftotext", $"-bbox ""{pdf}"" -").Split(ChrW(10))
+        For Each line As String In Tool("pdftotext", $"-bbox ""{pdf}"" -").Split(ChrW(10))
             If line.Contains("<page ") Then page += 1
             Dim m As Match = Regex.Match(line, "xMin=""([\d.]+)"" yMin=""([\d.]+)"" xMax=""([\d.]+)"" yMax=""([\d.]+)"">([^<]*)</word>")
             If m.Success Then
@@ -254,7 +245,7 @@ Public Class WatermarkJobsTests
         Assert.True(box.Height > 2 * box.Width, "turned upright: " & box.ToString())
         Assert.InRange(box.X + box.Width / 2, 250, 320)
         Assert.InRange(box.Y + box.Height / 2, 400, 500)
-        Assert.Contains("DejaVu Serif", Run("pdffonts", $"""{result}"""))
+        Assert.Contains("DejaVu Serif", Tool("pdffonts", $"""{result}"""))
         Dim pink As Func(Of Color, Boolean) = Function(c) c.R > 200 AndAlso c.G > 80 AndAlso c.G < 180 AndAlso Math.Abs(CInt(c.G) - c.B) < 20
         Using page1 As Bitmap = Render(result, 1), page2 As Bitmap = Render(result, 2)
             Assert.True(Share(page1, box.X, 842 - box.Bottom, box.Right, 842 - box.Y, pink) > 0.05)
