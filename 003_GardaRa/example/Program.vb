@@ -19,7 +19,20 @@ Module Program
             values(i) = If(i < given.Length AndAlso (given(i) <> "" OrElse t Is GetType(String)), If(t Is GetType(Byte()), IO.File.ReadAllBytes(given(i)), If(t Is GetType(Object), given(i), TypeDescriptor.GetConverter(t).ConvertFromInvariantString(given(i)))), If(ps(i).IsOptional, ps(i).DefaultValue, Nothing))
         Next
         Dim result = m.Invoke(tk, values)
-        Console.WriteLine(If(result, "(Nothing)"))
+        If TypeOf result Is Array Then
+            For Each item In CType(result, Array)
+                Console.WriteLine(item)
+            Next
+        Else
+            Console.WriteLine(If(result, "(Nothing)"))
+        End If
+        ' A Thread* member returns at once; as a host would, wait for its worker to end and print its result.
+        If m.Name.StartsWith("Thread") Then
+            Do Until tk.ThrdHasExit
+                Threading.Thread.Sleep(100)
+            Loop
+            Console.WriteLine("ThreadDoResult = " & tk.ThreadDoResult)
+        End If
         For i = 0 To ps.Length - 1
             If ps(i).ParameterType.IsByRef Then Console.WriteLine(ps(i).Name & " = " & If(values(i), "(Nothing)").ToString())
         Next

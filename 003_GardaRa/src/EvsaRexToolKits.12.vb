@@ -79,10 +79,10 @@ Partial Public Class EvsaRexToolKits
 
             On Error Resume Next
             If h < img.Height Then h = img.Height
-            ' Frame files are named by zero-based index, from 0.bmp upward.
-            cutImg.Save(AppPath & "/Gifs/" & i & ".bmp")
+            ' Frame files are named by zero-based index of one width, from 00000.bmp upward, so name order is frame order.
+            cutImg.Save(AppPath & "/Gifs/" & Format(i, "00000") & ".bmp")
             If ToGray Then
-                BmpToJpg(AppPath & "/Gifs/" & i & ".bmp", AppPath & "/Gifs/" & i & ".bmp", 98, True)
+                BmpToJpg(AppPath & "/Gifs/" & Format(i, "00000") & ".bmp", AppPath & "/Gifs/" & Format(i, "00000") & ".bmp", 98, True)
             End If
             cutImg.Dispose()
             cutImg = Nothing
@@ -159,11 +159,11 @@ Partial Public Class EvsaRexToolKits
 
 
         Dim ImgToX, ImgToY, ImgToW, ImgToH As Integer
-        ' ImgPages is zero-based, while the page files in TifPages are named from 1.
+        ' ImgPages is zero-based, while the page files in TifPages are named from 00001, one width so name order is page order.
         Dim ImgPages(A - 1) As System.Drawing.Image
         If AppPath = "" Then AppPath = IO.Path.GetDirectoryName(Application.ExecutablePath)
         On Error Resume Next
-        IO.Directory.Delete(AppPath & "/TifPages/")
+        IO.Directory.Delete(AppPath & "/TifPages/", True)
         On Error Resume Next
         IO.Directory.CreateDirectory(AppPath & "/TifPages/")
 
@@ -182,7 +182,7 @@ Partial Public Class EvsaRexToolKits
 
             If tmax_Width < bmptemp.Width Then tmax_Width = bmptemp.Width
             If tmax_Height < bmptemp.Height Then tmax_Height = bmptemp.Height
-            SaveImageToFile(ImgPages(i), AppPath & "/TifPages/" & i + 1 & ".jpg", JpegQuality, NoTip, ToGray, Suc, True, False)
+            SaveImageToFile(ImgPages(i), AppPath & "/TifPages/" & Format(i + 1, "00000") & ".jpg", JpegQuality, NoTip, ToGray, Suc, True, False)
             ProgInfos = i + 1 & "/" & A
             Application.DoEvents()
         Next
@@ -257,7 +257,7 @@ Partial Public Class EvsaRexToolKits
 
             ' The overlaid result replaces the page file written in the first loop under the same
             ' name.
-            ImgPages(i) = OverlayImgs("", cx, cy, ImgPages(i).Width, ImgPages(i).Height, "", FillCanvasImg, ImgPages(i), JpegQuality, AppPath & "/TifPages/" & i + 1 & ".jpg", False, Opacity, True, ToGray, True, True, Suc, "0-1")
+            ImgPages(i) = OverlayImgs("", cx, cy, ImgPages(i).Width, ImgPages(i).Height, "", FillCanvasImg, ImgPages(i), JpegQuality, AppPath & "/TifPages/" & Format(i + 1, "00000") & ".jpg", False, Opacity, True, ToGray, True, True, Suc, "0-1")
             FillCanvasImg = rsize_FillCanvasImg.Clone
             ProgInfos = i + 1 & "/" & A
             Application.DoEvents()

@@ -153,12 +153,8 @@ Partial Public Class EvsaRexToolKits
             If OverWr Then
                 Do
                     If IsSaveTiff Then
-                        dstImage.Save(oStream, Imaging.ImageFormat.Tiff)
-                        dstImage = Bitmap.FromStream(oStream)
-                        dstImage.Save(OverWriteName, GetEncoderInfo("image/tiff"), ep)
-                        Dim eps As New System.Drawing.Imaging.EncoderParameters(1)
-                        On Error Resume Next
-                        dstImage.SaveAdd(eps)
+                        ' libgdiplus has no SaveAdd and writes every TIFF uncompressed, so the TIFF is written by SaveTiffPage.
+                        SaveTiffPage(dstImage, dstImage, TiffCompressMode, OverWriteName)
                     Else
                         On Error Resume Next
                         dstImage.Save(OverWriteName, ExtFormat)
@@ -176,12 +172,8 @@ Partial Public Class EvsaRexToolKits
             Else
                 Do
                     If IsSaveTiff Then
-                        dstImage.Save(oStream, Imaging.ImageFormat.Tiff)
-                        dstImage = Bitmap.FromStream(oStream)
-                        dstImage.Save(OutFile, GetEncoderInfo("image/tiff"), ep)
-                        Dim eps As New System.Drawing.Imaging.EncoderParameters(1)
-                        On Error Resume Next
-                        dstImage.SaveAdd(eps)
+                        ' libgdiplus has no SaveAdd and writes every TIFF uncompressed, so the TIFF is written by SaveTiffPage.
+                        SaveTiffPage(dstImage, dstImage, TiffCompressMode, OutFile)
                     Else
                         On Error Resume Next
                         dstImage.Save(OutFile, ExtFormat)

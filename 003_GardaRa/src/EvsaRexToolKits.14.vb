@@ -190,10 +190,19 @@ Partial Public Class EvsaRexToolKits
     End Function
     Function SetImageDPI(ByVal ImageFile As String, ByRef XDPI As Integer, ByRef YDPI As Integer) As Boolean
         Dim B1 As Bitmap
-        B1 = Bitmap.FromFile(ImageFile)
+        ' Loaded from a copy in memory, so the file itself is free to be saved over.
+        B1 = Bitmap.FromStream(New IO.MemoryStream(IO.File.ReadAllBytes(ImageFile)))
         B1.SetResolution(XDPI, YDPI)
         On Error Resume Next
-        B1.Save(ImageFile)
+        ' libgdiplus writes no resolution: a TIFF is written by SaveTiffPage (LZW, as GDI+ saves it), and a JPEG's
+        ' or PNG's resolution is put into the saved file.
+        If B1.RawFormat.Equals(ImageFormat.Tiff) Then
+            SaveTiffPage(B1, B1, 1, ImageFile)
+        Else
+            B1.Save(ImageFile)
+            WriteImageDpi(ImageFile, XDPI, YDPI)
+        End If
+        SetImageDPI = Err.Number = 0
         B1.Dispose()
         B1 = Nothing
     End Function

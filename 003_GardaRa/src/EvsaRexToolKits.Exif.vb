@@ -80,4 +80,34 @@ Partial Public Class EvsaRexToolKits
             fs.Write(jpg, rest, jpg.Length - rest)
         End Using
     End Sub
+
+    ' libgdiplus writes no resolution into a JPEG or PNG. This puts it in: the JFIF density of a JPEG's APP0, in
+    ' dots per inch, or a pHYs chunk after a PNG's IHDR, in pixels per metre.
+    Private Shared Sub WriteImageDpi(ByVal ImageFile As String, ByVal XDPI As Integer, ByVal YDPI As Integer)
+        Dim b As Byte() = File.ReadAllBytes(ImageFile)
+        If b.Length > 17 AndAlso b(0) = &HFF AndAlso b(1) = &HD8 AndAlso b(3) = &HE0 AndAlso b(6) = &H4A Then
+            b(13) = 1 : b(14) = XDPI \ 256 : b(15) = XDPI Mod 256 : b(16) = YDPI \ 256 : b(17) = YDPI Mod 256
+            File.WriteAllBytes(ImageFile, b)
+        ElseIf b.Length > 33 AndAlso b(1) = &H50 AndAlso b(2) = &H4E AndAlso b(3) = &H47 Then
+            Dim chunk As New List(Of Byte)(Text.Encoding.ASCII.GetBytes("pHYs"))
+            For Each v As Integer In {CInt(Math.Round(XDPI / 0.0254)), CInt(Math.Round(YDPI / 0.0254))}
+                chunk.AddRange(BitConverter.GetBytes(v).Reverse())
+            Next
+            chunk.Add(1)
+            Dim crc As UInteger = &HFFFFFFFFUI ' the PNG chunk's CRC-32, over its type and data
+            For Each c As Byte In chunk
+                crc = crc Xor c
+                For k As Integer = 1 To 8
+                    crc = If((crc And 1UI) <> 0, (crc >> 1) Xor &HEDB88320UI, crc >> 1)
+                Next
+            Next
+            Using fs As New FileStream(ImageFile, FileMode.Create, FileAccess.Write)
+                fs.Write(b, 0, 33)
+                fs.Write({0, 0, 0, 9}, 0, 4)
+                fs.Write(chunk.ToArray(), 0, chunk.Count)
+                fs.Write(BitConverter.GetBytes(Not crc).Reverse().ToArray(), 0, 4)
+                fs.Write(b, 33, b.Length - 33)
+            End Using
+        End If
+    End Sub
 End Class

@@ -118,4 +118,20 @@ Public Class GifJobsTests
         Assert.Equal(0, cut(1).A)
         Assert.True(outside(0).R > 240 And outside(0).G > 240 And outside(0).B < 16)
     End Sub
+
+    ' From 10 frames up CropGif keeps the frames in order (the trial limit keeps 6 of 12).
+    <Fact>
+    Public Sub CropGifKeepsTheFrameOrder()
+        Dim gif As String = Path.Combine(dir, "12.gif"), age As New Gif.Components.AnimatedGifEncoder()
+        age.Start(gif)
+        For n As Integer = 0 To 11
+            Using b As New Bitmap(Picture(n & ".png", 30, 20, Color.FromArgb(n * 20, 0, 0)))
+                age.AddFrame(b)
+            End Using
+        Next
+        age.Finish()
+        Dim size As Size
+        Call New GardaRa.EvsaRexToolKits().CropGif(gif, Path.Combine(dir, "c.gif"), Picture("canvas.png", 4, 4, Color.Yellow), 0, 0, 100, 100)
+        Assert.Equal(Enumerable.Range(0, 6), Frames(Path.Combine(dir, "c.gif"), 1, 1, size).Select(Function(c) CInt(Math.Round(c.R / 20))))
+    End Sub
 End Class

@@ -74,6 +74,26 @@ Public Class TextAndConversionTests
         File.Delete(src) : File.Delete(jpg) : File.Delete(png32)
     End Sub
 
+    ' SetImageDPI writes the resolution asked into a JPEG, a PNG and a TIFF, over the file it reads, and the picture stays.
+    <Fact>
+    Public Sub SetImageDpiWritesTheResolutionIntoTheFile()
+        Dim tk As New GardaRa.EvsaRexToolKits()
+        For Each kind In {Imaging.ImageFormat.Jpeg, Imaging.ImageFormat.Png, Imaging.ImageFormat.Tiff}
+            Dim f As String = Path.GetTempFileName() & "." & kind.ToString(), xd, yd As Integer
+            Using b As Bitmap = Blue(20, 10)
+                b.Save(f, kind)
+            End Using
+            Assert.True(tk.SetImageDPI(f, 120, 240))
+            Assert.True(tk.GetImageDPI(f, xd, yd))
+            Assert.Equal({120, 240}, {xd, yd})
+            Using b As New Bitmap(f)
+                Assert.Equal(kind.Guid, b.RawFormat.Guid)
+                Assert.True(b.Width = 20 And b.GetPixel(19, 9).B > 240 And b.GetPixel(19, 9).R < 16, kind.ToString())
+            End Using
+            File.Delete(f)
+        Next
+    End Sub
+
     ' Bytes and base64 (here with no "=" padding) become picture files.
     <Fact>
     Public Sub SavesBytesAndUnpaddedBase64()

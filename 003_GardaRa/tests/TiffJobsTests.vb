@@ -142,6 +142,23 @@ Public Class TiffJobsTests
         Assert.True(Near(white(0), Color.White) And Near(white(1), Color.White) And Near(page(1), Color.Lime), String.Join(", ", white.Concat(page)))
     End Sub
 
+    ' From 10 pages up the pages keep their order (the trial limit writes 11 of 12), and a later, shorter call writes only its own pages.
+    <Fact>
+    Public Sub CropTiffKeepsThePageOrderAndOnlyItsOwnPages()
+        Dim tk As New GardaRa.EvsaRexToolKits(), canvas As String = Picture("canvas.png", 4, 4, Color.Black)
+        tk.CropTiff(Tiff4(Enumerable.Range(0, 12).Select(Function(n) Color.FromArgb(n * 20, 0, 0)).ToArray()), Path.Combine(dir, "c12.tif"), canvas, 0, 0, 100, 100)
+        Assert.Equal(Enumerable.Range(0, 11), Pages(Path.Combine(dir, "c12.tif"), 30, 15).Select(Function(p) CInt(Math.Round((Convert.ToInt32(p.Split(" "c).Last(), 16) >> 16) / 20))))
+        tk.CropTiff(Tiff4(Color.Red, Color.Lime, Color.Blue), Path.Combine(dir, "c3.tif"), canvas, 0, 0, 100, 100)
+        Assert.Equal(3, Pages(Path.Combine(dir, "c3.tif"), 30, 15).Length)
+    End Sub
+
+    ' ImageConverter to a TIFF writes the compression asked.
+    <Fact>
+    Public Sub ImageConverterWritesTheTiffCompressionAsked()
+        Assert.True(New GardaRa.EvsaRexToolKits().ImageConverter(Picture("p.png", 40, 30, Color.Red), Path.Combine(dir, "p.tif"), 1))
+        Assert.Equal({"40x30 LZW 8 FF0000"}, Pages(Path.Combine(dir, "p.tif"), 1, 1))
+    End Sub
+
     ' GIF frames become CCITT4 (T.6) pages.
     <Fact>
     Public Sub ConvertGifToTiffMakesAPagePerFrame()
