@@ -205,7 +205,6 @@ Partial Public Class Form1
         S = Replace(S, Chr(34), "")
         S = Replace(S, Chr(124), "")
 
-        S = Replace(S, Chr(47), "") '/
         S = Replace(S, Chr(60), "") '<
         S = Replace(S, Chr(62), "") '>
 

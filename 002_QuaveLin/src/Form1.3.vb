@@ -253,7 +253,6 @@ Partial Public Class Form1
         Dim t As String = TOutputDir.Text
         t = Replace(t, """", "")
         t = Replace(t, "|", "")
-        t = Replace(t, "/", "")
         t = Replace(t, "<", "")
         t = Replace(t, ">", "")
         t = Replace(t, "?", "")

@@ -537,7 +537,7 @@ MergeSaveEnd:
 
                     If ChPdfMergeFromPics.Checked Then
                         If ChEachPicToPdf.Checked Then
-                            tmpConvertImg = PageGrid.Rows(0).Cells(3).Value & "/" & PageGrid.Rows(0).Cells(1).Value & ".pdf"
+                            tmpConvertImg = System.IO.Path.GetDirectoryName(Pics(0)) & "/" & System.IO.Path.GetFileNameWithoutExtension(Pics(0)) & ".pdf"
                         Else
                             tmpConvertImg = AppPath & "/Tmp.pdf"
                         End If
@@ -576,7 +576,7 @@ MergeSaveEnd:
                         If ChPdfMergeFromPics.Checked Then
                             NewPageC += 1
                             If ChEachPicToPdf.Checked Then
-                                tmpConvertImg = PageGrid.Rows(0).Cells(3).Value & "/" & PageGrid.Rows(0).Cells(1).Value & ".pdf"
+                                tmpConvertImg = System.IO.Path.GetDirectoryName(Pics(SubIndx)) & "/" & System.IO.Path.GetFileNameWithoutExtension(Pics(SubIndx)) & ".pdf"
                             Else
                                 tmpConvertImg = AppPath & "/Tmp.pdf"
                             End If

@@ -141,7 +141,7 @@ Partial Public Class Form1
                 PageGrid.Rows(I).Cells(8).Value = "音频合并Ok:" & MFLen & "Mb"
                 If ChMergeAndDel.Checked = True Then
                     On Error Resume Next
-                    Directory.Delete(Path.GetDirectoryName(pt) & "\提取的音频集")
+                    Directory.Delete(Path.GetDirectoryName(MFname), True)
                 End If
                 If ChDrawAndMergeAll.Checked = False Then Exit For
                 If GetPrintingInfos.Abort = True Then Exit For

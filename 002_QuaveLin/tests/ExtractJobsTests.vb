@@ -79,6 +79,9 @@ Public Class ExtractJobsTests
     Public Sub MergingTheExtractedSoundsWritesOneLongerFile()
         Using f As Form1 = Open()
             Run(f)
+            ' "Merge after" ticked once the sounds are out ticks "delete the source audio" with it; no pauses between.
+            Check(f, "ChMergeAfter", True)
+            Check(f, "ChInsertMute", False)
             Using New Answerer()
                 Dim merge As ToolStripMenuItem = CType(GetType(Form1).GetProperty("MenuOpMergerMedia", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(f), ToolStripMenuItem)
                 Assert.True(merge.Available)
@@ -86,6 +89,7 @@ Public Class ExtractJobsTests
             End Using
             Dim merged As String = Path.Combine(_out, "sample(合并的音频).mp3")
             Assert.InRange(Duration(merged), 1.9, 2.3)
+            Assert.False(Directory.Exists(Path.Combine(_out, "sample", "提取的音频集")))   ' the clips' folder, deleted after the merge
         End Using
     End Sub
 

@@ -22,6 +22,11 @@ Public Class FileListAndMergeTests
             w.Run("MenuSubOutputDir_Click")
             Assert.Equal(more, w.Ctl(Of TextBox)("TOutputDir").Text)
             Assert.Equal(more, GetSetting("TordeLinTools", "Default", "PreFolder"))   ' where the next start's dialogs begin
+            ' Leaving the boxes: a typed output folder stays, and the input folder's check leaves it as it is.
+            w.Ctl(Of TextBox)("TOutputDir").Text = dir
+            w.Run("TOutputDir_Validating", New ComponentModel.CancelEventArgs())
+            w.Run("TInputDir_Validating", New ComponentModel.CancelEventArgs())
+            Assert.Equal({dir, dir}, {w.Ctl(Of TextBox)("TOutputDir").Text, w.Ctl(Of TextBox)("TInputDir").Text})
             w.Ctl(Of CheckBox)("ChSubFolder").Checked = True
             w.Run("MenuSubReadFiles_Click")
             Dim rows = Function() w.Grid.Rows.Cast(Of DataGridViewRow)().Select(Function(r) r.Cells(3).Value & "/" & r.Cells(1).Value & "." & r.Cells(2).Value).ToList()
@@ -125,6 +130,31 @@ Public Class FileListAndMergeTests
             Assert.Equal({400.0, 410}, Widths(main & "/s2.pdf"))
             Assert.False(File.Exists(main & "/s3.pdf"))
             Assert.Contains("共合并生成2个Pdf文件", w.Said.Last())
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' Merge mode 2 from pictures, each picture to its own PDF as well: a PDF named after each picture beside it,
+    ''' and the merged PDF of each sub-folder.
+    ''' </summary>
+    <Fact>
+    Public Sub MergeSubFoldersOfPicturesEachToItsOwnPdf()
+        Dim main As String = NewFolder()
+        For Each p As String In {"s1/a", "s1/b", "s2/c", "s2/d"}
+            Directory.CreateDirectory(Path.GetDirectoryName(main & "/" & p))
+            Tool("convert", "-size 200x100 xc:red " & main & "/" & p & ".jpg")
+        Next
+        Using w As New QuaveWindow()
+            Merge(w, 2, NewFolder())
+            w.Ctl(Of CheckBox)("ChPdfMergeFromPics").Checked = True
+            w.Ctl(Of CheckBox)("ChEachPicToPdf").Checked = True
+            w.Ctl(Of CheckBox)("ChToPdfAndMerge").Checked = True
+            w.Typed.Enqueue(main)
+            w.Run("CmdAPdf_Click")
+            w.Run("CmdPdfMerge_Click")
+            Assert.Equal({"s1.pdf", "s1/a.pdf", "s1/b.pdf", "s2.pdf", "s2/c.pdf", "s2/d.pdf"}, Directory.GetFiles(main, "*.pdf", SearchOption.AllDirectories).Select(Function(f) f.Substring(main.Length + 1)).OrderBy(Function(f) f))
+            Assert.Equal({(200.0, 100.0), (200.0, 100.0)}, Pages(main & "/s2.pdf").Select(Function(p) (p.W, p.H)))
+            Assert.Equal({(200.0, 100.0)}, Pages(main & "/s2/d.pdf").Select(Function(p) (p.W, p.H)))
         End Using
     End Sub
 
