@@ -128,12 +128,6 @@ Public Class PrintJobsTests
         Return file
     End Function
 
-    Private Shared Function NewFolder() As String
-        Dim dir As String = Path.Combine(Path.GetTempPath(), "quave-print-" & Guid.NewGuid().ToString("N").Substring(0, 8))
-        Directory.CreateDirectory(dir)
-        Return dir
-    End Function
-
     ''' <summary>The files a cups-pdf printer has written so far.</summary>
     Private Shared Function Outputs(printer As String) As String()
         Dim dir As String = Home & "/" & printer

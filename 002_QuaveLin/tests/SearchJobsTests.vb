@@ -57,12 +57,6 @@ Public Class SearchJobsTests
         End Sub
     End Class
 
-    Private Shared Function NewFolder() As String
-        Dim dir As String = Path.Combine(Path.GetTempPath(), "quave-search-" & Guid.NewGuid().ToString("N").Substring(0, 8))
-        Directory.CreateDirectory(dir)
-        Return dir
-    End Function
-
     ''' <summary>A new PDF (to be saved) of 595 x 842 pages, each holding its lines of Helvetica 14 text, one below the other from the top.</summary>
     Private Shared Function NewPdf(ParamArray pages As String()()) As PdfDocument
         Dim pdf As New PdfDocument()
