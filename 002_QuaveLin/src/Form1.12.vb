@@ -40,8 +40,9 @@ Partial Public Class Form1
         EncodeQR.QRCodeErrorCorrect = ThoughtWorks.QRCode.Codec.QRCodeEncoder.ERROR_CORRECTION.L
         ' The function name doubles as the working bitmap. When OutputPath is empty, the image is
         ' only returned.
-        GenerateQREncoder = EncodeQR.Encode(TextForQRCode, System.Text.Encoding.UTF8)
-        GenerateQREncoder = ZoomImage(GenerateQREncoder, W, H)
+        Dim EncodedImg As Bitmap = EncodeQR.Encode(TextForQRCode, System.Text.Encoding.UTF8)
+        GenerateQREncoder = ZoomImage(EncodedImg, W, H)
+        EncodedImg.Dispose()
         If OutputPath <> "" Then
             Do
                 On Error Resume Next
@@ -57,7 +58,7 @@ Partial Public Class Form1
                         Exit Do
                     End If
                 End If
-            Loop While Err.Number = 61
+            Loop While Err.Number = 61 And GetPrintingInfos.Abort = False
 
         End If
     End Function
@@ -131,7 +132,7 @@ Partial Public Class Form1
             Case 1
                 TDrawDataPattern.Text = "\b[A-Za-z0-9._%+-]+@[A-Za-z0-9.-]+\.[A-Z|a-z]{2,}\b|\w+([-+.]\w+)*@\w+([-.]\w+)* .w+([-.]\w+)*"
             Case 2
-                TDrawDataPattern.Text = "[a-ZA-z]+://[^\s]"
+                TDrawDataPattern.Text = "[a-zA-Z]+://[^\s]+"
             Case 3
                 TDrawDataPattern.Text = "\d{10,}|\d{10}|0\d{2}([\- ])?\d{8}|0\d{3}([\- ])?\d{7,8}|0\d{9,10}"
             Case 4
@@ -177,7 +178,7 @@ Partial Public Class Form1
             ResultCode = MsgBox("删除当前打印机中的所有打印作业？", MsgBoxStyle.Exclamation + MsgBoxStyle.YesNo + MsgBoxStyle.DefaultButton2, "消息")
             ' 6 is the Yes result of MsgBox.
             If ResultCode = 6 Then
-                Rcx = SetPrinter(GetPrintingInfos.ThisPrinterHanlde, 6, SW, 3)
+                Rcx = SetPrinter(GetPrintingInfos.ThisPrinterHanlde, 0, SW, 3)
 
                 ' A nonzero return is taken as success. Pause and resume are then hidden and the
                 ' print run is flagged as aborted.
