@@ -1,6 +1,8 @@
 Partial Public Class Form1
     Inherits System.Windows.Forms.Form
 
+    Private Declare Auto Function PostWindowMessage Lib "user32.dll" Alias "PostMessage" (ByVal hWnd As IntPtr, ByVal Msg As Integer, ByVal wParam As IntPtr, ByVal lParam As IntPtr) As Boolean
+
     Private Function GetRotateRect(ByVal Width As Integer, ByVal Height As Integer, ByVal Angle As Single) As Rectangle
         Dim angl = Angle * Math.PI / 180.0
         Dim cosa As Double = Math.Cos(angl)
@@ -26,6 +28,7 @@ Partial Public Class Form1
 
         Dim bitmap = New Bitmap(newW, newH)
         Dim g = Graphics.FromImage(bitmap)
+        g.Clear(Color.White)
         Dim pcenter = New Point(newW / 2, newH / 2)
 
         ' Offset that centres the original image on the canvas. For 100×50 at 90° on a 50×100
@@ -46,6 +49,8 @@ Partial Public Class Form1
         g.DrawImage(Bmp, New Rectangle(p, New Size(w, h)))
         g.ResetTransform()
         g.Save()
+        sbrh.Dispose()
+        g.Dispose()
         Return bitmap
     End Function
 
@@ -98,10 +103,10 @@ Partial Public Class Form1
                 P3 = CInt(Psplit(2))
                 tmp = CInt(Psplit(3))
                 Dim Pdfcopy As New Aspose.Pdf.Document    '定义一个文件，用于复制页面
-                ' A start or end of zero or less means the last page. A reversed start and end are
-                ' swapped.
-                If P1 <= 0 Then P1 = PdfPageNum    '页面范围开始页码
-                If P2 <= 0 Then P2 = PdfPageNum
+                ' A start or end of zero or less, or beyond the page count, means the last page. A
+                ' reversed start and end are swapped.
+                If P1 <= 0 Or P1 > PdfPageNum Then P1 = PdfPageNum    '页面范围开始页码
+                If P2 <= 0 Or P2 > PdfPageNum Then P2 = PdfPageNum
                 If P1 > P2 Then
                     Uu = P1
                     P1 = P2
@@ -145,7 +150,12 @@ Partial Public Class Form1
             End If
             Application.DoEvents()
         Loop Until Err.Number <> 61 Or GetPrintingInfos.Abort = True
-        PageGrid.Rows(Pi).Cells(8).Value = "Ok；共复制次数" & PCopy
+        If Err.Number <> 0 Then
+            PageGrid.Rows(Pi).Cells(8).Value = "保存失败：" & Err.Description
+        Else
+            PageGrid.Rows(Pi).Cells(8).Value = "Ok；共复制次数" & PCopy
+        End If
+        pdf1.Dispose()
     End Function
 
     ''' <summary>
@@ -282,7 +292,12 @@ Partial Public Class Form1
             End If
             Application.DoEvents()
         Loop Until Err.Number <> 61 Or GetPrintingInfos.Abort = True
-        PageGrid.Rows(Pi).Cells(8).Value = "Ok；共插入次数" & PCopy
+        If Err.Number <> 0 Then
+            PageGrid.Rows(Pi).Cells(8).Value = "保存失败：" & Err.Description
+        Else
+            PageGrid.Rows(Pi).Cells(8).Value = "Ok；共插入次数" & PCopy
+        End If
+        pdf1.Dispose()
     End Function
 
     ''' <summary>
@@ -398,9 +413,9 @@ Partial Public Class Form1
                 For I = PdfPageNum To 1 Step -1
                     If InStr(Pps, " " & CStr(I) & " ") = 0 Then
                         If TF1 Then
-                            ' I + 1 = PdfPageNum means the deleted run was the original last page
-                            ' alone, so the source pages go at the end.
-                            If I + 1 = PdfPageNum Then
+                            ' I + 1 beyond the current page count means the deleted run reached
+                            ' the end of the document, so the source pages go at the end.
+                            If I + 1 > pdf1.Pages.Count Then
                                 pdf1.Pages.Add(SourcePdf.Pages)
                             Else
                                 pdf1.Pages.Insert(I + 1, SourcePdf.Pages)   '在已删除页面处插入
@@ -434,7 +449,12 @@ Partial Public Class Form1
             End If
             Application.DoEvents()
         Loop Until Err.Number <> 61 Or GetPrintingInfos.Abort = True
-        PageGrid.Rows(Pi).Cells(8).Value = "Ok；共替换次数" & PCopy
+        If Err.Number <> 0 Then
+            PageGrid.Rows(Pi).Cells(8).Value = "保存失败：" & Err.Description
+        Else
+            PageGrid.Rows(Pi).Cells(8).Value = "Ok；共替换次数" & PCopy
+        End If
+        pdf1.Dispose()
     End Function
 
     ''' <summary>
@@ -452,8 +472,8 @@ Partial Public Class Form1
             If CloseFold Then
                 Dim threadId As Integer
                 threadId = GetWindowThreadProcessId(hwnd, win)
-                ' Ends the process that owns the found window.
-                Process.GetProcessById(win).Kill()
+                ' Asks the found window to close.
+                PostWindowMessage(New IntPtr(hwnd), &H10, IntPtr.Zero, IntPtr.Zero)
             Else
                 ' 4 shows the window at its last size and position without activating it.
                 ' AppActivate then focuses it by title.
