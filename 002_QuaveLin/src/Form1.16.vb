@@ -168,7 +168,7 @@ found:
             On Error Resume Next
             Joba = Shell("cmd.exe /c net start spooler", AppWinStyle.Hide, False)
             Dim ThisPrinterInfos As Byte
-            Dim Rec As Integer = SetPrinter(GetPrintingInfos.ThisPrinterHanlde, 6, ThisPrinterInfos, 2)
+            Dim Rec As Integer = SetPrinter(GetPrintingInfos.ThisPrinterHanlde, 0, ThisPrinterInfos, 2)
             ' On failure Resume stays visible and Pause hidden, so the user can try again.
             If Rec Then '0表示失败
                 OpPause = False
