@@ -45,13 +45,19 @@ Partial Public Class Form1
             If pcbNeededValue > 0 Then
                 ''申请此指针所指向的内存区块内存空间
                 Do
+                    If pPrinter <> IntPtr.Zero Then Marshal.FreeHGlobal(pPrinter)
                     pPrinter = Marshal.AllocHGlobal(pcbNeededValue)
                     GetPrinterResult = GetPrinter(hPrinter, 2, pPrinter, pcbNeededValue, pcbNeededValue) '获取当前打印机的Printer Info 2信息结构
                     If GetPrinterResult Then
                         On Error Resume Next
                         Dim EnumJobsValue As Int32 = EnumJobs(hPrinter, 0, 127, 1, pInfo, 0, pPrintedNeeded, pcReturned)
+                        Dim pJobs As IntPtr = IntPtr.Zero
+                        If pPrintedNeeded > 0 Then
+                            pJobs = Marshal.AllocHGlobal(pPrintedNeeded)
+                            EnumJobsValue = EnumJobs(hPrinter, 0, 127, 1, pJobs, pPrintedNeeded, pPrintedNeeded, pcReturned)
+                        End If
                         JobsInQuences = pcReturned
-                        CopyMem(GetPrintingInfos.VarPtr(JobsDescAPI(0)), pInfo, pPrintedNeeded)
+                        CopyMem(GetPrintingInfos.VarPtr(JobsDescAPI(0)), pJobs, pcReturned * Marshal.SizeOf(GetType(GetPrintingInfos.JOB_INFO_1_API)))
 
                         ''转译作业队列作业的原生信息
                         For I = 0 To pcReturned - 1
@@ -63,6 +69,7 @@ Partial Public Class Form1
                             ' A job that reports 0 pages printed is shown as fully printed.
                             If JobsDesc(I).PagesPrinted = 0 Then JobsDesc(I).PagesPrinted = JobsDesc(I).TotalPages
                             JobsDesc(I).Submitted = JobsDescAPI(I).Submitted
+                            JobsDesc(I).pDocument = GetPrintingInfos.LPSTRtoSTRING(JobsDescAPI(I).pDocument)
                             If JobsDesc(I).pDocument = MonitorFilename Then
                                 ' The parts are joined without zero padding. The string only
                                 ' serves for equality checks against strings built the same way.
@@ -77,6 +84,8 @@ Partial Public Class Form1
                                 End If
                             End If
                         Next
+
+                        If pJobs <> IntPtr.Zero Then Marshal.FreeHGlobal(pJobs)
 
                         ''检测当前打印机的信息提示
                         Rc = GetPrinterStatusCodeInt(PrinterName)
@@ -128,7 +137,7 @@ Partial Public Class Form1
                             End If
                         Else
                             SamePagesPrinted = 0
-                            JobsDesc(I).PagesPrinted = JobsDescAPI(I).TotalPages
+                            JobsDesc(I).PagesPrinted = JobsDescAPI(I).PagesPrinted
                         End If
                         If JobsDesc(I).PagesPrinted = 0 Then JobsDesc(I).PagesPrinted = JobsDescAPI(I).TotalPages
                         ' PagesPrinted + 1 shows the page now printing as 1-based. For example, 2
@@ -153,18 +162,18 @@ Partial Public Class Form1
                     On Error Resume Next
                     If JobsDescAPI(I).TotalPages >= TotalForPrint - 1 Then Exit Do
                     Application.DoEvents()
-                Loop While TotalForPrint < TotalForPrint - 1
+                Loop While Not GetPrintingInfos.Abort
                 If pInfo Then
                     HeapFree(GetProcessHeap, 0, pInfo)
                 End If
-                ' Memory from AllocHGlobal is released with FreeHGlobal. The EnumJobs buffer goes
-                ' back through HeapFree.
+                ' Memory from AllocHGlobal is released with FreeHGlobal. The EnumJobs buffer is
+                ' released after each pass.
                 Marshal.FreeHGlobal(pPrinter)
             End If
             GetPrinterMultInfosBak = PrinterStatusCode
-        Else
             HasPrinted += JobsDescAPI(I).TotalPages + 1
             If PrintSumLabel IsNot Nothing Then PrintSum += (JobsDesc(I).PagesPrinted + 1) * PrintPrice
+            ClosePrinter(hPrinter)
         End If
     End Function
 
@@ -185,6 +194,9 @@ Partial Public Class Form1
         ' GetPrinterStatusMessage reports as 就绪. A printer that cannot be opened also returns 0.
         On Error Resume Next
         If OpenPrinter(PrinterName, PrinterHandle, 0) Then
+            ' The handle stays open in ThisPrinterHanlde for pause, resume and purge; the one it
+            ' replaces is closed.
+            If GetPrintingInfos.ThisPrinterHanlde <> IntPtr.Zero Then ClosePrinter(GetPrintingInfos.ThisPrinterHanlde)
             GetPrintingInfos.ThisPrinterHanlde = PrinterHandle
             Dim pcbNeededValue As Integer = 0
             Dim GetPrinterResult As Boolean = GetPrinter(PrinterHandle, 2, 0, 0, pcbNeededValue)
@@ -323,6 +335,8 @@ Partial Public Class Form1
         Dim ptr As IntPtr = Marshal.AllocHGlobal(pcbNeed)
         On Error Resume Next
         EnumJobs(PrinterHandle, JobStart, JobNumber, 1, ptr, pcbNeed, pcbNeed, pcRetu)
+        Marshal.FreeHGlobal(ptr)
+        ClosePrinter(PrinterHandle)
         Return pcRetu
     End Function
 
@@ -369,9 +383,11 @@ Partial Public Class Form1
         Next
         Do
             ' Error 61 is disk full. The save retries until it succeeds, Abort is set, or the user
-            ' answers with 2 (Cancel), which leaves the function.
-            On Error Resume Next : NewPDf.Save(OutputPdf) : If Err.Number = 61 Then ResultCode = MsgBox(OutputPdf.Substring(0, 1) & "盘空间不足，请释放磁盘空间之后重试保存！", MsgBoxStyle.Exclamation + MsgBoxStyle.OkCancel + MsgBoxStyle.YesNo, "消息") : If ResultCode = 2 Then Exit Function
+            ' answers with 2 (Cancel), which stops the retries.
+            On Error Resume Next : NewPDf.Save(OutputPdf) : If Err.Number = 61 Then ResultCode = MsgBox(OutputPdf.Substring(0, 1) & "盘空间不足，请释放磁盘空间之后重试保存！", MsgBoxStyle.Exclamation + MsgBoxStyle.OkCancel + MsgBoxStyle.YesNo, "消息") : If ResultCode = 2 Then Exit Do
         Loop While Err.Number = 61 And Not GetPrintingInfos.Abort
+        SplitPdfByRowCol = (Err.Number = 0)
+        NewPDf.Dispose() : Tmp.Dispose()
     End Function
 
 
