@@ -96,8 +96,8 @@ Partial Public Class Form1
 
         Dim HasPrintPages As Long
         Dim JobName As String = System.IO.Path.GetFileName(PdfDoc.FileName)
-        ' The loop polls the printer once a second, and Abort is its only way out. DoEvents lets
-        ' the UI set that flag.
+        ' The loop polls the printer once a second until every page is counted or Abort is set.
+        ' DoEvents lets the UI set that flag.
         Do
             Dim _PrinterStatus As Integer = -1
             Dim strPrinterAccess As String = "win32_printer.DeviceId='" & printerName & "'"
@@ -121,6 +121,7 @@ Partial Public Class Form1
                 PageGrid.Rows(Fi).Cells(8).Value = "打印中..." & HasPrintPages & "/" & Pages
 
             End If
+            If HasPrintPages >= Pages Then Exit Do
             System.Threading.Thread.Sleep(1000)
             Application.DoEvents()
             If GetPrintingInfos.Abort Then
@@ -131,6 +132,7 @@ Partial Public Class Form1
         PageGrid.Rows(Fi).Cells(8).Value = "Ok！" & HasPrintPages & "/" & Pages
         ' HasPrinted is ByRef and accumulates across calls, one per document.
         HasPrinted += HasPrintPages
+        Return HasPrintPages >= Pages
     End Function
 
 
@@ -146,7 +148,7 @@ Partial Public Class Form1
             On Error Resume Next
             Dim Pid As Integer = Shell("cmd.exe /c net stop spooler", vbHide)
             ' The menu switches to the resumed state only when SetPrinter returns nonzero.
-            Dim Rt As Integer = SetPrinter(GetPrintingInfos.ThisPrinterHanlde, 6, PrinterInfo, 1)
+            Dim Rt As Integer = SetPrinter(GetPrintingInfos.ThisPrinterHanlde, 0, PrinterInfo, 1)
             If Rt <> 0 Then
                 OpPause = True
                 OpResume = False
@@ -200,7 +202,7 @@ Partial Public Class Form1
 
     Private Sub TInputDir_Validating(sender As Object, e As CancelEventArgs) Handles TInputDir.Validating
         TInputDir.Text = TInputDir.Text.Trim
-        Dim S As String = TOutputDir.Text
+        Dim S As String = TInputDir.Text
 
         S = Replace(S, Chr(34), "")
         S = Replace(S, Chr(124), "")
@@ -212,7 +214,7 @@ Partial Public Class Form1
         S = Replace(S, Chr(42), "") '*
         S = Replace(S, Chr(33), "") '!
 
-        TOutputDir.Text = S
+        TInputDir.Text = S
 
         ' An empty or nonexistent input folder reverts to the value held in Tag. The Tag value
         ' itself is accepted without a check.
@@ -286,7 +288,13 @@ Partial Public Class Form1
             ' The full path is folder (cell 3), then a slash, the name (cell 1), a dot and the
             ' extension (cell 2).
             Dim TPdfFileName As String = PageGrid.Rows(K).Cells(3).Value & "/" & PageGrid.Rows(K).Cells(1).Value & "." & PageGrid.Rows(K).Cells(2).Value
+            Err.Clear()
             Dim PdfDoc As New Aspose.Pdf.Document(TPdfFileName)
+            If Err.Number <> 0 Then
+                PageGrid.Rows(K).Cells(8).Value = Err.Description
+                If Not IsValidated And K >= 3 Or GetPrintingInfos.Abort Then Exit For
+                Continue For
+            End If
 
             Dim TotalPages As Integer = PdfDoc.Pages.Count
             PageGrid.Rows(K).Cells(4).Value = TotalPages
@@ -418,7 +426,7 @@ Partial Public Class Form1
                                 mycb.URY = PdfDoc.Pages(J).PageInfo.Height - 70 '设置裁剪边距
                                 PdfDoc.Pages(J).CropBox = mycb
                             End If
-                            PdfDoc.Pages(1).MediaBox = mymb
+                            PdfDoc.Pages(J).MediaBox = mymb
                             PdfDoc.Pages(J).SetPageSize(mymb.Width, mymb.Height)
 
                             If ChPdfKeepPageNo.Checked And ChPdfDelFooter.Checked Then
@@ -439,20 +447,20 @@ Partial Public Class Form1
                         If ChPdfDelStampTextWater.Checked Then
                             '删除文字水印
                             Dim alist As Aspose.Pdf.Annotations.AnnotationCollection = PdfDoc.Pages(J).Annotations
-                            For Each aitem As Aspose.Pdf.Annotations.Annotation In alist
-                                Dim myAnno As Aspose.Pdf.Annotations.WatermarkAnnotation = aitem
+                            For ai As Integer = alist.Count To 1 Step -1
+                                Dim myAnno As Aspose.Pdf.Annotations.Annotation = alist(ai)
                                 If myAnno.AnnotationType = Aspose.Pdf.Annotations.AnnotationType.Watermark Then
                                     PdfDoc.Pages(J).Annotations.Delete(myAnno)
                                 End If
                             Next
-                            If ChPdfDelStampAnno.Checked Then
-                                '删除印章
-                                Dim StampBs() As Aspose.Pdf.Facades.StampInfo
-                                StampBs = Pd.GetStamps(J)
-                                For Each stp As Aspose.Pdf.Facades.StampInfo In StampBs
-                                    Pd.DeleteStampById(stp.StampId)
-                                Next
-                            End If
+                        End If
+                        If ChPdfDelStampAnno.Checked Then
+                            '删除印章
+                            Dim StampBs() As Aspose.Pdf.Facades.StampInfo
+                            StampBs = Pd.GetStamps(J)
+                            For Each stp As Aspose.Pdf.Facades.StampInfo In StampBs
+                                Pd.DeleteStampById(stp.StampId)
+                            Next
                         End If
 
                         If ChPdfDelUrl.Checked Or ChPdfDelHyper.Checked Then
@@ -476,7 +484,7 @@ Partial Public Class Form1
                     End If
 
                     '获取关键字所在位置（ 矩形对象）
-                    Dim tfa As TextFragmentAbsorber = New TextFragmentAbsorber(TPdfSearchKey.Text.ToLower, New TextSearchOptions(ChPdfSearchRex.Checked))
+                    Dim tfa As TextFragmentAbsorber = New TextFragmentAbsorber(TPdfSearchKey.Text, New TextSearchOptions(ChPdfSearchRex.Checked))
                     PdfDoc.Pages(J).Accept(tfa)
                     Dim TF As TextFragmentCollection = tfa.TextFragments
                     If TF.Count > 0 Then
@@ -528,10 +536,10 @@ Partial Public Class Form1
                     Rt1 &= "命中" & RCount & vbCrLf
                     TPdfSearchReport.Text = Rt1
 
-                    ' When all-pages is unchecked, the loop ends after the first page that passes
-                    ' the range filter. The range only decides which single page that is.
+                    ' When all-pages is unchecked and the range sets no page filter, the loop ends
+                    ' after the first page.
                     If ChPdfSearchAllPage.Checked = False Then
-                        Exit For
+                        If CmbPdfPageRange.SelectedIndex < 3 Then Exit For
                     Else
                         Application.DoEvents()
                         ' This branch runs only when the box was checked, so the inner test is
@@ -559,6 +567,7 @@ Partial Public Class Form1
                 End If
             End If
 
+            If PdfDoc IsNot Nothing Then PdfDoc.Dispose()
             Application.DoEvents()
             ' Without validation, only the first four files (K = 0 to 3) are processed.
             If Not IsValidated And K >= 3 Or GetPrintingInfos.Abort Then Exit For

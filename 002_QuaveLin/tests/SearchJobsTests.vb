@@ -99,6 +99,11 @@ Public Class SearchJobsTests
             w.Ctl(Of TextBox)("TPdfSearchReport").Text = ""
             GetType(QuaveLin.Form1).GetMethod("DG_CellContentClick", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(w.Form, {grid, New DataGridViewCellEventArgs(8, 0)})
             Assert.Equal(report, w.Ctl(Of TextBox)("TPdfSearchReport").Text)
+            ' A regular expression keeps its case ("\S" is not "\s"), and the odd pages are all searched, not only the first.
+            w.Check("ChPdfSearchRex")
+            w.Ctl(Of CheckBox)("ChPdfSearchAllPage").Checked = False
+            w.Ctl(Of ComboBox)("CmbPdfPageRange").SelectedIndex = 3
+            Assert.Equal("第1页" & vbCrLf & "命中1" & vbCrLf & "第3页" & vbCrLf & "命中1" & vbCrLf, w.Look("\S+ \d+")(0))
         End Using
         ' A search alone writes nothing.
         Assert.Equal({src}, Directory.GetFiles(dir))
