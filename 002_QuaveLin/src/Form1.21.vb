@@ -18,14 +18,13 @@ Partial Public Class Form1
         ' Walking from the last row down means RemoveAt never shifts a row that has not been
         ' visited yet.
         For i = PageGrid.Rows.Count - 1 To 0 Step -1
-            ' On Yes, a highlighted row is removed; a row that is not highlighted still goes if
-            ' its first cell holds √. On No, only the √ test applies.
+            ' On Yes, only a highlighted row is removed. On No, only the √ test applies.
             If PageGrid.Rows(i).Selected And ResultCode = vbYes Then
                 On Error Resume Next
                 PageGrid.Rows.RemoveAt(i)
                 LFilesList.Text = LFilesList.Tag & PageGrid.Rows.Count
             Else
-                If PageGrid.Rows(i).Cells(0).Value = "√" Then
+                If ResultCode = vbNo AndAlso PageGrid.Rows(i).Cells(0).Value = "√" Then
                     On Error Resume Next
                     PageGrid.Rows.RemoveAt(i)
                     LFilesList.Text = LFilesList.Tag & PageGrid.Rows.Count
@@ -201,19 +200,25 @@ Partial Public Class Form1
         Dim resolution As New Aspose.Pdf.Devices.Resolution(300)
         Dim jpegDevice As New Aspose.Pdf.Devices.JpegDevice(PW, PH, resolution, 90)
         jpegDevice.Process(doc.Pages(1), stream)
-        Dim srcImage As Image = Image.FromStream(stream)
-        srcImage = DrawRatateRect(srcImage, NPdfPageRotate.Value)
+        stream.Position = 0
+        Dim rawImage As Image = Image.FromStream(stream)
+        Dim srcImage As Image = DrawRatateRect(rawImage, NPdfPageRotate.Value)
+        If srcImage IsNot rawImage Then rawImage.Dispose()
         ' The box gets a clone so the image can be disposed here.
+        Dim oldImage As Image = PicPre.Image
         PicPre.Image = srcImage.Clone() : PicPre.Refresh() : srcImage.Dispose() : srcImage = Nothing
+        If oldImage IsNot Nothing Then oldImage.Dispose()
+        doc.Dispose() : stream.Dispose()
         PicPre.Visible = True
         LHidePre.Visible = True
         CmdRotatePre.Enabled = True
     End Sub
 
     Private Sub NPdfPageRotate_ValueChanged(sender As Object, e As EventArgs) Handles NPdfPageRotate.ValueChanged
-        CmdRotatePre.Enabled = NPdfPageRotate.Value <> 0
-        ' A direct call does not check Enabled, so the preview renders even when the angle is 0.
+        ' A direct call does not check Enabled, so the preview renders at every angle. The button
+        ' is set after it, so it stays disabled at 0.
         CmdRotatePre_Click(sender, e)
+        CmdRotatePre.Enabled = NPdfPageRotate.Value <> 0
     End Sub
 
     Private Sub LHidePre_Click(sender As Object, e As EventArgs) Handles LHidePre.Click

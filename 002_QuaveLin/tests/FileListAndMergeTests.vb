@@ -56,6 +56,14 @@ Public Class FileListAndMergeTests
             Assert.Equal({"页数" & vbTab & "文件名", "3" & vbTab & dir & "/a.pdf", "5" & vbTab & more & "/b.pdf", "总页数" & vbTab & "8"},
                          File.ReadAllText(more & "/pages.txt").Split({vbCrLf}, StringSplitOptions.None))
 
+            ' "Yes": only the highlighted row goes, though another row is checked.
+            w.Grid.Rows(2).Cells(0).Value = "√"
+            w.Grid.ClearSelection() : w.Grid.Rows(0).Selected = True
+            Dim kept As List(Of Object) = w.Grid.Rows.Cast(Of DataGridViewRow)().Skip(1).Select(Function(r) r.Cells(1).Value).ToList()
+            w.Answer = Function(text, buttons) If(buttons = MessageBoxButtons.YesNoCancel, DialogResult.Yes, DialogResult.OK)
+            w.Run("MenuOpsDelFiles_Click")
+            Assert.Equal(kept, w.Grid.Rows.Cast(Of DataGridViewRow)().Select(Function(r) r.Cells(1).Value))
+
             w.Answer = Function(text, buttons) DialogResult.OK
             w.Run("MenuSubFilesClear_Click")
             Assert.Equal(0, w.Grid.Rows.Count)
