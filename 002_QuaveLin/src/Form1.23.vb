@@ -162,7 +162,7 @@ Partial Public Class Form1
             FileOpen.Filter = "Pdf|*.pdf"
         End If
         FileOpen.Multiselect = True
-        FileOpen.ShowDialog()
+        If FileOpen.ShowDialog() = Windows.Forms.DialogResult.Cancel Then Exit Sub
         SetControlsState(True)
         CmdDPdf.Enabled = False
         Dim fn As Long
@@ -227,6 +227,7 @@ Partial Public Class Form1
         ' positions are multiplied by it, so an 80 pt watermark previews at 50 pt.
         PreZoomRatio = tw / doc.Pages(cpg).PageInfo.Width
         option1.Process(doc.Pages(cpg), st)
+        doc.Dispose()
         ' Only the clone is kept by the picture box, so tImg can be disposed right after.
         Dim tImg As Image = Image.FromStream(st)
         If NPdfPageRotate.Value <> 0 Then tImg = DrawRatateRect(CType(tImg, Bitmap), NPdfPageRotate.Value)
@@ -255,7 +256,9 @@ Partial Public Class Form1
         If "1346".Contains(CmbPdfWaters.SelectedIndex) Then
             tImg = Image.FromFile(LPicSY.Text)
             MyLogo = tImg.Clone
+            Dim srcImg As Image = tImg
             tImg = DrawRatateRect(CType(tImg, Bitmap), NRotateAngle.Value)
+            If srcImg IsNot tImg Then srcImg.Dispose()
             ' Opacity is a percentage, and 2.55 maps it to 0-255. For example, 50 gives 127.5.
             tImg = SetOpacity(tImg, NSYOpacity.Value * 2.55)
             PicFor.Image = tImg.Clone()
@@ -357,8 +360,8 @@ Partial Public Class Form1
     End Sub
 
     Private Sub NWaterPosX2_ValueChanged(sender As Object, e As EventArgs) Handles NWaterPosX2.ValueChanged
-        PicFor.Location = New Point(Convert.ToSingle(PicPre.Width * NWaterPosX.Value / 100) * PreZoomRatio,
-                                             Convert.ToSingle(PicPre.Height * NWaterPosY.Value / 100) * PreZoomRatio)
+        PicFor.Location = New Point(Convert.ToSingle(PicPre.Width * NWaterPosX2.Value / 100) * PreZoomRatio,
+                                             Convert.ToSingle(PicPre.Height * NWaterPosY2.Value / 100) * PreZoomRatio)
     End Sub
 
     Private Sub CmbDelWater_SelectedIndexChanged(sender As Object, e As EventArgs) Handles CmbDelWater.SelectedIndexChanged
@@ -370,8 +373,8 @@ Partial Public Class Form1
     End Sub
 
     Private Sub NWaterPosY2_ValueChanged(sender As Object, e As EventArgs) Handles NWaterPosY2.ValueChanged
-        PicFor.Location = New Point(Convert.ToSingle(PicPre.Width * NWaterPosX.Value / 100) * PreZoomRatio,
-                                             Convert.ToSingle(PicPre.Height * NWaterPosY.Value / 100) * PreZoomRatio)
+        PicFor.Location = New Point(Convert.ToSingle(PicPre.Width * NWaterPosX2.Value / 100) * PreZoomRatio,
+                                             Convert.ToSingle(PicPre.Height * NWaterPosY2.Value / 100) * PreZoomRatio)
     End Sub
 
     Private Sub CmdPickImg_Click(sender As Object, e As EventArgs) Handles CmdPickImg.Click
@@ -408,6 +411,7 @@ Partial Public Class Form1
                 tPos = Int(placement.Rectangle.LLX) & "," & Int(placement.Rectangle.LLY) & "," & Int(placement.Rectangle.URX) & "," & Int(placement.Rectangle.URY)
                 CmbDelPicIndex.Items.Add(tPos)
             Next
+            doc.Dispose()
             If CmbDelPicIndex.Items.Count <> 0 Then
                 MsgBox("本页面的待删除的图片拾取完毕！请稍后在下面的图片序号列表中预览并指定需要删除的指定图片的序号！", vbInformation, "消息")
                 CmbDelPicIndex.SelectedIndex = 0
@@ -429,7 +433,7 @@ Partial Public Class Form1
                 ' The angle is negated before rotating.
                 LogoImg = ImageRotate(LogoImg, -NRotateAngle.Value)
             End If
-            If NSYOpacity.Value < 100 Then SetOpacity(LogoImg, NSYOpacity.Value * 2.55)
+            If NSYOpacity.Value < 100 Then LogoImg = SetOpacity(LogoImg, NSYOpacity.Value * 2.55)
             PCavas.Image = LogoImg.Clone()
             ' The page overlay is refreshed only for watermark type 1 while the page preview is
             ' showing.
@@ -438,7 +442,7 @@ Partial Public Class Form1
                 If NRotateAngle.Value <> 0 Then
                     LogoImg = ImageRotate(LogoImg, -NRotateAngle.Value)
                 End If
-                If NSYOpacity.Value < 100 Then SetOpacity(LogoImg, NSYOpacity.Value * 2.55)
+                If NSYOpacity.Value < 100 Then LogoImg = SetOpacity(LogoImg, NSYOpacity.Value * 2.55)
                 PicFor.Image = LogoImg.Clone()
                 PicFor.Refresh()
             End If
