@@ -98,6 +98,7 @@ Partial Public Class Form1
         Dim w As Integer = LInsertScale.Width
         Dim h As Integer = LInsertScale.Height
         For k = 1 To pc
+            Pgok = True
             If Not AllPage Then
                 Pgok = False
                 For Each Pg As String In Prgs
@@ -128,7 +129,7 @@ Partial Public Class Form1
                 Height = Pg.PageInfo.Height
                 yPos = Height - y
                 Dim textdf As Aspose.Pdf.Forms.DateField
-                textdf = New Aspose.Pdf.Forms.DateField(Pg, New Aspose.Pdf.Rectangle(x, yPos, w, h, True))
+                textdf = New Aspose.Pdf.Forms.DateField(Pg, New Aspose.Pdf.Rectangle(x, yPos, x + w, yPos + h, True))
 
                 textdf.PartialName = "dateField1"
                 textdf.Value = LInsertScale.Text
@@ -144,12 +145,12 @@ Partial Public Class Form1
 
                 textdf.Color = Aspose.Pdf.Color.Red
 
-                document.Form.Add(textdf, 1)
+                document.Form.Add(textdf, k)
                 'add action to automatically select/show current date
                 Dim strSc As String = "var w = this.getField('" + textdf.PartialName + "'); " + "w.value = new Date();"
                 document.OpenAction = New Annotations.JavascriptAction(strSc)
             End If
-            If Not AllPage Then Exit For
+            If Pgok And Not AllPage Then Exit For
         Next
 
         If SaveAsFile <> "" AndAlso IO.Path.GetExtension(SaveAsFile).ToLower <> ".pdf" Then SaveAsFile &= ".pdf"
@@ -157,6 +158,7 @@ Partial Public Class Form1
 
         document.Dispose()
         document = Nothing
+        Return True
     End Function
 
     Private Sub Form1_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
@@ -304,7 +306,7 @@ Partial Public Class Form1
             Do ' 开始检索文件  
                 FileNoExt = Path.GetFileNameWithoutExtension(fil)
                 ExtName = Mid(Path.GetExtension(fil), 2)
-                If MufExt And Ext.Contains(ExtName) Or Not MufExt Then
+                If (MufExt AndAlso (";" & Ext.ToLower & ";").Contains(";*." & ExtName.ToLower & ";")) Or Not MufExt Then
                     PageGrid.Rows.Add("√")
                     PageGrid.Rows.Item(PageGrid.Rows.Count - 1).Cells(1).Value = FileNoExt
                     PageGrid.Rows.Item(PageGrid.Rows.Count - 1).Cells(2).Value = ExtName
@@ -320,7 +322,10 @@ Partial Public Class Form1
             Dim LstSubdir() As String
             LstSubdir = IO.Directory.GetDirectories(MainDir)    '得到目录MainDir里的所有子目录  
             For Each fil In LstSubdir
-                SearchFiles(fil, Ext, IncludeSubfold)
+                Try
+                    SearchFiles(fil, Ext, IncludeSubfold)
+                Catch ex As UnauthorizedAccessException
+                End Try
                 If GetPrintingInfos.Abort Then Exit For
             Next
         End If

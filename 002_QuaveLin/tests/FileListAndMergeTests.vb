@@ -107,11 +107,17 @@ Public Class FileListAndMergeTests
         Dim dir As String = NewFolder(), out As String = NewFolder()
         Tool("convert", "-size 200x100 xc:red " & dir & "/p1.jpg")
         Tool("convert", "-size 150x250 xc:blue " & dir & "/p2.png")
-        Tool("convert", "-size 120x80 xc:green " & dir & "/p3.gif")
+        Tool("convert", "-size 120x80 xc:green " & dir & "/p3.GIF")
+        File.WriteAllText(dir & "/readme", "no extension")
         Using w As New QuaveWindow()
             Merge(w, 1, out)
             w.Ctl(Of CheckBox)("ChPdfMergeFromPics").Checked = True
-            w.AddFiles(dir & "/p1.jpg", dir & "/p2.png", dir & "/p3.gif")
+            ' Reading the folder lists each picture, whatever the case of its extension, and no file without one.
+            w.Ctl(Of TextBox)("TInputDir").Text = dir
+            w.Run("MenuSubReadFiles_Click")
+            Assert.Equal({"p1.jpg", "p2.png", "p3.GIF"}, w.Grid.Rows.Cast(Of DataGridViewRow)().Select(Function(r) r.Cells(1).Value & "." & r.Cells(2).Value).OrderBy(Function(n) n, StringComparer.Ordinal))
+            w.Grid.Rows.Clear()
+            w.AddFiles(dir & "/p1.jpg", dir & "/p2.png", dir & "/p3.GIF")
             w.Ctl(Of TextBox)("TMergePdfName").Text = "pics"
             w.Run("CmdPdfMerge_Click")
             Assert.Equal({(200.0, 100.0), (150.0, 250.0), (120.0, 80.0)}, Pages(out & "/pics.pdf").Select(Function(p) (p.W, p.H)))
