@@ -270,9 +270,9 @@ Partial Public Class Form1
         ' Each path is quoted so paths with spaces reach Convert.exe as one argument each.
         ImageToPdfConverterProcess.StartInfo.Arguments = """" & InputImageFile & """ """ & OutputPdfFile & """"
         If Dir(AppPath & "/Convert.exe") = "" Then
-            ' From here to the end of the function, runtime errors are skipped, including a failed
-            ' copy or a failed Start.
-            On Error Resume Next
+            ' From here to the end of the function, a runtime error, including a failed copy or a
+            ' failed Start, ends the conversion and returns False.
+            On Error GoTo ConvertFailed
             FileCopy(AppPath & "/Convert.dll", AppPath & "/Convert.exe")
         End If
 
@@ -286,5 +286,15 @@ Partial Public Class Form1
         Do Until ImageToPdfConverterProcess.HasExited Or GetPrintingInfos.Abort
             Application.DoEvents()
         Loop
+        If Not ImageToPdfConverterProcess.HasExited Then
+            ImageToPdfConverterProcess.Kill()
+        Else
+            ConvertImgToPdf = ImageToPdfConverterProcess.ExitCode = 0
+        End If
+        ImageToPdfConverterProcess.Dispose()
+        Exit Function
+ConvertFailed:
+        ImageToPdfConverterProcess.Dispose()
+        ConvertImgToPdf = False
     End Function
 End Class
