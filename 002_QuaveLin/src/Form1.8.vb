@@ -62,7 +62,7 @@ Partial Public Class Form1
                                         Next
                                         TableText &= vbCrLf
                                     Next
-                                    TableText = TableText.Substring(0, TableText.Length - 1)
+                                    If TableText.Length >= 2 Then TableText = TableText.Substring(0, TableText.Length - 2)
                                     PageGrid.CurrentRow.Cells(8).Value = "Ok"
                                     ExtractedText &= "第" & PageNo & "页" & vbTab & "第" & TextTable & "个表" & vbTab & "第" & TextRow & "x" & TextCol & "单元格" & vbTab & TableText & vbCrLf
                                     ' Only the first cell that matches is written, and its grid
@@ -86,8 +86,8 @@ Partial Public Class Form1
         ' Numbering continues after any links already counted above.
         Dim intMatchedText As Long = intLink
         'Find any text in the paragraph
-        Dim matchRegex As Regex = New Regex(FindText, RegexOptions.IgnoreCase)
-        If CmbDataPattern.SelectedIndex = 6 Then
+        Dim matchRegex As Regex = If(FindText = "*", Nothing, New Regex(FindText, RegexOptions.IgnoreCase))
+        If CmbDataPattern.SelectedIndex = 6 AndAlso FindText <> "*" Then
             ' Mode 6 tries the e-mail patterns first and then FindText as a further alternative.
             matchRegex = New Regex("\b[A-Za-z0-9._%+-]+@[A-Za-z0-9.-]+\.[A-Z|a-z]{2,}\b|\w+([-+.]\w+)*@\w+([-.]\w+)* .w+([-.]\w+)*|" & FindText, RegexOptions.IgnoreCase)
         End If
@@ -122,9 +122,9 @@ Partial Public Class Form1
                             Dim results As MatchCollection = matchRegex.Matches(LineText)
                             For Each m As Match In results
                                 If CmbDataPattern.SelectedIndex = 6 Then
-                                    ' In mode 6, matches containing "@" are skipped, so only
-                                    ' matches without "@" are written.
-                                    If m.Value.Contains("@") Then
+                                    ' In mode 6, matches containing "@" or directly following
+                                    ' an "@" in the line are skipped.
+                                    If m.Value.Contains("@") OrElse LineText.Contains("@" & m.Value) Then
                                         Continue For
                                     End If
                                 ElseIf CmbDataPattern.SelectedIndex = 3 AndAlso
@@ -162,7 +162,7 @@ Partial Public Class Form1
                 intSection += 1
             Next
         Next
-        ParagraphText = ParagraphText.substring(0, ParagraphText.length - 1)
+        If ParagraphText IsNot Nothing Then ParagraphText = ParagraphText.substring(0, ParagraphText.length - 2)
         ParagraphText = Split(ParagraphText, vbCrLf)
         Return ParagraphText
     End Function
