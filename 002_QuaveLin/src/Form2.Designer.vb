@@ -66,6 +66,7 @@ Partial Class Form2
         'NYPos
         '
         Me.NYPos.Location = New System.Drawing.Point(545, 238)
+        Me.NYPos.Maximum = New Decimal(New Integer() {1000, 0, 0, 0})
         Me.NYPos.Name = "NYPos"
         Me.NYPos.Size = New System.Drawing.Size(43, 21)
         Me.NYPos.TabIndex = 12
