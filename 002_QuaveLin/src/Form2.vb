@@ -154,7 +154,7 @@ Public Class Form2
             CmdTxt_Click(sender, e)
             Exit Sub
         End If
-        If Dir(LSaveAsDir.Text, FileAttribute.Directory) = "" And LSaveAsDir.Text <> "" Then
+        If LSaveAsDir.Text = "" OrElse Dir(LSaveAsDir.Text, FileAttribute.Directory) = "" Then
             MsgBox("处理后的输出文件夹未指定！", MsgBoxStyle.Critical, "消息")
             CmdSaveAs_Click(sender, e)
             Exit Sub
@@ -220,8 +220,8 @@ Public Class Form2
                 For Each s As String In SoTab
                     Dim MTab() As String
                     MTab = s.Trim.Split(CmbSeparator.Text)
-                    ' Keys from the text box are lowercased even when ChIgnoreCase is off.
-                    Soo(Opair) = MTab(0).Trim.ToLower
+                    ' Keys from the text box are trimmed; they are lowercased only when ChIgnoreCase is on.
+                    Soo(Opair) = MTab(0).Trim
                     On Error Resume Next
                     STab(Opair) = MTab(1)
                     If ChIgnoreCase.Checked Then
@@ -362,6 +362,7 @@ Public Class Form2
                 For sj = subc To 2 Step -2
                     doc.Pages.Delete(sj)
                 Next
+                On Error GoTo SL2
                 doc.Save(DestF)
                 doc.Dispose()
                 doc = Nothing
@@ -371,6 +372,7 @@ Public Class Form2
                         ' The list is written back in the system ANSI code page.
                         IO.File.WriteAllText(LFromTxt.Text, SPListOld, System.Text.Encoding.Default)
                         MsgBox("处理完毕！所给定的源Txt文档中缺失" & Insert & "个商品，请查看最新版的Txt源文件！", vbInformation Or vbOKOnly, "消息")
+                        On Error Resume Next
                         Shell("notepad.exe """ & LFromTxt.Text & """", AppWinStyle.NormalFocus)
                     Else
                         Dim F1 As String
@@ -378,6 +380,7 @@ Public Class Form2
                         IO.File.WriteAllText(F1, SPListOld, System.Text.Encoding.Default)
                         TPairList.Text = SPListOld
                         MsgBox("处理完毕！所给定的源Txt文档中缺失" & Insert & "个商品，请查看最新版的Txt源文件！", vbInformation Or vbOKOnly, "消息")
+                        On Error Resume Next
                         Shell("explorer.exe /select,""" & F1 & """", AppWinStyle.NormalFocus)
                         Shell("notepad.exe """ & F1 & """", AppWinStyle.NormalFocus)
 
@@ -385,6 +388,8 @@ Public Class Form2
                 Else
                     MsgBox("处理完毕！", vbInformation Or vbOKOnly, "消息")
                 End If
+                ' Only a failed save or list write goes to SL2; opening the files afterwards may fail.
+                On Error Resume Next
                 Shell("explorer.exe /select,""" & DestF & """", AppWinStyle.NormalFocus)
             Else
                 MsgBox("源Pdf文件无法打开，处理失败！", vbCritical Or vbOKOnly, "消息")
@@ -392,6 +397,11 @@ Public Class Form2
         Else
             MsgBox("源Pdf文件无法打开，处理失败！", vbCritical Or vbOKOnly, "消息")
         End If
+        GoTo SL3
+SL2:
+        If Not doc Is Nothing Then doc.Dispose()
+        doc = Nothing
+        MsgBox("输出文件保存失败！" & vbCrLf & Err.Description, vbCritical Or vbOKOnly, "消息")
 SL3:
         Grp.Enabled = True
         InRun = False
