@@ -185,14 +185,14 @@ Module GetPrintingInfos
     End Structure
 
     Public Structure SYSTEMTIME
-        Public wYear As Integer
-        Public wMonth As Integer
-        Public wDayOfWeek As Integer
-        Public wDay As Integer
-        Public wHour As Integer
-        Public wMinute As Integer
-        Public wSecond As Integer
-        Public wMilliseconds As Integer
+        Public wYear As Short
+        Public wMonth As Short
+        Public wDayOfWeek As Short
+        Public wDay As Short
+        Public wHour As Short
+        Public wMinute As Short
+        Public wSecond As Short
+        Public wMilliseconds As Short
     End Structure
 
 #Region "Get Printing States"
@@ -224,12 +224,13 @@ Module GetPrintingInfos
     Public ThisJobID As String
     Public ThisJobDateTime As String
     ' 打印"队列"中“"打印文件任务"的状态
-    Private Declare Function OpenPrinter Lib "winspool.drv" Alias "OpenPrinterA" (ByVal pPrinterName As String, ByVal phPrinter As Integer, ByVal pDefault As PRINTER_DEFAULTS) As Integer
-    Private Declare Function EnumJobs Lib "winspool.drv" Alias "EnumJobsA" (ByVal hPrinter As Integer, ByVal FirstJob As Integer, ByVal NoJobs As Integer, ByVal Level As Integer, ByVal pJob As Integer, ByVal cdBuf As Integer, ByVal pcbNeeded As Integer, ByVal pcReturned As Integer) As Integer
+    Private Declare Function OpenPrinter Lib "winspool.drv" Alias "OpenPrinterA" (ByVal pPrinterName As String, ByRef phPrinter As Integer, ByVal pDefault As PRINTER_DEFAULTS) As Integer
+    Private Declare Function EnumJobs Lib "winspool.drv" Alias "EnumJobsA" (ByVal hPrinter As Integer, ByVal FirstJob As Integer, ByVal NoJobs As Integer, ByVal Level As Integer, ByVal pJob As Integer, ByVal cdBuf As Integer, ByRef pcbNeeded As Integer, ByRef pcReturned As Integer) As Integer
     Private Declare Function CloseHandle Lib "kernel32.dll" (ByVal hObject As Integer) As Integer
     Private Declare Function ClosePrinter Lib "winspool.drv" (ByVal hPrinter As Integer) As Integer
     Private Declare Sub CopyMem Lib "kernel32.dll" Alias "RtlMoveMemory" (ByVal pTo As VariantType, ByVal uFrom As VariantType, ByVal lSize As Integer)
     Private Declare Function lstrlenW Lib "kernel32.dll" (ByVal lpString As Integer) As Integer
+    Private Declare Function lstrlenA Lib "kernel32.dll" (ByVal lpString As Integer) As Integer
     Private Declare Function HeapAlloc Lib "kernel32.dll" (ByVal hHeap As Integer, ByVal dwFlags As Integer, ByVal dwBytes As Integer) As Integer
     Private Declare Function GetProcessHeap Lib "kernel32.dll" () As Integer
     Private Declare Function HeapFree Lib "kernel32.dll" (ByVal hHeap As Integer, ByVal dwFlags As Integer, ByVal lpMem As VariantType) As Integer
@@ -297,11 +298,12 @@ Module GetPrintingInfos
         PrintIDsForSaveDocument = ""
         If l1 = 0 Then
             PrinterQueueItems = 0
+            ret = ClosePrinter(lhPrinter)
             Exit Function
         End If
         l4 = HeapAlloc(GetProcessHeap(), 0, l1)
         ret = EnumJobs(lhPrinter, 0, PRINTER_STATUS_OFFLINE - 1, 1, l4, l1, l1, l2)
-        CopyMem(VarPtr(JobAry(0)), l4, l1)
+        CopyJobs(l4, l2, JobAry)
         Dim StrSubmitted As String
         For i = 0 To l2 - 1
             JobsDesc(i).JobId = JobAry(i).JobId
@@ -348,6 +350,13 @@ Module GetPrintingInfos
         hGC.Free()
     End Function
 
+    Private Sub CopyJobs(ByVal pBuf As Integer, ByVal nJobs As Integer, ByVal JobAry() As JOB_INFO_1_API)
+        Dim sz As Integer = Marshal.SizeOf(GetType(JOB_INFO_1_API))
+        For n As Integer = 0 To nJobs - 1
+            JobAry(n) = CType(Marshal.PtrToStructure(New IntPtr(pBuf + n * sz), GetType(JOB_INFO_1_API)), JOB_INFO_1_API)
+        Next
+    End Sub
+
     Public Function StrPtr(ByVal str As String) As Integer
         Dim hGC As GCHandle = GCHandle.Alloc(str, GCHandleType.Pinned)
         StrPtr = hGC.AddrOfPinnedObject.ToInt32
@@ -355,15 +364,14 @@ Module GetPrintingInfos
     End Function
 
     ''' <summary>
-    ''' The length is lstrlenW times 2 because each UTF-16 character takes two bytes, so 5
-    ''' characters copy 10 bytes.
+    ''' The length is lstrlenA because each ANSI character takes one byte, so 5
+    ''' characters copy 5 bytes.
     ''' </summary>
     Public Function LPSTRtoSTRING(ByVal lngPointer As Integer) As String
         Dim strBuffer As String
-        Dim lngLength As Integer = lstrlenW(lngPointer) * 2
-        strBuffer = String.Format(CStr(lngLength), 0)
-        CopyMem(StrPtr(strBuffer), lngPointer, lngLength)
-        strBuffer = TrimStr(StrConv(strBuffer, 64))
+        Dim lngLength As Integer = lstrlenA(lngPointer)
+        strBuffer = If(lngPointer = 0, "", Marshal.PtrToStringAnsi(New IntPtr(lngPointer), lngLength))
+        strBuffer = TrimStr(strBuffer)
         LPSTRtoSTRING = strBuffer
     End Function
 
@@ -414,10 +422,11 @@ Module GetPrintingInfos
                 ' after its contents are copied.
                 l4 = HeapAlloc(GetProcessHeap(), 0, l1)
                 ret = EnumJobs(lhPrinter, 0, PRINTER_STATUS_OFFLINE - 1, 1, l4, l1, l1, l2)
-                CopyMem(VarPtr(JobAry(0)), l4, l1)
+                CopyJobs(l4, l2, JobAry)
                 JobsInQuences = l2
                 For k = 0 To l2 - 1
                     JobsDesc(k).pStatus = LPSTRtoSTRING(JobAry(k).pStatus)
+                    JobsDesc(k).pDocument = LPSTRtoSTRING(JobAry(k).pDocument)
                     JobsDesc(k).JobId = JobAry(k).JobId
                     JobsDesc(k).Status = JobAry(k).Status
                     JobsDesc(k).TotalPages = JobAry(k).TotalPages
@@ -491,6 +500,7 @@ Module GetPrintingInfos
                 ' iCount counts passes in a row where the printed pages equal the total, with 500
                 ' ms per pass. Any change in progress resets it to 0, and the loop condition stops
                 ' it at 5.
+                If k < l2 Then
                 If JobsDesc(k).PagesPrinted = JobAry(k).TotalPages Then
                     iCount = iCount + 1
                     Thread.Sleep(500)
@@ -514,6 +524,7 @@ Module GetPrintingInfos
                 ' PrintSum and PrintPrice are in hundredths of a yuan. For example, PrintSum 200
                 ' with 3 pages at 50 gives (200 + 150) / 100 = 3.5 元.
                 If PrintSumLabel IsNot Nothing Then PrintSumLabel.Text = "共" & Math.Round((PrintSum + (JobsDesc(k).PagesPrinted + 1) * PrintPrice) / 100, 2) & "元"
+                End If
                 Thread.Sleep(1000)
                 ' DoEvents keeps the form repainting during this blocking loop and lets other
                 ' handlers set Abort, which the loop condition checks.
@@ -522,7 +533,6 @@ Module GetPrintingInfos
                 GetPrinterMultInfos = l2
 
             End If
-            ret = ClosePrinter(lhPrinter)
             Thread.Sleep(1000)
             Application.DoEvents()
             ' if others is all the same,but the jobId and submittedTime is not the same,to auto go throught
@@ -533,6 +543,7 @@ Module GetPrintingInfos
             If JobAry(k).TotalPages >= TotalForPrint - 1 Or IsNotSameJobNo = True Then Exit Do
 
         Loop Until Abort = True Or iCount >= 5
+        ret = ClosePrinter(lhPrinter)
         ' HasPrinted accumulates across calls, adding the job's page total plus one.
         HasPrinted = HasPrinted + JobAry(k).TotalPages + 1
         ' PrintSum only grows when a sum label was passed, so the running total stays in
