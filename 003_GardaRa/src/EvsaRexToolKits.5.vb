@@ -18,6 +18,7 @@ Partial Public Class EvsaRexToolKits
         Dim Pdfs() As String = InputPdfFiles.Split(vbCrLf)
 
         Dim j As Integer = Pdfs.GetUpperBound(0)
+        Dim DonePdfs As New System.Collections.Generic.List(Of String)
 
         Dim dc1 As New Aspose.Pdf.Document
         ' Adds a placeholder first page. It is removed just before the final save, so the output
@@ -33,7 +34,7 @@ Partial Public Class EvsaRexToolKits
             ' piece after the first.
             Dim sPdf As String = Pdfs(i).Replace(vbLf, "")
             ' On Error Resume Next stays in force for the rest of the procedure, so later failures
-            ' such as a bad PDF or a locked file for Kill do not stop the loop. Running the
+            ' such as a bad PDF or a locked file for Kill do not stop the procedure. Running the
             ' statement again on each pass also clears Err before the next check.
             On Error Resume Next
             Dim dc2 As New Aspose.Pdf.Document(sPdf)
@@ -44,17 +45,19 @@ Partial Public Class EvsaRexToolKits
                 dc1.Save(OutPdfFile)
                 dc2 = New Aspose.Pdf.Document(sPdf)
             End If
+            Err.Clear()
             dc1.Pages.Add(dc2.Pages)
+            Dim Merged As Boolean = (Err.Number = 0)
             ProgInfos = "Pdf合并中..." & i + 1 & "/" & j + 1
             dc2.Dispose()
             dc2 = Nothing
-            If DelAfter = True Then
+            If DelAfter = True And Merged Then
                 On Error Resume Next
-                Kill(sPdf)
+                DonePdfs.Add(sPdf)
             End If
 
             ' Unlicensed runs (IsVLD False) stop after indices 0 to 5, that is six items. The
-            ' sixth is still merged and, with DelAfter, deleted before the exit.
+            ' sixth is still merged and, with DelAfter, deleted after the final save.
             If IsVLD = False And i >= 5 Then Exit For
 
             ' Keeps the form responsive and lets it show ProgInfos during long runs.
@@ -80,6 +83,12 @@ Partial Public Class EvsaRexToolKits
             End If
 
         Loop While Err.Number = 61 And NoTip = False
+
+        If Err.Number = 0 Then
+            For Each sDone As String In DonePdfs
+                Kill(sDone)
+            Next
+        End If
 
         dc1.Dispose()
         dc1 = Nothing
@@ -111,7 +120,7 @@ Partial Public Class EvsaRexToolKits
         ' value other than 1, 2 or 3 leaves OutPdfFile as given.
         NameRule = Val(NameRule)
 
-        Dim Files() As String = Directory.GetFiles(InputOneImageFold, ImageType,
+        Dim Files() As String = Directory.GetFiles(InputOneImageFold, If(ImageType.Contains("|"), "*.*", ImageType),
                 System.IO.SearchOption.TopDirectoryOnly)
         Dim j As Integer = Files.GetUpperBound(0)
         ' An empty folder returns before naming, so nameI is not advanced.
@@ -140,19 +149,29 @@ Partial Public Class EvsaRexToolKits
             Dim m As Integer
 
             For k As Integer = 0 To j
-                ReDim Preserve Imgs(m)
-                Imgs(m) = Files(k)
-                m = m + 1
+                Dim CurExt As String = IO.Path.GetExtension(Files(k)).ToLower
+                If CurExt <> "" AndAlso ImageType.Contains(CurExt) Then
+                    ReDim Preserve Imgs(m)
+                    Imgs(m) = Files(k)
+                    m = m + 1
+                End If
             Next
 
             Erase Files
             ReDim Files(m - 1)
-            Imgs.CopyTo(Files, 0)
+            If Imgs IsNot Nothing Then Imgs.CopyTo(Files, 0)
             Erase Imgs
             Imgs = Nothing
+            j = Files.GetUpperBound(0)
+            If j < 0 Then Return False
+        End If
+
+        If OverWrite = False Then
+            OutPdfFile = GetSameNewname(OutPdfFile, Separator)
         End If
 
         dc = New Aspose.Pdf.Document()
+        Dim DoneImgs As New System.Collections.Generic.List(Of String)
 
         For h As Integer = 0 To j
             Dim imgFile As String = Files(h)
@@ -181,17 +200,13 @@ Partial Public Class EvsaRexToolKits
 
             If DelAfter = True Then
                 On Error Resume Next
-                Kill(imgFile)
+                DoneImgs.Add(imgFile)
             End If
 
             If IsVLD = False And h >= 5 Then Exit For
 
             Application.DoEvents()
         Next
-
-        If OverWrite = False Then
-            OutPdfFile = GetSameNewname(OutPdfFile, Separator)
-        End If
 
         Do
             On Error Resume Next
@@ -206,6 +221,12 @@ Partial Public Class EvsaRexToolKits
                 Exit Do
             End If
         Loop While Err.Number = 61 And NoTip = False
+
+        If Err.Number = 0 Then
+            For Each sDone As String In DoneImgs
+                Kill(sDone)
+            Next
+        End If
 
         dc.Dispose()
         dc = Nothing
@@ -272,7 +293,7 @@ Partial Public Class EvsaRexToolKits
                 ' This is a substring test against the whole FileType, with the file's extension
                 ' lowercased. ".tif" would match through "*.tiff" even without "*.tif", and an
                 ' upper-case entry in FileType never matches.
-                If FileType.Contains(CurFileExtName) Then
+                If CurFileExtName <> "" AndAlso FileType.Contains(CurFileExtName) Then
                     ReDim Preserve Imgs(Selectcounts)
                     Imgs(Selectcounts) = Files(k)
                     Selectcounts = Selectcounts + 1
@@ -506,6 +527,7 @@ Partial Public Class EvsaRexToolKits
             Else
                 Dim OnePDFbyFold As New Aspose.Pdf.Document()
                 Dim OutPDFbyFoldFile As String = OutPdfFileOrPath & "\" & GivenSavePdfFilenameOnly & ".pdf"
+                Dim DoneImgs As New System.Collections.Generic.List(Of String)
                 If OverWrite = False Then
                     OutPDFbyFoldFile = GetSameNewname(OutPDFbyFoldFile, Separator)
                 End If
@@ -536,7 +558,7 @@ Partial Public Class EvsaRexToolKits
                     If DelAfter = True Then
                         On Error Resume Next
 
-                        Kill(Selectfile)
+                        DoneImgs.Add(Selectfile)
                     End If
 
                     If IsVLD = False And i >= 5 Then Exit For
@@ -557,6 +579,12 @@ Partial Public Class EvsaRexToolKits
                         Exit Do
                     End If
                 Loop While Err.Number = 61 And NoTip = False
+
+                If Err.Number = 0 Then
+                    For Each sDone As String In DoneImgs
+                        Kill(sDone)
+                    Next
+                End If
 
                 OnePDFbyFold.Dispose()
                 OnePDFbyFold = Nothing
@@ -641,7 +669,7 @@ Partial Public Class EvsaRexToolKits
         OnePdf = Nothing
         PdfImage = Nothing
 
-        If DelAfter = True Then
+        If DelAfter = True And Err.Number = 0 Then
             On Error Resume Next
             Kill(InputImageFile)
         End If
