@@ -288,7 +288,7 @@ Partial Public Class EvsaRexToolKits
                 ' is 31<<10 = 31744, which stays below the Short limit of 32767.
                 Dim g As Short = CShort((CInt(i.G) * 31 + 127) / 255) << 5
                 Dim b As Short = CShort((CInt(i.B) * 31 + 127) / 255)
-                ret.SetPixel(k, j, Color.FromArgb(r Or g Or b))
+                ret.SetPixel(k, j, Color.FromArgb(255, (r >> 10) * 255 \ 31, (g >> 5) * 255 \ 31, b * 255 \ 31))
             Next
         Next
 
@@ -392,13 +392,13 @@ Partial Public Class EvsaRexToolKits
                             PngOpt.ColorType = Aspose.PSD.FileFormats.Png.PngColorType.IndexedColor
                         End If
                     End If
-                    PngOpt.BitDepth = NewColorBit
+                    PngOpt.BitDepth = If(NewColorBit >= 16, If(NewColorBit >= 48, 16, 8), NewColorBit)
                     On Error Resume Next
                     psdObj.Save(OutFile, PngOpt)
 
                 ElseIf ext.Contains(".jp") Then
                     Dim jPgopt As New Aspose.PSD.ImageOptions.JpegOptions
-                    jPgopt.BitsPerChannel = NewColorBit
+                    jPgopt.BitsPerChannel = Math.Min(NewColorBit, 8)
 
                     jPgopt.Quality = Quality
                     On Error Resume Next
@@ -433,6 +433,8 @@ Partial Public Class EvsaRexToolKits
                     Exit Do
                 End If
             Loop While Err.Number = 61 And NoTip = False
+            ConverToBitByAsposePSDAndImage = (Err.Number = 0)
+            psdObj.Dispose()
 
             ' psdStream is only assigned for non-.psd inputs. This call runs while the
             ' resume-next set inside the loop is still active.
@@ -447,6 +449,7 @@ Partial Public Class EvsaRexToolKits
                 PngOpt.BitDepth = NewColorBit
                 AIm.Save(OutFile, PngOpt)
             End Using
+            ConverToBitByAsposePSDAndImage = True
         End If
 
     End Function
@@ -500,6 +503,7 @@ Partial Public Class EvsaRexToolKits
             If MyColorBit = 16 Then
 
                 Img = New Bitmap(MyWidth, MyHeight, PixelFormat.Format16bppRgb555)
+                Img.Dispose()
                 ' The conversion disposes bmpimg, so bmpimg must not be used for drawing after
                 ' this line.
                 Img = ConvertTo16BitImage("", bmpimg)
@@ -516,6 +520,7 @@ Partial Public Class EvsaRexToolKits
                 ElseIf MyColorBit = 64 Then
                     Img = New Bitmap(MyWidth, MyHeight, PixelFormat.Format64bppArgb)
                 End If
+                Img.Dispose()
                 ' The callee disposes bmpimg and sets it to Nothing through ByRef.
                 Img = ConvertTo24OrAboveBitImage("", bmpimg, MyColorBit)
                 MySetGetImgBit = SaveImageToFile(Img, OutFile, Quality, NoTip, ToGray, MySetGetImgBit, OverWr, True)
