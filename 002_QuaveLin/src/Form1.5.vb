@@ -493,9 +493,9 @@ MergeSaveEnd:
                             For Each filen In Dirs2
                                 Tmp1 = System.IO.Path.GetExtension(filen).ToLower
                                 ' The extension is looked up inside the joined pattern string.
-                                ' ".tif" also matches inside ".tiff", and a file with no extension
-                                ' gives "", which any string contains.
-                                If "*.jpg;*.jpeg;*.pdf;*.bmp;*.png;*.gif;*.tif;*.tiff".Contains(Tmp1) Then
+                                ' ".tif" also matches inside ".tiff"; a file with no extension is
+                                ' left out.
+                                If Tmp1 <> "" AndAlso "*.jpg;*.jpeg;*.pdf;*.bmp;*.png;*.gif;*.tif;*.tiff".Contains(Tmp1) Then
                                     ReDim Preserve Pics(FileNum)
                                     Pics(FileNum) = filen
                                     FileNum += 1
