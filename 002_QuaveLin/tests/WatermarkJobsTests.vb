@@ -41,6 +41,8 @@ Public Class WatermarkJobsTests
     ''' opening the output folder, Yes or OK to the rest; a file dialog gets the next of FileAnswers.</summary>
     Private Sub WithWindow(act As Action(Of QuaveLin.Form1))
         Using f As New QuaveLin.Form1()
+            ' As in ConvertJobsTests: Mono's dialog can hang on the thumbnails of pictures it lists, so it opens in an empty folder.
+            CType(GetType(QuaveLin.Form1).GetProperty("FileOpen", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(f), OpenFileDialog).InitialDirectory = NewFolder()
             f.Show()
             Application.DoEvents()
             Dim t As New Timer With {.Interval = 50}
