@@ -754,8 +754,7 @@ Partial Public Class Form1
             ResultCode = MsgBox("Pdf文件元素提取完毕！" & vbCrLf & "要打开输出目录吗？", vbYesNo Or vbInformation, "消息")
         End If
 
-        ' 6 is vbYes.
-        If ResultCode = 6 Then
+        If ResultCode = vbYes Then
             If ChDrawData.Checked Then
                 Shell("explorer.exe /select," & F1, AppWinStyle.NormalFocus)
             ElseIf WithData > 1 Then

@@ -176,9 +176,8 @@ Partial Public Class Form1
         ' instead of the list.
         If CmbFunction.SelectedIndex = 4 Then
             ResultCode = MsgBox("删除当前打印机中的所有打印作业？", MsgBoxStyle.Exclamation + MsgBoxStyle.YesNo + MsgBoxStyle.DefaultButton2, "消息")
-            ' 6 is the Yes result of MsgBox.
-            If ResultCode = 6 Then
-                Rcx = SetPrinter(GetPrintingInfos.ThisPrinterHanlde, 0, SW, 3)
+            If ResultCode = vbYes Then
+                Rcx = SetPrinter(GetPrintingInfos.ThisPrinterHanlde, 0, SW, GetPrintingInfos.PRINTER_CONTROL_PURGE)
 
                 ' A nonzero return is taken as success. Pause and resume are then hidden and the
                 ' print run is flagged as aborted.
@@ -192,7 +191,7 @@ Partial Public Class Form1
         End If
 
         ResultCode = MsgBox("删除列表中最后一个重复提取的音频？", MsgBoxStyle.Exclamation + MsgBoxStyle.YesNo + MsgBoxStyle.DefaultButton2, "消息")
-        If ResultCode = 6 Then
+        If ResultCode = vbYes Then
             MenuDel.Visible = False
             ' The list is known to be non-empty from the check at the top, so removing Count - 1
             ' is in range.

@@ -143,10 +143,10 @@ Partial Public Class Form1
             On Error Resume Next
             pdf1.Save(SavePath & "/" & PdfN & ".pdf")
             If Err.Number = 61 And GetPrintingInfos.Abort = False Then
-                ' Substring(0, 1) takes the drive letter, so SavePath must not be empty. A result
-                ' of 2 (Cancel) stops retrying.
+                ' Substring(0, 1) takes the drive letter, so SavePath must not be empty. Cancel stops
+                ' retrying.
                 ResultCode = MsgBox(SavePath.Substring(0, 1) & "盘空间不足，请释放磁盘空间后重试保存！", vbRetryCancel, "消息")
-                If ResultCode = 2 Then Exit Do
+                If ResultCode = vbCancel Then Exit Do
             End If
             Application.DoEvents()
         Loop Until Err.Number <> 61 Or GetPrintingInfos.Abort = True
@@ -288,7 +288,7 @@ Partial Public Class Form1
             pdf1.Save(SavePath & "/" & PdfN & ".pdf")
             If Err.Number = 61 And GetPrintingInfos.Abort = False Then
                 ResultCode = MsgBox(SavePath.Substring(0, 1) & "盘空间不足，请释放磁盘空间后重试保存！", vbRetryCancel, "消息")
-                If ResultCode = 2 Then Exit Do
+                If ResultCode = vbCancel Then Exit Do
             End If
             Application.DoEvents()
         Loop Until Err.Number <> 61 Or GetPrintingInfos.Abort = True
@@ -445,7 +445,7 @@ Partial Public Class Form1
             pdf1.Save(SavePath & "/" & PdfN & ".pdf")
             If Err.Number = 61 And GetPrintingInfos.Abort = False Then
                 ResultCode = MsgBox(SavePath.Substring(0, 1) & "盘空间不足，请释放磁盘空间后重试保存！", vbRetryCancel, "消息")
-                If ResultCode = 2 Then Exit Do
+                If ResultCode = vbCancel Then Exit Do
             End If
             Application.DoEvents()
         Loop Until Err.Number <> 61 Or GetPrintingInfos.Abort = True

@@ -146,8 +146,8 @@ found:
         ResultCode = MsgBox("终止操作？", MsgBoxStyle.Exclamation Or
                                   MsgBoxStyle.YesNo Or
                                   MsgBoxStyle.DefaultButton2, "消息")
-        ' 6 is the Yes result; the default button is No.
-        If ResultCode = 6 Then
+        ' The default button is No.
+        If ResultCode = vbYes Then
             OpPause = False
             OpResume = False
             GetPrintingInfos.Abort = True   '中止
@@ -162,13 +162,13 @@ found:
                                   MsgBoxStyle.YesNo Or
                                   MsgBoxStyle.DefaultButton2, "消息")
 
-        If ResultCode = 6 Then
+        If ResultCode = vbYes Then
             Dim Joba As Integer
             ' The spooler is started without waiting, in case it was stopped.
             On Error Resume Next
             Joba = Shell("cmd.exe /c net start spooler", AppWinStyle.Hide, False)
             Dim ThisPrinterInfos As Byte
-            Dim Rec As Integer = SetPrinter(GetPrintingInfos.ThisPrinterHanlde, 0, ThisPrinterInfos, 2)
+            Dim Rec As Integer = SetPrinter(GetPrintingInfos.ThisPrinterHanlde, 0, ThisPrinterInfos, GetPrintingInfos.PRINTER_CONTROL_RESUME)
             ' On failure Resume stays visible and Pause hidden, so the user can try again.
             If Rec Then '0表示失败
                 OpPause = False

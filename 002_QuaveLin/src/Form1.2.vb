@@ -234,7 +234,7 @@ Partial Public Class Form1
         If GetPrinterTaskNumber(PrinterName) = 0 Then Return True
         ' Any other code means not usable while jobs are queued, including 0 (就绪). Only the codes
         ' that GetPrinterStatusMessage maps to 当前页无法打印, 正在打印中... and 正在处理中... count as usable.
-        If StatusCode = 524288 Or StatusCode = 1024 Or StatusCode = 16384 Then
+        If StatusCode = GetPrintingInfos.PRINTER_STATUS_PAGE_PUNT Or StatusCode = GetPrintingInfos.PRINTER_STATUS_PRINTING Or StatusCode = GetPrintingInfos.PRINTER_STATUS_PROCESSING Then
             Return True
         End If
         Return False
@@ -249,71 +249,71 @@ Partial Public Class Form1
             Case 0
                 '准备就绪 - The printer is idle or waiting.
                 GetPrinterStatusMessage = "就绪"
-            Case 512
+            Case GetPrintingInfos.PRINTER_STATUS_BUSY
                 '忙碌 - The device is busy.
                 GetPrinterStatusMessage = "忙"
-            Case 4194304
+            Case GetPrintingInfos.PRINTER_STATUS_DOOR_OPEN
                 '打开机门 - The printer door is open.
                 GetPrinterStatusMessage = "门开"
-            Case 2
+            Case GetPrintingInfos.PRINTER_STATUS_ERROR
                 '故障或错误 - The printer is in an error state.
                 GetPrinterStatusMessage = "错误"
-            Case 32768
+            Case GetPrintingInfos.PRINTER_STATUS_INITIALIZING
                 '初始化 - The device is being initialized.
                 GetPrinterStatusMessage = "初始化"
-            Case 256
+            Case GetPrintingInfos.PRINTER_STATUS_IO_ACTIVE
                 '打印中 - The printer is printing.
                 GetPrinterStatusMessage = "打印中"
-            Case 32
+            Case GetPrintingInfos.PRINTER_STATUS_MANUAL_FEED
                 '需人工双面打印时人工送纸打印反面 - The printer is manually fed.
                 GetPrinterStatusMessage = "须手工送纸"
-            Case 262144
+            Case GetPrintingInfos.PRINTER_STATUS_NO_TONER
                 '无墨粉 - The printer is out of toner.
                 GetPrinterStatusMessage = "无墨粉"
-            Case 4096
+            Case GetPrintingInfos.PRINTER_STATUS_NOT_AVAILABLE
                 '打印机不存在 - The specified printer does not exist.
                 GetPrinterStatusMessage = "打印机不存在"
-            Case 128
+            Case GetPrintingInfos.PRINTER_STATUS_OFFLINE
                 '脱机 - The device is offline. The printer is in offline mode. That is, it is not ready to accept any print jobs.
                 GetPrinterStatusMessage = "脱机"
-            Case 2097152
+            Case GetPrintingInfos.PRINTER_STATUS_OUT_OF_MEMORY
                 '内存用尽 - The printer's memory has been exhausted. The printer ran out of memory before the current print job was spooled.
                 GetPrinterStatusMessage = "内存益处"
-            Case 2048
+            Case GetPrintingInfos.PRINTER_STATUS_OUTPUT_BIN_FULL
                 '纸盒满 - The printer's output cartridge is full of printed pages.
                 GetPrinterStatusMessage = "纸盒满"
-            Case 524288
+            Case GetPrintingInfos.PRINTER_STATUS_PAGE_PUNT
                 '无法打印当前页 - The printer cannot print the current page.
                 GetPrinterStatusMessage = "当前页无法打印"
-            Case 8
+            Case GetPrintingInfos.PRINTER_STATUS_PAPER_JAM
                 '卡纸 - The paper is jammed in the printer.
                 GetPrinterStatusMessage = "卡纸"
-            Case 16
+            Case GetPrintingInfos.PRINTER_STATUS_PAPER_OUT
                 '缺纸 - The printer is out of paper and cannot process a print job.
                 GetPrinterStatusMessage = "缺纸"
-            Case 64
+            Case GetPrintingInfos.PRINTER_STATUS_PAPER_PROBLEM
                 '打印纸问题 - There is a problem with the printer paper. It may be stuck, missing, incorrect size, or too small.
                 GetPrinterStatusMessage = "打印纸问题"
-            Case 1
+            Case GetPrintingInfos.PRINTER_STATUS_PAUSED
                 '用户指示暂停打印作业 - A user has paused a print job that is currently queued.
                 '设备暂停 - The device is paused. The device will not process any print jobs until it is resumed. The printer may be paused from the printer or from the operating system.
                 GetPrinterStatusMessage = "暂停"
-            Case 4
+            Case GetPrintingInfos.PRINTER_STATUS_PENDING_DELETION
                 '正在删除 - A print job that has been deleted and restarted is currently being deleted.
                 GetPrinterStatusMessage = "正在删除"
-            Case 1024
+            Case GetPrintingInfos.PRINTER_STATUS_PRINTING
                 '打印中 - The printer is currently processing a print job.
                 GetPrinterStatusMessage = "正在打印中..."
-            Case 16384
+            Case GetPrintingInfos.PRINTER_STATUS_PROCESSING
                 '正在处理 - The printer is manipulating print data.
                 GetPrinterStatusMessage = "正在处理中..."
-            Case 1048576
+            Case GetPrintingInfos.PRINTER_STATUS_USER_INTERVENTION
                 '需要用户干预 - The printer requires a user to take action to clear/solve the problem with the print device.
                 GetPrinterStatusMessage = "须用户干预"
             Case 536870912
                 '等待中（资源资料消耗完毕） - The print spooler is waiting. A print job is in the spool, but has not started the print process.
                 GetPrinterStatusMessage = "等待中..."
-            Case 65536
+            Case GetPrintingInfos.PRINTER_STATUS_WARMING_UP
                 '预热中 - The printer is warming up.
                 GetPrinterStatusMessage = "预热中..."
             Case Else
@@ -383,8 +383,8 @@ Partial Public Class Form1
         Next
         Do
             ' Error 61 is disk full. The save retries until it succeeds, Abort is set, or the user
-            ' answers with 2 (Cancel), which stops the retries.
-            On Error Resume Next : NewPDf.Save(OutputPdf) : If Err.Number = 61 Then ResultCode = MsgBox(OutputPdf.Substring(0, 1) & "盘空间不足，请释放磁盘空间之后重试保存！", MsgBoxStyle.Exclamation + MsgBoxStyle.OkCancel + MsgBoxStyle.YesNo, "消息") : If ResultCode = 2 Then Exit Do
+            ' answers Cancel, which stops the retries.
+            On Error Resume Next : NewPDf.Save(OutputPdf) : If Err.Number = 61 Then ResultCode = MsgBox(OutputPdf.Substring(0, 1) & "盘空间不足，请释放磁盘空间之后重试保存！", MsgBoxStyle.Exclamation + MsgBoxStyle.OkCancel + MsgBoxStyle.YesNo, "消息") : If ResultCode = vbCancel Then Exit Do
         Loop While Err.Number = 61 And Not GetPrintingInfos.Abort
         SplitPdfByRowCol = (Err.Number = 0)
         NewPDf.Dispose() : Tmp.Dispose()

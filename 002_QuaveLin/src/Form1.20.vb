@@ -148,7 +148,7 @@ Partial Public Class Form1
             On Error Resume Next
             Dim Pid As Integer = Shell("cmd.exe /c net stop spooler", vbHide)
             ' The menu switches to the resumed state only when SetPrinter returns nonzero.
-            Dim Rt As Integer = SetPrinter(GetPrintingInfos.ThisPrinterHanlde, 0, PrinterInfo, 1)
+            Dim Rt As Integer = SetPrinter(GetPrintingInfos.ThisPrinterHanlde, 0, PrinterInfo, GetPrintingInfos.PRINTER_CONTROL_PAUSE)
             If Rt <> 0 Then
                 OpPause = True
                 OpResume = False

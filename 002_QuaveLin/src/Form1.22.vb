@@ -1146,8 +1146,7 @@ L8:
             Application.DoEvents()
         Next
         ResultCode = MsgBox("水印处理完毕！" & vbCrLf & "要打开输出目录吗？", vbYesNo + vbInformation, "消息")
-        ' 6 is the Yes result of the message box.
-        If ResultCode = 6 Then
+        If ResultCode = vbYes Then
             OpenFolder(TOutputDir.Text, False, False)
         End If
         SetControlsState(False)

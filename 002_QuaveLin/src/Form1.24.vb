@@ -379,12 +379,11 @@ Label01:
         If LogoPic.Width > 600 Or LogoPic.Height > 600 Then
             ' OkCancel Or AbortRetryIgnore adds up to 3, the Yes/No/Cancel button set, and
             ' Critical Or Question adds up to 48, the exclamation icon. That is why the answers
-            ' below are tested as 6 (Yes) and 7 (No). Cancel returns 2 and leaves the logo label
-            ' unchanged.
+            ' below are Yes and No. Cancel leaves the logo label unchanged.
             ResultCode = MsgBox("水印图像文件的尺寸不能大于600x600，请跟换或缩小图像之后再重新指定！" & vbNewLine & "是——重新指定新的Logo水印图像文件" & vbNewLine & "否——帮我自动缩小该图像", MsgBoxStyle.OkCancel Or MsgBoxStyle.AbortRetryIgnore Or MsgBoxStyle.Critical Or MsgBoxStyle.Question, "消息")
-            If ResultCode = 6 Then
+            If ResultCode = vbYes Then
                 GoTo Label01
-            ElseIf ResultCode = 7 Then
+            ElseIf ResultCode = vbNo Then
                 Dim DoWD As Single = LogoPic.Width / LogoPic.Height
                 Dim NWidth As Int32 = Math.Min(600, 600 * DoWD)
                 Dim NHight As Int32 = NWidth / DoWD
@@ -449,10 +448,10 @@ Label01:
 
     Private Sub CmdDPdf_MouseUp(sender As Object, e As MouseEventArgs) Handles CmdDPdf.MouseUp
         If e.Button = Windows.Forms.MouseButtons.Right And CmbDPdfList.Items.Count > 0 Then
-            ' OkCancel with DefaultButton2 makes Cancel the default. Only OK (1) clears the list
+            ' OkCancel with DefaultButton2 makes Cancel the default. Only OK clears the list
             ' and resets the counter held in Tag and the caption.
             ResultCode = MsgBox("清空D列表？", MsgBoxStyle.OkCancel Or MsgBoxStyle.Critical Or MsgBoxStyle.Question Or MsgBoxStyle.DefaultButton2, "消息")
-            If ResultCode = 1 Then
+            If ResultCode = vbOK Then
 
                 CmbDPdfList.Items.Clear()
                 CmdDPdf.Tag = 0
@@ -484,8 +483,7 @@ Label01:
     Private Sub CmbPdfPairedWater_MouseUp(sender As Object, e As MouseEventArgs) Handles CmbPdfPairedWater.MouseUp
         If e.Button = Windows.Forms.MouseButtons.Right And CmbPdfPairedWater.Items.Count Then
             ResultCode = MsgBox("清空已添加的配对水印列表？", MsgBoxStyle.YesNo Or MsgBoxStyle.Critical Or MsgBoxStyle.Question Or MsgBoxStyle.DefaultButton2, "消息")
-            ' 6 is Yes.
-            If ResultCode = 6 Then
+            If ResultCode = vbYes Then
                 CmbPdfPairedWater.Items.Clear()
                 CmdWaterAdd.Text = "+..."
             End If
@@ -506,7 +504,7 @@ Label01:
     Private Sub CmdWaterAdd_MouseUp(sender As Object, e As MouseEventArgs) Handles CmdWaterAdd.MouseUp
         If e.Button = Windows.Forms.MouseButtons.Right And CmbPdfPairedWater.Items.Count Then
             ResultCode = MsgBox("清空已添加的配对水印列表？", MsgBoxStyle.YesNo Or MsgBoxStyle.Critical Or MsgBoxStyle.Question Or MsgBoxStyle.DefaultButton2, "消息")
-            If ResultCode = 6 Then
+            If ResultCode = vbYes Then
                 CmbPdfPairedWater.Items.Clear()
                 CmdWaterAdd.Text = "+..."
             End If

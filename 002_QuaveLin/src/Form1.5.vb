@@ -149,10 +149,9 @@ Partial Public Class Form1
                             ' 2,147,483,648 bytes usable gives 1024 MB.
                             NewCapacity = Math.Round((kvp.Value - NewCapacity) / 1024 / 1024.0, 2)
                             ResultCode = MsgBox("检测到主目录所在的磁盘" & kvp.Key & "剩余空间不足，至少需要释放" & NewCapacity & "Mb方能正常处理完毕，或须开启【处理后删除源文件】模式。" & vbCrLf & "是——继续处理，忽略磁盘空间不足的情形，并开启【处理后删除源文件】模式" & vbCrLf & "否——继续处理，忽略磁盘空间不足的情形", vbYesNoCancel + vbCritical + vbQuestion, "消息")
-                            ' MsgBox results: 2 is Cancel, which aborts; 6 is Yes, which turns on
-                            ' deleting the sources; 7 is No, which goes on regardless.
-                            If ResultCode = 2 Then Exit Sub
-                            If ResultCode = 6 Then ChDelAfterMergeOrConvert.Checked = True
+                            ' Cancel aborts; Yes turns on deleting the sources; No goes on regardless.
+                            If ResultCode = vbCancel Then Exit Sub
+                            If ResultCode = vbYes Then ChDelAfterMergeOrConvert.Checked = True
                         End If
                     Next
                 End If

@@ -56,7 +56,7 @@ Partial Public Class Form1
     Private Function VIPLogin(Optional ByRef VLD As Boolean = False, Optional TipText As String = "") As Boolean
         If VLD = False Then
             ResultCode = MsgBox(TipText & vbCrLf & "立即登录？", MsgBoxStyle.Exclamation + vbYesNo, "消息")
-            If ResultCode = 6 Then
+            If ResultCode = vbYes Then
                 ' The window is moved to 80% of the screen width during login, e.g. x = 1536 on a
                 ' 1920-wide screen, then recentred at 54.
                 Location = New Point((Screen.PrimaryScreen.Bounds.Width * 0.8), Me.Location.Y)
@@ -115,7 +115,7 @@ Partial Public Class Form1
             On Error Resume Next : File.WriteAllText(PDFName, SR)
             If Err().Number = 61 Then
                 ResultCode = MsgBox(PDFName.Substring(0, 1) & "盘空间不足，请释放磁盘空间后重试保存！", MsgBoxStyle.Exclamation + vbRetryCancel, "消息")
-                If ResultCode = 2 Then Exit Do
+                If ResultCode = vbCancel Then Exit Do
             End If
         Loop Until Err().Number <> 61
         ' Yes (6) opens Explorer with the file selected. No (7) does that and also opens the file
@@ -123,9 +123,9 @@ Partial Public Class Form1
         ResultCode = MsgBox("Pdf页数保存完毕!列表Pdf文件共有" & NP & "页！" & vbCrLf & "是——打开输出目录" & vbCrLf & "否——打开保存结果文件",
                     MsgBoxStyle.Information + vbYesNoCancel, "消息")
         Dim DIR, F As String : DIR = Path.GetDirectoryName(PDFName) : F = Path.GetFileName(PDFName)
-        If ResultCode = 7 Then Shell("explorer.exe /select,""" & PDFName & """", AppWinStyle.NormalFocus) : _
+        If ResultCode = vbNo Then Shell("explorer.exe /select,""" & PDFName & """", AppWinStyle.NormalFocus) : _
             ShellExecute(0, "open", F, "", DIR, 1)
-        If ResultCode = 6 Then Shell("explorer.exe /select,""" & PDFName & """", AppWinStyle.NormalFocus)
+        If ResultCode = vbYes Then Shell("explorer.exe /select,""" & PDFName & """", AppWinStyle.NormalFocus)
         SetControlsState(False) : GetPrintingInfos.Abort = False
         PageGrid.Rows(PageGrid.Rows.Count - 1).Selected = False : PageGrid.Rows(0).Selected = True : PageGrid.FirstDisplayedScrollingRowIndex = 0
     End Sub
@@ -153,8 +153,8 @@ Partial Public Class Form1
     Private Sub MenuSubFilesClear_Click(sender As Object, e As EventArgs) Handles MenuSubFilesClear.Click
         If PageGrid.Rows.Count = 0 Then Beep() : Exit Sub
         ResultCode = MsgBox("清空文件列表？", MsgBoxStyle.Exclamation + vbOKCancel + vbDefaultButton2, "消息")
-        ' 1 is OK. Also resets the preview tag and shows 0 files.
-        If ResultCode = 1 Then PageGrid.Rows.Clear() : CmdWaterPre.Tag = "" : LFilesList.Text = LFilesList.Tag & 0
+        ' OK also resets the preview tag and shows 0 files.
+        If ResultCode = vbOK Then PageGrid.Rows.Clear() : CmdWaterPre.Tag = "" : LFilesList.Text = LFilesList.Tag & 0
     End Sub
 
     Private Sub MenuSubAddFiles_Click(sender As Object, e As EventArgs) Handles MenuSubAddFiles.Click
@@ -243,7 +243,7 @@ Partial Public Class Form1
     Private Sub MenuSubCloseReturn_Click(sender As Object, e As EventArgs) Handles MenuSubCloseReturn.Click
         If HasUnload Then Exit Sub
         ResultCode = MsgBox("关闭窗体并返回主主界面？", MsgBoxStyle.Exclamation + vbOKCancel + vbDefaultButton2, "消息")
-        If ResultCode = 2 Then Beep() : Exit Sub
+        If ResultCode = vbCancel Then Beep() : Exit Sub
         ' HasUnload is set before Application.Exit, so FormClosing returns at its first line
         ' without asking again.
         SaveSetting("YCEvtarioTools", "Default", "AppOver", 1) : HasUnload = True : Application.Exit()
@@ -253,7 +253,7 @@ Partial Public Class Form1
     Private Sub Form1_FormClosing(sender As Object, e As FormClosingEventArgs) Handles Me.FormClosing
         If HasUnload Then Exit Sub
         ResultCode = MsgBox("关闭窗体并返回主主界面？", MsgBoxStyle.Exclamation + vbOKCancel + vbDefaultButton2, "消息")
-        If ResultCode = 2 Then e.Cancel = True : Exit Sub
+        If ResultCode = vbCancel Then e.Cancel = True : Exit Sub
         ' Helper executables are deleted and their errors ignored, so a missing file does not stop
         ' closing.
         On Error Resume Next : Kill(通用.AppPath & "/CutMedia32.exe")
@@ -342,13 +342,13 @@ Partial Public Class Form1
         If ChDelAfterMergeOrConvert.Checked = False Then Exit Sub
         ResultCode = MsgBox("处理后确实需要删除源文件？", MsgBoxStyle.Exclamation + vbOKCancel + vbDefaultButton2, "消息")
         ' Unchecking re-enters this handler, which returns at the first check.
-        If ResultCode = 2 Then ChDelAfterMergeOrConvert.Checked = False
+        If ResultCode = vbCancel Then ChDelAfterMergeOrConvert.Checked = False
     End Sub
     Private Sub CmdAPdf_MouseUp(sender As Object, e As MouseEventArgs) Handles CmdAPdf.MouseUp
         ' A right-click clears list A after OK, and the counter on the button is reset to 0.
         If e.Button = Windows.Forms.MouseButtons.Right And CmbAPdfList.Items.Count > 0 Then
             ResultCode = MsgBox("清空A列表？", MsgBoxStyle.Exclamation + vbOKCancel + vbDefaultButton2, "消息")
-            If ResultCode = 1 Then CmbAPdfList.Items.Clear() : CmdAPdf.Tag = 0 : CmdAPdf.Text = "+...0"
+            If ResultCode = vbOK Then CmbAPdfList.Items.Clear() : CmdAPdf.Tag = 0 : CmdAPdf.Text = "+...0"
         End If
     End Sub
 End Class

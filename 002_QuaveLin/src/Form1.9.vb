@@ -159,11 +159,11 @@ RetryPage:
                     TmpFile = SavePath & "/" & FN & "-" & FP & "--" & TP & ".pdf"
                     On Error Resume Next
                     SPdf.Extract(PdfFile, FP, TP, TmpFile)
-                    ' Error 61 is the disk-full error; choosing Cancel (2) stops the loop and
+                    ' Error 61 is the disk-full error; choosing Cancel stops the loop and
                     ' takes back the output count.
                     If Err.Number = 61 And (Not GetPrintingInfos.Abort) Then ''磁盤不足
                         ResultCode = MsgBox(SavePath.Substring(0, 1) & "盘空间不足，请释放磁盘空间后重试保存！", MsgBoxStyle.RetryCancel, "消息")
-                        If ResultCode = 2 Then ''如果按取消按钮，则停止循环。
+                        If ResultCode = vbCancel Then ''如果按取消按钮，则停止循环。
                             Err.Clear()
                             SbF -= 1
                             Exit For
@@ -241,7 +241,7 @@ RetryPage:
             Application.DoEvents()
             If Err.Number = 61 And (Not GetPrintingInfos.Abort) Then ''磁盤不足
                 ResultCode = MsgBox(SavePath.Substring(0, 1) & "盘空间不足，请释放磁盘空间后重试保存！", MsgBoxStyle.RetryCancel, "消息")
-                If ResultCode = 2 Then ''如果按取消按钮，则停止循环。
+                If ResultCode = vbCancel Then ''如果按取消按钮，则停止循环。
                     Err.Clear()
                     SbF -= 1
                     Exit For
