@@ -57,7 +57,7 @@ Partial Public Class Form1
                             EnumJobsValue = EnumJobs(hPrinter, 0, 127, 1, pJobs, pPrintedNeeded, pPrintedNeeded, pcReturned)
                         End If
                         JobsInQuences = pcReturned
-                        CopyMem(GetPrintingInfos.VarPtr(JobsDescAPI(0)), pJobs, pcReturned * Marshal.SizeOf(GetType(GetPrintingInfos.JOB_INFO_1_API)))
+                        GetPrintingInfos.CopyJobs(pJobs, pcReturned, JobsDescAPI)
 
                         ''转译作业队列作业的原生信息
                         For I = 0 To pcReturned - 1

@@ -140,11 +140,6 @@ Partial Public Class Form1
     Private Shared Function HeapFree(ByVal hHeap As Integer, ByVal dwFlags As Integer, ByVal lpMem As VariantType) As Integer
     End Function
 
-    '‘Use memory copy function for array.
-    <System.Runtime.InteropServices.DllImport("kernel32.dll", EntryPoint:="RtlMoveMemory", CharSet:=CharSet.Ansi, ExactSpelling:=True, SetLastError:=True)>
-    Private Shared Sub CopyMem(ByVal pTo As VariantType, ByVal uFrom As VariantType, ByVal lSize As Integer)
-    End Sub
-
 
     ''' <summary>
     ''' VBByRefStr hands the native side a writable ANSI copy of each string and copies any change

@@ -228,9 +228,6 @@ Module GetPrintingInfos
     Private Declare Function EnumJobs Lib "winspool.drv" Alias "EnumJobsA" (ByVal hPrinter As Integer, ByVal FirstJob As Integer, ByVal NoJobs As Integer, ByVal Level As Integer, ByVal pJob As Integer, ByVal cdBuf As Integer, ByRef pcbNeeded As Integer, ByRef pcReturned As Integer) As Integer
     Private Declare Function CloseHandle Lib "kernel32.dll" (ByVal hObject As Integer) As Integer
     Private Declare Function ClosePrinter Lib "winspool.drv" (ByVal hPrinter As Integer) As Integer
-    Private Declare Sub CopyMem Lib "kernel32.dll" Alias "RtlMoveMemory" (ByVal pTo As VariantType, ByVal uFrom As VariantType, ByVal lSize As Integer)
-    Private Declare Function lstrlenW Lib "kernel32.dll" (ByVal lpString As Integer) As Integer
-    Private Declare Function lstrlenA Lib "kernel32.dll" (ByVal lpString As Integer) As Integer
     Private Declare Function HeapAlloc Lib "kernel32.dll" (ByVal hHeap As Integer, ByVal dwFlags As Integer, ByVal dwBytes As Integer) As Integer
     Private Declare Function GetProcessHeap Lib "kernel32.dll" () As Integer
     Private Declare Function HeapFree Lib "kernel32.dll" (ByVal hHeap As Integer, ByVal dwFlags As Integer, ByVal lpMem As VariantType) As Integer
@@ -303,7 +300,7 @@ Module GetPrintingInfos
         End If
         l4 = HeapAlloc(GetProcessHeap(), 0, l1)
         ret = EnumJobs(lhPrinter, 0, PRINTER_STATUS_OFFLINE - 1, 1, l4, l1, l1, l2)
-        CopyJobs(l4, l2, JobAry)
+        CopyJobs(New IntPtr(l4), l2, JobAry)
         Dim StrSubmitted As String
         For i = 0 To l2 - 1
             JobsDesc(i).JobId = JobAry(i).JobId
@@ -341,36 +338,21 @@ Module GetPrintingInfos
     End Function
 
     ''' <summary>
-    ''' The pin is released before returning, so the address reflects where the object sat only
-    ''' during this call. ToInt32 requires the address to fit in 32 bits.
+    ''' Copies nJobs JOB_INFO_1 records from the spooler's buffer into JobAry.
     ''' </summary>
-    Public Function VarPtr(ByVal obj As Object) As Integer
-        Dim hGC As GCHandle = GCHandle.Alloc(obj, GCHandleType.Pinned)
-        VarPtr = hGC.AddrOfPinnedObject.ToInt32
-        hGC.Free()
-    End Function
-
-    Private Sub CopyJobs(ByVal pBuf As Integer, ByVal nJobs As Integer, ByVal JobAry() As JOB_INFO_1_API)
+    Public Sub CopyJobs(ByVal pBuf As IntPtr, ByVal nJobs As Integer, ByVal JobAry() As JOB_INFO_1_API)
         Dim sz As Integer = Marshal.SizeOf(GetType(JOB_INFO_1_API))
         For n As Integer = 0 To nJobs - 1
-            JobAry(n) = CType(Marshal.PtrToStructure(New IntPtr(pBuf + n * sz), GetType(JOB_INFO_1_API)), JOB_INFO_1_API)
+            JobAry(n) = CType(Marshal.PtrToStructure(pBuf + n * sz, GetType(JOB_INFO_1_API)), JOB_INFO_1_API)
         Next
     End Sub
 
-    Public Function StrPtr(ByVal str As String) As Integer
-        Dim hGC As GCHandle = GCHandle.Alloc(str, GCHandleType.Pinned)
-        StrPtr = hGC.AddrOfPinnedObject.ToInt32
-        hGC.Free()
-    End Function
-
     ''' <summary>
-    ''' The length is lstrlenA because each ANSI character takes one byte, so 5
-    ''' characters copy 5 bytes.
+    ''' The ANSI string ends at its terminating zero; a null pointer gives "".
     ''' </summary>
     Public Function LPSTRtoSTRING(ByVal lngPointer As Integer) As String
         Dim strBuffer As String
-        Dim lngLength As Integer = lstrlenA(lngPointer)
-        strBuffer = If(lngPointer = 0, "", Marshal.PtrToStringAnsi(New IntPtr(lngPointer), lngLength))
+        strBuffer = If(lngPointer = 0, "", Marshal.PtrToStringAnsi(New IntPtr(lngPointer)))
         strBuffer = TrimStr(strBuffer)
         LPSTRtoSTRING = strBuffer
     End Function
@@ -422,7 +404,7 @@ Module GetPrintingInfos
                 ' after its contents are copied.
                 l4 = HeapAlloc(GetProcessHeap(), 0, l1)
                 ret = EnumJobs(lhPrinter, 0, PRINTER_STATUS_OFFLINE - 1, 1, l4, l1, l1, l2)
-                CopyJobs(l4, l2, JobAry)
+                CopyJobs(New IntPtr(l4), l2, JobAry)
                 JobsInQuences = l2
                 For k = 0 To l2 - 1
                     JobsDesc(k).pStatus = LPSTRtoSTRING(JobAry(k).pStatus)
