@@ -258,7 +258,7 @@ Partial Public Class Form1
             MyLogo = tImg.Clone
             Dim srcImg As Image = tImg
             tImg = DrawRatateRect(CType(tImg, Bitmap), NRotateAngle.Value)
-            If srcImg IsNot tImg Then srcImg.Dispose()
+            srcImg.Dispose()
             ' Opacity is a percentage, and 2.55 maps it to 0-255. For example, 50 gives 127.5.
             tImg = SetOpacity(tImg, NSYOpacity.Value * 2.55)
             PicFor.Image = tImg.Clone()

@@ -203,7 +203,7 @@ Partial Public Class Form1
         stream.Position = 0
         Dim rawImage As Image = Image.FromStream(stream)
         Dim srcImage As Image = DrawRatateRect(rawImage, NPdfPageRotate.Value)
-        If srcImage IsNot rawImage Then rawImage.Dispose()
+        rawImage.Dispose()
         ' The box gets a clone so the image can be disposed here.
         Dim oldImage As Image = PicPre.Image
         PicPre.Image = srcImage.Clone() : PicPre.Refresh() : srcImage.Dispose() : srcImage = Nothing
