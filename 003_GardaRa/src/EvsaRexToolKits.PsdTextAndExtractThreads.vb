@@ -111,13 +111,11 @@ Partial Public Class EvsaRexToolKits
             End If
             ' Setting blending mode
             mode = arr(1).ToLower
-            ' mode is lowercased, and the first branch whose text is contained wins. Reordering
-            ' these tests changes which mode a string gets. If nothing matches, BlendModeKey keeps
-            ' the new layer's default.
+            ' mode is lowercased, and the first branch whose text is contained wins, so plain colour
+            ' comes last, after the modes whose names hold "color". Reordering these tests changes
+            ' which mode a string gets. If nothing matches, BlendModeKey keeps the new layer's default.
             If mode.Contains("空缺") Or mode.Contains("absent") Then
                 fglayer.BlendModeKey = Aspose.PSD.FileFormats.Core.Blending.BlendMode.Absent
-            ElseIf mode.Contains("着色") Or mode.Contains("color") Then
-                fglayer.BlendModeKey = Aspose.PSD.FileFormats.Core.Blending.BlendMode.Color
             ElseIf mode.Contains("颜色加深") Or mode.Contains("colorburn") Then
                 fglayer.BlendModeKey = Aspose.PSD.FileFormats.Core.Blending.BlendMode.ColorBurn
             ElseIf mode.Contains("颜色减淡") Or mode.Contains("colordodge") Then
@@ -134,13 +132,13 @@ Partial Public Class EvsaRexToolKits
                 fglayer.BlendModeKey = Aspose.PSD.FileFormats.Core.Blending.BlendMode.Divide
             ElseIf mode.Contains("排除") Or mode.Contains("exclusion") Then
                 fglayer.BlendModeKey = Aspose.PSD.FileFormats.Core.Blending.BlendMode.Exclusion
-            ElseIf mode.Contains("强光") Or mode.Contains("hardLight") Then
+            ElseIf mode.Contains("强光") Or mode.Contains("hardlight") Then
                 fglayer.BlendModeKey = Aspose.PSD.FileFormats.Core.Blending.BlendMode.HardLight
             ElseIf mode.Contains("实色混合") Or mode.Contains("hardmix") Then
                 fglayer.BlendModeKey = Aspose.PSD.FileFormats.Core.Blending.BlendMode.HardMix
             ElseIf mode.Contains("色调") Or mode.Contains("hue") Then
                 fglayer.BlendModeKey = Aspose.PSD.FileFormats.Core.Blending.BlendMode.Hue
-            ElseIf mode.Contains("浅色") Or mode.Contains("lighterColor") Then
+            ElseIf mode.Contains("浅色") Or mode.Contains("lightercolor") Then
                 fglayer.BlendModeKey = Aspose.PSD.FileFormats.Core.Blending.BlendMode.LighterColor
             ElseIf mode.Contains("变亮") Or mode.Contains("lighten") Then
                 fglayer.BlendModeKey = Aspose.PSD.FileFormats.Core.Blending.BlendMode.Lighten
@@ -160,18 +158,20 @@ Partial Public Class EvsaRexToolKits
                 fglayer.BlendModeKey = Aspose.PSD.FileFormats.Core.Blending.BlendMode.Overlay
             ElseIf mode.Contains("穿透") Or mode.Contains("passthrough") Then
                 fglayer.BlendModeKey = Aspose.PSD.FileFormats.Core.Blending.BlendMode.Passthrough
-            ElseIf mode.Contains("浅色") Or mode.Contains("pinlight") Then
+            ElseIf mode.Contains("点光") Or mode.Contains("pinlight") Then
                 fglayer.BlendModeKey = Aspose.PSD.FileFormats.Core.Blending.BlendMode.PinLight
             ElseIf mode.Contains("饱和") Or mode.Contains("saturation") Then
                 fglayer.BlendModeKey = Aspose.PSD.FileFormats.Core.Blending.BlendMode.Saturation
             ElseIf mode.Contains("过滤") Or mode.Contains("screen") Then
                 fglayer.BlendModeKey = Aspose.PSD.FileFormats.Core.Blending.BlendMode.Screen
-            ElseIf mode.Contains("柔光") Or mode.Contains("softLight") Then
+            ElseIf mode.Contains("柔光") Or mode.Contains("softlight") Then
                 fglayer.BlendModeKey = Aspose.PSD.FileFormats.Core.Blending.BlendMode.SoftLight
             ElseIf mode.Contains("相减") Or mode.Contains("subtract") Then
                 fglayer.BlendModeKey = Aspose.PSD.FileFormats.Core.Blending.BlendMode.Subtract
             ElseIf mode.Contains("艳光") Or mode.Contains("vividlight") Then
                 fglayer.BlendModeKey = Aspose.PSD.FileFormats.Core.Blending.BlendMode.VividLight
+            ElseIf mode.Contains("着色") Or mode.Contains("color") Then
+                fglayer.BlendModeKey = Aspose.PSD.FileFormats.Core.Blending.BlendMode.Color
             End If
 
             ' The stream is closed on every pass, so only one foreground file is held open at a
