@@ -538,6 +538,8 @@ Public Class Form1
             Dim combin As String = Replace(ExtType, ",", "|")
             combin = Replace(combin, ";", "|") '多种输入分隔符转到搜索符
             aftext = aftext & "|"
+        ElseIf Not Types.Contains("*") Then
+            Types = "*." & Types '单个不带点的后缀名，如png，搜索所有该后缀的文件
         End If
         If SearchAllSubFolds Then
             Files = Directory.GetFiles(InputPath, Types, SearchOption.AllDirectories)

@@ -70,6 +70,9 @@ Public Class CreateGifTests
         File.WriteAllText(Path.Combine(fold, "notes.txt"), "not a picture")
         Assert.Equal(0, Run("4", gif, canvas, "1000", "", fold, "png,jpg", "0", "1", "0", "0"))
         AssertThreeFramesOnCanvas(gif, 100)
+        ' One extension without a dot takes the folder's files that have it.
+        Assert.Equal(0, Run("4", gif, canvas, "1000", "", fold, "png", "0", "1", "0", "0"))
+        Assert.Equal(2, ReadGif(gif, 0).Length)
     End Sub
 
     ''' <summary>A picture of many more than 256 colours.</summary>
