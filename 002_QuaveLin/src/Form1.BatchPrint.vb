@@ -449,7 +449,7 @@ Partial Public Class Form1
             If TTokenStr.EndsWith(Chr(13) & Chr(10)) Then
                 TTokenStr = Strings.Left(TTokenStr, (TTokenStr.Length - 1))
             End If
-            TTokenToolsWords = TTokenStr.Split(Chr(13))
+            TTokenToolsWords = TTokenStr.Split({vbCrLf, vbLf}, StringSplitOptions.None)
             ' Replace mode reuses the serial loop: passes run from 0 to the last line index, and
             ' FileOpendIndex - SncTo1 picks the line for each pass.
             SncTo1 = 0 : SncTo2 = TTokenToolsWords.GetUpperBound(0)
@@ -505,7 +505,10 @@ Partial Public Class Form1
                 ' Reopened on every pass because token replacement, page filtering and the colour
                 ' split below all change AsTitleDoc; reusing it would leave the previous serial
                 ' number where the token was.
+                ' A file that does not open ends its row, its status cell saying why.
+                Err.Clear()
                 AsTitleDoc = New Aspose.Pdf.Document(DocSrcFileFullPath)
+                If Err.Number <> 0 Then PageGrid.Rows(RI).Cells(8).Value = Err.Description : GoTo NextDocFile
                 AsTitleDoc.Decrypt()
                 TTotalPage = AsTitleDoc.Pages.Count
                 If ChIncrementPrint.Checked Or ChReplacePrint.Checked Then
@@ -614,14 +617,14 @@ Partial Public Class Form1
 
                 PageGrid.Rows(RI).Cells(4).Value = TTotalPage
 
-                ' Target page for range option 6: 0 or past the end means the last page; a
-                ' negative value counts back, e.g. -2 on 10 pages gives page 8, never below page
-                ' 1.
+                ' Target page for range option 6: 0 or past the end means the last page, a positive
+                ' value is that page; a negative value counts back, e.g. -2 on 10 pages gives page 8,
+                ' never below page 1.
                 TEndPageNum = Val(TPrintPageRange.Text)
 
                 If TEndPageNum = 0 Or TEndPageNum > TTotalPage Then
                     TEndPageNum = TTotalPage
-                Else
+                ElseIf TEndPageNum < 0 Then
                     TEndPageNum = TTotalPage + TEndPageNum
 
                     If TEndPageNum < 1 Then TEndPageNum = 1
@@ -841,7 +844,6 @@ Partial Public Class Form1
                             Application.DoEvents()
                         Next
                         AsOutDoc = AsInvertDoc
-                        AsInvertDoc.Dispose()
                     Else
                         AsInvertDoc = New Aspose.Pdf.Document
                         For IN_Pg As Integer = TTotalPage To 1 Step -1
@@ -871,7 +873,8 @@ Partial Public Class Form1
 
                     AsInsertDoc = AsInvertDoc
                 End If
-                AsInvertDoc.Dispose()
+                ' AsInvertDoc is now the document printed, the colour pages or the bound back page's
+                ' source, so it is let go, not disposed.
                 AsInvertDoc = Nothing
                 ' The bound back page follows every page of each document sent, so that duplex printing puts it
                 ' on the back of each sheet.

@@ -159,10 +159,11 @@ Public Class PrintJobsTests
         Dim dir As String = NewFolder()
         Dim a As String = MakePdf(dir & "/a.pdf", XColors.Black, XColors.Black, XColors.Black)
         Dim b As String = MakePdf(dir & "/b.pdf", XColors.Black, XColors.Black)
+        File.WriteAllText(dir & "/bad.pdf", "not a pdf")   ' a file that does not open: no job, not the one before again
         Dim before As String() = Outputs("PDF")
-        Using w As New PrintWindow("PDF", a, b)
+        Using w As New PrintWindow("PDF", a, dir & "/bad.pdf", b)
             w.Ctl(Of CheckBox)("ChCustomCopies").Checked = True
-            w.Grid.CurrentCell = w.Grid.Rows(1).Cells(1)
+            w.Grid.CurrentCell = w.Grid.Rows(2).Cells(1)
             w.Ctl(Of NumericUpDown)("NPrintCopies").Value = 2
             w.Answer = DialogResult.Yes
             w.Run("CmdSetCopies_Click")
@@ -195,6 +196,25 @@ Public Class PrintJobsTests
         Assert.All(Enumerable.Range(1, 2), Sub(i) Assert.Equal(Aspose.Pdf.ColorType.Rgb, colours.Pages(i).ColorType))
         Dim plains As New Aspose.Pdf.Document(plain(0))
         Assert.All(Enumerable.Range(1, 2), Sub(i) Assert.NotEqual(Aspose.Pdf.ColorType.Rgb, plains.Pages(i).ColorType))
+    End Sub
+
+    ''' <summary>
+    ''' Range option 6 with a positive number prints that page alone: "3" on a 5-page file whose third page is red
+    ''' gives one red page.
+    ''' </summary>
+    <Fact>
+    Public Sub RangeOptionSixPrintsTheNamedPage()
+        Dim dir As String = NewFolder()
+        Dim f As String = MakePdf(dir & "/f.pdf", XColors.Black, XColors.Black, XColors.Red, XColors.Black, XColors.Black)
+        Dim before As String() = Outputs("PDF")
+        Using w As New PrintWindow("PDF", f)
+            w.Ctl(Of ComboBox)("CmbPrintRange").SelectedIndex = 6
+            w.Ctl(Of TextBox)("TPrintPageRange").Text = "3"
+            w.Print()
+        End Using
+        Dim printed As String() = NewOutputs("PDF", before, 1)
+        Assert.Equal({1}, printed.Select(AddressOf Pages))
+        Assert.Equal(Aspose.Pdf.ColorType.Rgb, New Aspose.Pdf.Document(printed(0)).Pages(1).ColorType)
     End Sub
 
     ''' <summary>

@@ -199,6 +199,7 @@ Namespace Global.Aspose.Pdf
             _pageObjects.Clear()
             _import = Nothing
             _bytes = Nothing
+            _pdf = Nothing   ' a disposed document can be neither read nor saved
         End Sub
     End Class
 
