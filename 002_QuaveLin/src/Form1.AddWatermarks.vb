@@ -154,7 +154,10 @@ Partial Public Class Form1
             ' "a", "pdf" give "/docs/a.pdf".
             PdfPath = PageGrid.Rows(i1).Cells(3).Value & "/" & PageGrid.Rows(i1).Cells(1).Value & "." & PageGrid.Rows(i1).Cells(2).Value
 
+            Err.Clear()
             PdfPages = New Aspose.Pdf.Document(PdfPath)
+            ' A file that does not open is passed over, its status cell saying why.
+            If Err.Number <> 0 Then PageGrid.Rows(i1).Cells(8).Value = Err.Description : GoTo WaterFileDone
             ' Decrypt removes the document's encryption so its pages can be changed and saved.
             PdfPages.Decrypt()
 
@@ -1139,6 +1142,7 @@ Partial Public Class Form1
                 End If
             Loop Until Err.Number <> 61 Or GetPrintingInfos.Abort
 
+WaterFileDone:
             ' Trial users process at most the first four files (rows 0–3).
             If (IsValidated = False And i1 >= 3) Or GetPrintingInfos.Abort = True Then Exit For
 ' Image-mode rows with no matching image jump here. They skip saving and keep their "失败！" status.

@@ -174,8 +174,12 @@ Partial Public Class Form1
                 On Error Resume Next : IO.Directory.CreateDirectory(OutputDir & "提取的图片集/")
             End If
 
-            ' The document is decrypted before any pages or embedded files are read.
-            Doc1 = New Document(SRC) : Doc1.Decrypt()
+            ' The document is decrypted before any pages or embedded files are read. A file that
+            ' does not open is passed over, its status cell saying why.
+            On Error Resume Next
+            Doc1 = New Document(SRC)
+            If Err.Number <> 0 Then PageGrid.Rows(N).Cells(8).Value = Err.Description : Continue For
+            Doc1.Decrypt()
 
             Pgs = Doc1.Pages.Count : PageGrid.Rows(N).Cells(4).Value = Pgs
 
@@ -270,7 +274,12 @@ Partial Public Class Form1
                     打开Pdf.Start()
                     Do
                         Do
-                            F2 = Dir(SD & "\A*.mp3") : Application.DoEvents()
+                            ' The first A*.mp3 not yet taken, as earlier ones may still be there.
+                            F2 = Dir(SD & "\A*.mp3")
+                            Do While F2 <> "" AndAlso InStr(TP, F2)
+                                F2 = Dir()
+                            Loop
+                            Application.DoEvents()
                             '等待Acrobat播放时生成新的音频文件
                         Loop While ((F2 = "") Or (InStr(TP, F2) And (F2 <> ""))) And Not 打开Pdf.HasExited And MenuNextFile.Visible And Not GetPrintingInfos.Abort
 

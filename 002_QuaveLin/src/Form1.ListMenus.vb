@@ -22,19 +22,21 @@ Partial Public Class Form1
             PDFName = PageGrid.Rows(I).Cells(3).Value & "/" & PageGrid.Rows(I).Cells(1).Value & "." & PageGrid.Rows(I).Cells(2).Value
             If OldPN = 0 Then
                 ' The document is disposed before the Rename below, so the file is not still open
-                ' when it is renamed.
+                ' when it is renamed. A file that does not open keeps 0, is not renamed, and its
+                ' status cell says why.
+                On Error Resume Next
                 DocPDF = New Aspose.Pdf.Document(PDFName) : DocPDF.Decrypt() : OldPN = DocPDF.Pages.Count : DocPDF.Dispose()
+                If Err.Number <> 0 Then OldPN = 0 : PageGrid.Rows(I).Cells(8).Value = Err.Description
                 PageGrid.Rows(I).Cells(4).Value = OldPN
             End If
             NP += OldPN
             ' "/" is floating division, e.g. row 1 of 3 gives 33.33, stored as 33.
             PrintProgressBar.Value = ((I + 1) / PageGrid.Rows.Count) * 100
-            ' From here on, errors in this procedure are skipped instead of raised. That includes
-            ' opening or counting PDFs in later iterations and a failed Rename.
+            ' Errors here are skipped instead of raised. That includes a failed Rename.
             On Error Resume Next
             ' Inserts the count before the extension, e.g. "a.pdf" with 12 pages becomes
             ' "a(共12页).pdf".
-            Rename(PDFName, PageGrid.Rows(I).Cells(3).Value & "/" & PageGrid.Rows(I).Cells(1).Value & "(共" & OldPN & "页)." &
+            If OldPN <> 0 Then Rename(PDFName, PageGrid.Rows(I).Cells(3).Value & "/" & PageGrid.Rows(I).Cells(1).Value & "(共" & OldPN & "页)." &
                     PageGrid.Rows(I).Cells(2).Value)
             On Error Resume Next
             ' At I = 0, Rows(I - 1) raises, and only that statement is skipped. The current row is
@@ -96,12 +98,14 @@ Partial Public Class Form1
             PDFNam = PageGrid.Rows(I).Cells(3).Value & "/" & PageGrid.Rows(I).Cells(1).Value & "." & PageGrid.Rows(I).Cells(2).Value
             OldPN = 0 : OldPN = CInt(PageGrid.Rows(I).Cells(4).Value)
             If OldPN = 0 Then
+                On Error Resume Next
                 DocPDF = New Aspose.Pdf.Document(PDFNam) : DocPDF.Decrypt() : OldPN = DocPDF.Pages.Count
+                If Err.Number <> 0 Then OldPN = 0 : PageGrid.Rows(I).Cells(8).Value = Err.Description
                 PageGrid.Rows(I).Cells(4).Value = OldPN : DocPDF.Dispose()
             End If
-            ' Tab-separated report: a header line, one "count, full path" line per processed row,
-            ' then the total at 90.
-            NP += OldPN : SR &= vbCrLf & OldPN & vbTab & PDFNam
+            ' Tab-separated report: a header line, one "count, full path" line per processed row
+            ' that opened, then the total at 90.
+            NP += OldPN : If OldPN <> 0 Then SR &= vbCrLf & OldPN & vbTab & PDFNam
             PrintProgressBar.Value = ((I + 1) / PageGrid.Rows.Count) * 100
             On Error Resume Next
             PageGrid.Rows(I - 1).Selected = False : PageGrid.Rows(I).Selected = True : PageGrid.FirstDisplayedScrollingRowIndex = I

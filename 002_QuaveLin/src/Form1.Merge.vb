@@ -120,17 +120,16 @@ Partial Public Class Form1
                     Dim tempsize As Long = file_stream.GetFolder(CmbAPdfList.Items(Idx)).Size
                     ' A failed Add, meaning the drive letter is already a key, is the signal that
                     ' this drive was met before. Only then is the running total for the drive
-                    ' added in.
+                    ' added in, once; the first folder of a drive is stored with its own size.
                     On Error Resume Next  '第一种只判断每个盘能装本分区文件夹下所有文件夹之和
-                    dict.Add(key, 0)  '增加第0次的
+                    dict.Add(key, tempsize)
                     If Err.Number <> 0 Then
                         tempsize += dict(key)    '将同一盘符的容量累加
                         dict(key) = tempsize '更新当前盘符的累计容量
                     End If
                     On Error Resume Next  '第二种算出每个目录下所有文件夹的总容量数，只在单个目录容量不足时才处理
-                    dictse.Add(key, 0)  '增加第0次的
+                    dictse.Add(key, tempsize)
                     If Err.Number <> 0 Then
-                        tempsize += dictse(key)     '将同一盘符的容量累加
                         dictse(key) = tempsize '更新当前盘符的累计容量
                     End If
                     If tempsize > NewCapacity Then
@@ -316,11 +315,17 @@ Partial Public Class Form1
                             ConvertImgToPdf(F, AppPath & "/Tmp.pdf")
                             SubDoc = New Aspose.Pdf.Document(AppPath & "/Tmp.pdf")
                         Else
+                            Err.Clear()
                             SubDoc = New Aspose.Pdf.Document(F)
+                            If Err.Number <> 0 Then PageGrid.Rows(Indx).Cells(8).Value = Err.Description : GoTo MergeRowDone
                             SubDoc.Decrypt()
                         End If
                     Else
+                        ' A PDF that does not open is neither merged nor deleted, its status cell
+                        ' saying why.
+                        Err.Clear()
                         SubDoc = New Aspose.Pdf.Document(F)
+                        If Err.Number <> 0 Then PageGrid.Rows(Indx).Cells(8).Value = Err.Description : GoTo MergeRowDone
                         SubDoc.Decrypt()
                     End If
                     PageCount = 0
@@ -395,6 +400,7 @@ Partial Public Class Form1
                         Loop While Err.Number = 61
                     End If
                 End If
+MergeRowDone:
                 Application.DoEvents()
                 ' Non-members stop part way with integer division. For example, 10 rows give 10 \
                 ' 2 + 1 = 6, so rows 0 to 6 are processed.

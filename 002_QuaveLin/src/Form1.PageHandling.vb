@@ -216,7 +216,9 @@ Partial Public Class Form1
                     Dim tmpMypdf As Document
 
                     tmpMypdf = New Document
+                    Err.Clear()
                     MyPDF = New Document(PdfPath)
+                    If Err.Number <> 0 Then PageGrid.Rows(i).Cells(8).Value = Err.Description : Continue For
                     MyPDF.Decrypt()
                     pagin = MyPDF.Pages.Count
                     PageGrid.Rows(i).Cells(4).Value = pagin
@@ -441,7 +443,9 @@ Partial Public Class Form1
 
 
                 Case 7 '旋转 Pdf Pages
+                    Err.Clear()
                     MyPDF = New Document(PdfPath)
+                    If Err.Number <> 0 Then PageGrid.Rows(i).Cells(8).Value = Err.Description : Continue For
 
                     Dim MyPDFTmp As New Document '创建空白 PDF 文档 MyPDFTmp
 

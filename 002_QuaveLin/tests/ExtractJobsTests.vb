@@ -48,12 +48,16 @@ Public Class ExtractJobsTests
     <Fact>
     Public Sub EmbeddedSoundsAreWrittenAndListed()
         Using f As Form1 = Open()
+            ' A second row whose file does not open gets nothing.
+            File.WriteAllText(Path.Combine(_dir, "bad.pdf"), "not a pdf")
+            Ctl(Of DataGridView)(f, "PageGrid").Rows.Add("√", "bad", "pdf", _dir)
             Run(f)
             Dim folder As String = Path.Combine(_out, "sample", "提取的音频集")
             For Each name As String In {"a.mp3", "b.mp3"}
                 Assert.Equal(File.ReadAllBytes(Path.Combine(_dir, name)), File.ReadAllBytes(Path.Combine(folder, name)))
             Next
             Assert.Equal(2, Ctl(Of ListBox)(f, "ListBox1").Items.Count)
+            Assert.Empty(Directory.GetFiles(Path.Combine(_out, "bad", "提取的音频集")))
         End Using
     End Sub
 

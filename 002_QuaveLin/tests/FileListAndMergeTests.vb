@@ -67,6 +67,18 @@ Public Class FileListAndMergeTests
             w.Answer = Function(text, buttons) DialogResult.OK
             w.Run("MenuSubFilesClear_Click")
             Assert.Equal(0, w.Grid.Rows.Count)
+
+            ' A file that does not open, first in the list, is neither renamed nor counted, in the names or in the saved list.
+            File.WriteAllText(more & "/bad.pdf", "not a pdf")
+            w.AddFiles(more & "/bad.pdf", more & "/d.pdf")
+            w.Run("MenuOpAddPagesInfo_Click")
+            Assert.True(File.Exists(more & "/bad.pdf") And File.Exists(more & "/d(共1页).pdf"))
+            Assert.Contains("共有1页", w.Said.Last())
+            w.Typed.Enqueue(more & "/opened.txt")
+            w.Answer = Function(text, buttons) If(buttons = MessageBoxButtons.YesNoCancel, DialogResult.Cancel, DialogResult.No)
+            w.Run("MenuOpSavePages_Click")
+            Assert.Equal({"页数" & vbTab & "文件名", "1" & vbTab & more & "/d.pdf", "总页数" & vbTab & "1"},
+                         File.ReadAllText(more & "/opened.txt").Split({vbCrLf}, StringSplitOptions.None))
         End Using
     End Sub
 
@@ -98,6 +110,16 @@ Public Class FileListAndMergeTests
             Assert.Equal({320.0, 325, 330}, Widths(out & "/all-2.pdf"))
             Assert.Equal({340.0}, Widths(out & "/all-3.pdf"))
             Assert.False(File.Exists(out & "/all-4.pdf"))
+            ' A PDF that does not open is left out, not replaced by the one before it.
+            File.WriteAllText(dir & "/bad.pdf", "not a pdf")
+            w.Answer = Function(text, buttons) DialogResult.OK
+            w.Run("MenuSubFilesClear_Click")
+            w.AddFiles(files(0), files(1), dir & "/bad.pdf")
+            w.Ctl(Of CheckBox)("ChMergeNAsOne").Checked = False
+            w.Ctl(Of TextBox)("TMergePdfName").Text = "some"
+            w.Answer = Function(text, buttons) DialogResult.No
+            w.Run("CmdPdfMerge_Click")
+            Assert.Equal({300.0, 310}, Widths(out & "/some.pdf"))
         End Using
     End Sub
 

@@ -168,11 +168,13 @@ Public Class PageJobsTests
     <Fact>
     Public Sub ExtractAndDeletePages()
         Dim dir As String = NewFolder(), o1 As String = NewFolder(), o2 As String = NewFolder(), o3 As String = NewFolder()
-        Dim doc As String = MakePdf(dir & "/doc.pdf", 300, 310, 320, 330, 345, 350, 360, 370)
-        Using w As QuaveWindow = Setup(1, o1, doc)
+        Dim doc As String = MakePdf(dir & "/doc.pdf", 300, 310, 320, 330, 345, 350, 360, 370), bad As String = dir & "/bad.pdf"
+        File.WriteAllText(bad, "not a pdf")
+        Using w As QuaveWindow = Setup(1, o1, doc, bad)
             w.Ctl(Of TextBox)("TPdfToImagesRange").Text = "2-3,6"
             w.Run("CmdPagesHandle_Click")
             Assert.Equal({310.0, 320, 350}, Widths(o1 & "/doc.pdf"))
+            Assert.False(File.Exists(o1 & "/bad.pdf"))   ' a listed file that does not open gets nothing
             w.Ctl(Of TextBox)("TPdfToImagesRange").Text = "1-0"
             w.Ctl(Of TextBox)("TOutputDir").Text = o2
             w.Run("CmdPagesHandle_Click")

@@ -294,6 +294,16 @@ Public Class WatermarkJobsTests
         Using page As Bitmap = Render(Path.Combine(outDir, "p1.pdf"), 1)
             Assert.True(Share(page, 277, 401, 317, 441, Greenish) > 0.9)
         End Using
+        ' A listed file that does not open gets no output, not the file before it.
+        File.WriteAllText(Path.Combine(Work, "bad.pdf"), "not a pdf")
+        WithWindow(Sub(f)
+                       List(f, pdfs(0), Path.Combine(Work, "bad.pdf"))
+                       OutputTo(f)
+                       Choose(f, "CmbPdfWaters", 1)
+                       Find(Of Label)(f, "LPicSY").Text = blue
+                       ClickMenu(f, "MenuOpRun")
+                   End Sub)
+        Assert.False(File.Exists(Path.Combine(outDir, "bad.pdf")))
     End Sub
 
     ''' <summary>Tiling (9) covers the page; with a text and a picture (mode 4), the text goes in the header and footer (12) and the
