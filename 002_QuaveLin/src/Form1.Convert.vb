@@ -57,7 +57,13 @@ Partial Public Class Form1
             ' Row cells hold the folder (3), the name (1) and the extension (2). Cell 4 receives
             ' the page count and cell 8 the status text.
             FName = PageGrid.Rows(A).Cells(3).Value & "/" & PageGrid.Rows(A).Cells(1).Value & "." & PageGrid.Rows(A).Cells(2).Value
-            If PageGrid.Rows(A).Cells(2).Value.ToString.ToLower.Contains("pdf") Then PDF = New Aspose.Pdf.Document(FName)
+            If PageGrid.Rows(A).Cells(2).Value.ToString.ToLower.Contains("pdf") Then
+                PDF = New Aspose.Pdf.Document(FName)
+            ElseIf CmbPdfConvertTo.SelectedIndex = 4 Or CmbPdfConvertTo.SelectedIndex = 5 Or (IsValidated = False And CmbPdfConvertTo.SelectedIndex <= 3) Then
+                ' These targets are made from the PDF's pages, so another file is passed over
+                ' instead of being given the previous PDF's.
+                PageGrid.Rows(A).Cells(8).Value = "非Pdf文件，已跳过" : GoTo RNext
+            End If
             PageGrid.Rows(A).Cells(4).Value = PDF.Pages.Count
 RPDF:
             Select Case CmbPdfConvertTo.SelectedIndex

@@ -164,6 +164,8 @@ Partial Public Class Form1
     End Sub
 
     Private Sub DownloadUrl()
+        ' A failed download ends the thread; the window then reports it from the progress.
+        On Error Resume Next
         My.Computer.Network.DownloadFile(DownUrl, LocalFile, "", "", False, 2000, True)
     End Sub
 
@@ -211,7 +213,7 @@ Partial Public Class Form1
                     ElseIf ResultCode = vbNo Then
                         On Error Resume Next
                         Kill(AppPath & "\AdobeAcrobatPro.rar")
-                        DownUrl = "http://downloads.example/downs/AdobeAcrobatPro.rar"
+                        DownUrl = "https://downloads.example/downs/AdobeAcrobatPro.rar"
                         LocalFile = AppPath & "\AdobeAcrobatPro.rar"
                         Dim Th As Threading.Thread = New Threading.Thread(New Threading.ThreadStart(AddressOf DownloadUrl))
                         GetPrintingInfos.Abort = False

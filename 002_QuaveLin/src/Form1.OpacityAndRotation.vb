@@ -418,10 +418,10 @@ Label01:
 
     Private Sub TVideoSize_Validating(sender As Object, e As CancelEventArgs) Handles TVideoSize.Validating
         Dim Wid() As String = TVideoSize.Text.Trim.Split("x")
-        Dim ns As Int32 = Wid(0)
+        ' Errors are ignored from here on, so a width that is no number leaves ns at 0, which
+        ' becomes 880 below, and a missing height part leaves ns2 at 0, which becomes 1280.
         On Error Resume Next
-        ' Errors are ignored from here on, so a missing height part leaves ns2 at 0, which becomes
-        ' 1280 below.
+        Dim ns As Int32 = Wid(0)
         Dim ns2 As Int32 = Wid(1)
         If ns < 100 Or ns > 1920 Then
             ns = 880

@@ -64,12 +64,14 @@ Public Class ConvertJobsTests
     <Fact>
     Public Sub PdfToImagePdf()
         Dim dir As String = NewFolder(), out As String = NewFolder()
-        Dim src As String = MakeTextPdf(dir & "/four.pdf", 4)
+        Dim src As String = MakeTextPdf(dir & "/four.pdf", 4), note As String = dir & "/note.txt"
+        File.WriteAllText(note, "note")
         Using w As New QuaveWindow()
-            Prepare(w, 4, out, src)
+            Prepare(w, 4, out, src, note)
             w.Ctl(Of CheckBox)("ChSaveAs").Checked = True
             w.Run("MenuOpRun_Click")
         End Using
+        Assert.False(File.Exists(out & "/note.pdf"))   ' a listed file that is no PDF gets no other file's pages
         Assert.Equal(4, Pages(src).Count)   ' the source is kept
         Dim images As String() = Tool("pdfimages", "-list """ & out & "/four.pdf""").Split({vbLf}, StringSplitOptions.RemoveEmptyEntries).Skip(2).ToArray()
         ' Pages 1 to 3 as pictures of the page size at 72 dpi, then the page it stopped at as it was.
@@ -104,6 +106,10 @@ Public Class ConvertJobsTests
                 w.Run("PColor_DoubleClick")
             End Using
             Assert.Equal(Color.Blue.ToArgb(), w.Ctl(Of Control)("PColor").BackColor.ToArgb())
+            ' The video size box left empty gets the default width and height.
+            w.Ctl(Of TextBox)("TVideoSize").Text = ""
+            w.Run("TVideoSize_Validating", New ComponentModel.CancelEventArgs())
+            Assert.Equal("880x1280", w.Ctl(Of TextBox)("TVideoSize").Text)
             w.Run("MenuOpRun_Click")
         End Using
         Dim video As String = out & "/four.mp4"
