@@ -356,13 +356,13 @@ Partial Public Class EvsaRexToolKits
             ' Each quadrant helper sizes its canvas from the angle left after taking off 0, 90,
             ' 180 or 270, but rotates by the full degree.
             Select Case degree
-                Case 0 To 89   '第一象限 
+                Case Is < 90   '第一象限 
                     img = Rotate0_90(imgSource, degree)
-                Case 90 To 179  '第二象限 
+                Case Is < 180  '第二象限 
                     img = Rotate90_180(imgSource, degree)
-                Case 180 To 269  '第三象限  
+                Case Is < 270  '第三象限  
                     img = Rotate180_270(imgSource, degree)
-                Case 270 To 359  '第四象限  
+                Case Else  '第四象限  
                     img = Rotate270_360(imgSource, degree)
             End Select
 

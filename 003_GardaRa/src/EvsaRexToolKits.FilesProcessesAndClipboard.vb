@@ -354,13 +354,15 @@ Partial Public Class EvsaRexToolKits
         oProcessStartInfo.RedirectStandardOutput = True
         oProcess.StartInfo = oProcessStartInfo
         oProcess.Start()
+        ' When standard error is the stream read, standard output is drained in the background,
+        ' so a child that writes much there does not block on a full pipe.
+        If OutputErrOut Then oProcess.BeginOutputReadLine()
         '还得加上HasExited占用属性等待异步应用完成才能彻底退出程序，不然一样无法删除处理中的文件！
         On Error Resume Next
         Dim er As IO.StreamReader = oProcess.StandardOutput
         Do
             On Error Resume Next
-            ' With OutputErrOut the reader switches to standard error, and standard output is no
-            ' longer read.
+            ' With OutputErrOut the reader switches to standard error.
             If OutputErrOut Then er = oProcess.StandardError
             On Error Resume Next
             ' Kept in oStreamReader so that GetExeCmdLineOutputs goes on reading the same stream.

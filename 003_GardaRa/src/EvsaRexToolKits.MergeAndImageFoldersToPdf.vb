@@ -3,8 +3,8 @@ Imports System.IO
 Partial Public Class EvsaRexToolKits
 
     ''' <summary>
-    ''' Merges the PDFs listed one per line in InputPdfFiles into OutPdfFile, in list order. Every
-    ''' path that returns gives True.
+    ''' Merges the PDFs listed one per line in InputPdfFiles into OutPdfFile, in list order. It
+    ''' returns whether the merged file was saved.
     ''' </summary>
     Public Function MergePdfsToOnePdf(ByVal InputPdfFiles As String, ByVal OutPdfFile As String, ByVal PdfLicense As String, Optional ByRef IsVLD As Boolean = False, Optional ByRef NoTip As Boolean = False,
                                       Optional DelAfter As Boolean = False, Optional OverWrite As Boolean = True, Optional ByVal Separator As String = "()") As Boolean
@@ -84,7 +84,8 @@ Partial Public Class EvsaRexToolKits
 
         Loop While Err.Number = 61 And NoTip = False
 
-        If Err.Number = 0 Then
+        Dim Saved As Boolean = (Err.Number = 0)
+        If Saved Then
             For Each sDone As String In DonePdfs
                 Kill(sDone)
             Next
@@ -93,7 +94,7 @@ Partial Public Class EvsaRexToolKits
         dc1.Dispose()
         dc1 = Nothing
 
-        Return True
+        Return Saved
 
     End Function
 

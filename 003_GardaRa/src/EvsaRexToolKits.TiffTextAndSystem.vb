@@ -400,6 +400,7 @@ Partial Public Class EvsaRexToolKits
         g.CompositingQuality = System.Drawing.Drawing2D.CompositingQuality.GammaCorrected
         Dim TextLen As SizeF
         TextLen = g.MeasureString(Text, myFont) '测量出日志文字的像素宽度
+        NewWaterWidth = TextLen.Width
 
         If NewWaterWidth > ImagWidth Then
             ResetImg = True
@@ -411,9 +412,11 @@ Partial Public Class EvsaRexToolKits
               TmpBackImg, "", False, 80, False, False, False, False)
 
             TmpBackImg = ZoomImage
+            ' The text is drawn on the enlarged picture.
+            g.Dispose() : g = Graphics.FromImage(TmpBackImg)
+            g.CompositingQuality = System.Drawing.Drawing2D.CompositingQuality.GammaCorrected
         End If
 
-        NewWaterWidth = TextLen.Width
         ' Trims line spacing. For example, a measured height of 30 gives 27.
         NewWaterHeight = TextLen.Height * 0.9 '行距过大，导致矩形框也过大
 

@@ -81,6 +81,10 @@ Public Class ExifTextFileProcessTests
         Assert.True(tk.RunExeCmdLine("/bin/sh", F("lines.sh") & " 1", False, True))
         Assert.Equal("all ok", tk.ProgInfos)
         Assert.Equal("after", tk.GetExeCmdLineOutputs())
+        ' Standard error read, while the script first writes more to standard output than a pipe holds.
+        File.WriteAllText(F("loud.sh"), "head -c 300000 /dev/zero | tr '\0' a" & vbLf & "echo done ok >&2" & vbLf)
+        Assert.True(Threading.Tasks.Task.Run(Function() tk.RunExeCmdLine("/bin/sh", F("loud.sh"), True, True)).Wait(20000))
+        Assert.Equal("done ok", tk.ProgInfos)
 
         Dim pid As Integer = tk.YCShellexecuteAndReturnPID("/bin/sh", F("lines.sh") & " 5")
         Dim t As Date = Now

@@ -130,6 +130,10 @@ Public Class ImagingJobsTests
             Assert.Equal(New Size(20, 30), b.Size)
             AssertColor(Color.Blue, b.GetPixel(10, 15))
         End Using
+        Tk.RotateImageForCrop(q, Out("rot2.png"), 0, 0, 30, 20, 89.5F)   ' an angle between whole degrees
+        Using b As Bitmap = Read(Out("rot2.png"))
+            AssertColor(Color.Blue, b.GetPixel(b.Width \ 2, b.Height \ 2))
+        End Using
         Tk.CropImage(q, 20, 10, 30, 20, SaveToFile:=Out("crop.png"), ResizedToOriginalWH:=True, DisposeImg:=False)
         Using b As Bitmap = Read(Out("crop.png"))
             Assert.Equal(New Size(60, 40), b.Size)

@@ -30,6 +30,10 @@ Public Class TextAndConversionTests
         Dim cut As Bitmap = tk.PrintText("", "HI", 60, 10, "DejaVu Sans", 20, 255, 255, 0, 255, True, True, False, False, False, 0, 0, 0, 0, 0, False, 0, 0, 0, 0, 5.0F, Blue(200, 100))
         Dim outline = Find(cut, Color.Yellow)
         Assert.True(outline.Item1 > 5 AndAlso outline.Item2.Left >= 55 AndAlso outline.Item2.Left < 70 AndAlso outline.Item2.Top < 25)
+        ' Text wider than the picture: the picture is enlarged to hold it and shrunk back, so the whole line shows, smaller.
+        Dim wide As Bitmap = tk.PrintText("", "HELLO WORLD", 0, 0, "DejaVu Sans", 40, 255, 255, 0, 255, False, False, False, False, False, 0, 0, 0, 0, 0, False, 0, 0, 0, 0, 0.0F, Blue(100, 50))
+        Dim lit = From x In Enumerable.Range(0, wide.Width) From y In Enumerable.Range(0, wide.Height) Where wide.GetPixel(x, y).R > 128 AndAlso wide.GetPixel(x, y).B < 128 Select x, y
+        Assert.True(lit.Max(Function(p) p.y) < 25 AndAlso lit.Max(Function(p) p.x) > 80)
     End Sub
 
     ' IamgeAddNoise adds 0..NoiseValue to each colour byte and saves the noisy picture to SaveFile.
