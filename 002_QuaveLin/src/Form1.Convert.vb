@@ -58,7 +58,9 @@ Partial Public Class Form1
             ' the page count and cell 8 the status text.
             FName = PageGrid.Rows(A).Cells(3).Value & "/" & PageGrid.Rows(A).Cells(1).Value & "." & PageGrid.Rows(A).Cells(2).Value
             If PageGrid.Rows(A).Cells(2).Value.ToString.ToLower.Contains("pdf") Then
+                Err.Clear()
                 PDF = New Aspose.Pdf.Document(FName)
+                If Err.Number <> 0 Then PageGrid.Rows(A).Cells(8).Value = Err.Description : GoTo RNext
             ElseIf CmbPdfConvertTo.SelectedIndex = 4 Or CmbPdfConvertTo.SelectedIndex = 5 Or (IsValidated = False And CmbPdfConvertTo.SelectedIndex <= 3) Then
                 ' These targets are made from the PDF's pages, so another file is passed over
                 ' instead of being given the previous PDF's.

@@ -66,12 +66,13 @@ Public Class ConvertJobsTests
         Dim dir As String = NewFolder(), out As String = NewFolder()
         Dim src As String = MakeTextPdf(dir & "/four.pdf", 4), note As String = dir & "/note.txt"
         File.WriteAllText(note, "note")
+        File.WriteAllText(dir & "/bad.pdf", "not a pdf")
         Using w As New QuaveWindow()
-            Prepare(w, 4, out, src, note)
+            Prepare(w, 4, out, src, note, dir & "/bad.pdf")
             w.Ctl(Of CheckBox)("ChSaveAs").Checked = True
             w.Run("MenuOpRun_Click")
         End Using
-        Assert.False(File.Exists(out & "/note.pdf"))   ' a listed file that is no PDF gets no other file's pages
+        Assert.False(File.Exists(out & "/note.pdf") Or File.Exists(out & "/bad.pdf"))   ' a listed file that is no PDF, or does not open, gets no other file's pages
         Assert.Equal(4, Pages(src).Count)   ' the source is kept
         Dim images As String() = Tool("pdfimages", "-list """ & out & "/four.pdf""").Split({vbLf}, StringSplitOptions.RemoveEmptyEntries).Skip(2).ToArray()
         ' Pages 1 to 3 as pictures of the page size at 72 dpi, then the page it stopped at as it was.
