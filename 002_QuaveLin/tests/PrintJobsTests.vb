@@ -151,8 +151,9 @@ Public Class PrintJobsTests
     End Function
 
     ''' <summary>
-    ''' Two files to one printer with custom copies: the second file's row is given 2 copies with the set-copies
-    ''' button, the first keeps 1. Each file is one job; the 2-page file comes out twice.
+    ''' Two files to one printer with custom copies: the 2-page file's row is given 2 copies with the set-copies
+    ''' button, the first keeps 1. Each file is one job; the 2-page file comes out twice. A file listed between them
+    ''' that does not open sends no job.
     ''' </summary>
     <Fact>
     Public Sub BatchPrintSendsEachFileAsAJobWithItsOwnCopies()
