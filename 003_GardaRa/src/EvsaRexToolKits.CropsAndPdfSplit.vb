@@ -299,7 +299,7 @@ Partial Public Class EvsaRexToolKits
         On Error Resume Next
         Dim Used As Integer
 
-        Dim doc As Aspose.Pdf.Document = New Aspose.Pdf.Document(PdfFile)
+        Dim doc As Aspose.Pdf.Document = New Aspose.Pdf.Document(PdfFile, Password)
         ' If the constructor fails, the error is skipped and doc stays Nothing, so this returns
         ' False.
         If doc Is Nothing Then Return False
@@ -367,7 +367,7 @@ Partial Public Class EvsaRexToolKits
         License.SetLicense(LicenseFile)
         On Error Resume Next
         Dim Used As Integer
-        Dim doc As New Aspose.Pdf.Document(PdfFile)
+        Dim doc As New Aspose.Pdf.Document(PdfFile, Password)
         If doc Is Nothing Then Return 0
 
         Dim ToDoPageCount As Integer = doc.Pages.Count

@@ -7,8 +7,8 @@ Partial Public Class EvsaRexToolKits
 #Region "Aspose PDF"
 
     ''' <summary>
-    ''' Copies pages StartPage..EndPage into a new PDF. Returns 0 if the file cannot be opened, -1
-    ''' for an invalid range, and otherwise the capped page count.
+    ''' Copies pages StartPage..EndPage into a new PDF. Returns 0 if the file cannot be opened or
+    ''' the copy cannot be saved, -1 for an invalid range, and otherwise the capped page count.
     ''' </summary>
     Public Function DrawPdfPages(ByVal PdfFile As String, ByVal DrawPdfsSaveFile As String, ByVal LicenseFile As String, Optional IsVLD As Boolean = False, Optional StartPage As Integer = 1, Optional EndPage As Integer = 0, Optional ByRef NoTip As Boolean = False, Optional Password As String = "") As Integer
         Dim pLicense As New Aspose.Pdf.License
@@ -19,7 +19,7 @@ Partial Public Class EvsaRexToolKits
         pLicense.SetLicense(LicenseFile)
         On Error Resume Next
 
-        Dim pdfDoc As New Aspose.Pdf.Document(PdfFile)
+        Dim pdfDoc As New Aspose.Pdf.Document(PdfFile, Password)
         ' If the constructor throws, the error is resumed past and pdfDoc stays Nothing, so an
         ' unreadable file returns 0.
         If pdfDoc Is Nothing Then Return 0
@@ -57,6 +57,7 @@ Partial Public Class EvsaRexToolKits
             If Err.Number = 61 And Not NoTip Then If ShowDiskFullReport(DrawPdfsSaveFile.Substring(0, 1), NoTip) Then Exit Do
             Application.DoEvents()
         Loop While Err.Number = 61 And Not NoTip
+        If Err.Number <> 0 Then DrawPageCount = 0
 
         NewPDF.Dispose()
         NewPDF = Nothing

@@ -448,6 +448,7 @@ Partial Public Class EvsaRexToolKits
             Img = bits.Clone
             On Error Resume Next
             bits.Dispose() : bits = Nothing
+            Suc = True
             Return Img
         End If
         newGraphics.Dispose() : newGraphics = Nothing
@@ -582,7 +583,7 @@ Partial Public Class EvsaRexToolKits
 
         Dim figure As New Aspose.Imaging.Figure()
         ' Add an ellipse to the figure
-        If IsCircle = True Then If CropW > CropH Then CropW = CropH
+        If IsCircle = True Then If CropW > CropH Then CropW = CropH Else CropH = CropW
         Dim Shape As Aspose.Imaging.Shapes.EllipseShape = New Aspose.Imaging.Shapes.EllipseShape(New Aspose.Imaging.RectangleF(0, 0, CropW, CropH))
         figure.AddShape(Shape)
 

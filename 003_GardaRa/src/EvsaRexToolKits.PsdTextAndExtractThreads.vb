@@ -263,8 +263,8 @@ Partial Public Class EvsaRexToolKits
 #End Region
 #Region "文本编码转换"
     ''' <summary>
-    ''' BinaryReader.Close also closes Fs, so the caller cannot reuse the stream. The file needs at
-    ''' least one byte, and two when the first is &amp;HEF or higher.
+    ''' BinaryReader.Close also closes Fs, so the caller cannot reuse the stream. A file shorter
+    ''' than two bytes holds no mark and is read as GB2312.
     ''' </summary>
     Private Shared Function GetEncoding(ByVal Fs As FileStream) As System.Text.Encoding
         Dim r As BinaryReader = New BinaryReader(Fs, System.Text.Encoding.Default)
@@ -273,7 +273,7 @@ Partial Public Class EvsaRexToolKits
         ' FE FF marks UTF-16 big endian and FF FE marks UTF-16 little endian. Any other lead byte
         ' of &HEF or more, as in the UTF-8 mark EF BB BF, is taken as UTF-8. Lower bytes mean the
         ' ANSI page GB2312 (code page 936).
-        If ssBytes(0) >= &HEF Then
+        If ssBytes.Length > 1 AndAlso ssBytes(0) >= &HEF Then
             If ssBytes(0) = &HFE AndAlso ssBytes(1) = &HFF Then
                 Return System.Text.Encoding.BigEndianUnicode
             Else
@@ -315,10 +315,9 @@ Partial Public Class EvsaRexToolKits
             sw.Write(s)
             On Error Resume Next
             sw.Flush()
-            ' Not NoTip is -1 when prompting is on, so Err.Number And -1 is just Err.Number. The
-            ' loop repeats on an error only while prompting is on.
+            ' The loop repeats only on a disk-full error while prompting is on.
             If Err.Number = 61 And Not NoTip Then If ShowDiskFullReport(DestFilename.Substring(0, 1), NoTip) Then Exit Do
-        Loop While Err.Number And Not NoTip
+        Loop While Err.Number = 61 And Not NoTip
         sw.Close()
         sw.Dispose()
         sw.Close()

@@ -241,8 +241,6 @@ Partial Public Class EvsaRexToolKits
     Public Function GetTxtEncoding(ByVal Filename As String) As String
         Dim fs As New FileStream(Filename, FileMode.Open, FileAccess.Read)
         Dim r As New BinaryReader(fs, Encoding.Default)
-        ' The file must hold at least one byte. If the first byte is 239 or more, it must hold at
-        ' least two.
         Dim sign() As Byte = r.ReadBytes(3)
         r.Close()
         fs.Close()
@@ -252,8 +250,8 @@ Partial Public Class EvsaRexToolKits
         r = Nothing
         ' Only byte-order marks are detected: FE FF is big-endian UTF-16, FF FE is little-endian
         ' UTF-16, and EF BB BF is UTF-8. Any first byte below 239 reports Ansi, so UTF-8 without a
-        ' mark reports Ansi.
-        If sign(0) < 239 Then
+        ' mark reports Ansi, and so does a file too short to hold a mark.
+        If sign.Length < 2 OrElse sign(0) < 239 Then
             Return "Ansi"
         Else
             If sign(0) = 254 AndAlso sign(1) = 255 Then Return "BigUnicode"

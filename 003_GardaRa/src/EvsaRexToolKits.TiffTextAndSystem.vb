@@ -224,13 +224,15 @@ Partial Public Class EvsaRexToolKits
                     If ShowDiskFullReport(DrvLabel, NoTip) Then Exit Do
                 End If
             Loop While Err.Number = 61 And NoTip = False '表示目录改变
+            ' A file rebuilt by an earlier call was written under the temp name that Tiff carries.
+            If CStr(Tiff.Tag) = AppPath & "/TmpTiff.tiff" Then TmpFile = CStr(Tiff.Tag)
             ' Tiff must be disposed before strm, the stream it was loaded from.
             Tiff.Dispose()
             Tiff = Nothing
             strm.Dispose()
             strm = Nothing
-            ' TmpFile is set only when an existing file was rebuilt, and it replaces the output
-            ' only after the flush.
+            ' TmpFile is set only when an existing file was rebuilt, in this call or an earlier
+            ' one, and it replaces the output only after the flush.
             If Not TmpFile = "" Then
                 On Error Resume Next '不存在则报错
                 FileCopy(TmpFile, sOutTiffFile)
@@ -253,8 +255,8 @@ Partial Public Class EvsaRexToolKits
     ''' <remarks></remarks>
     Public Function CreateTiff(ByRef Tiff As Image, ByVal SavePath As String, Optional ByRef NoTip As Boolean = False) As Boolean
 
-        ' This overload only flushes an already-open multi-frame image. SavePath supplies just the
-        ' drive letter for the disk-full report.
+        ' This overload only flushes an already-open multi-frame image. SavePath supplies the
+        ' drive letter for the disk-full report, and the output that a rebuilt file replaces.
         If Tiff Is Nothing Then Return False
         Dim InParams As New EncoderParameters(1)
         Dim DrvLabel As String = SavePath.Substring(0, 1)
@@ -267,6 +269,8 @@ Partial Public Class EvsaRexToolKits
                 If ShowDiskFullReport(DrvLabel, NoTip) Then Exit Do
             End If
         Loop While Err.Number = 61 And NoTip = False '表示目录改变
+        ' An existing file rebuilt by the first call was written under the temp name.
+        If CStr(Tiff.Tag) = AppPath & "/TmpTiff.tiff" Then FileCopy(CStr(Tiff.Tag), SavePath) : Kill(CStr(Tiff.Tag))
 
         ' True means only that the flush loop ended. An error other than 61 is not reported.
         Return True

@@ -45,6 +45,10 @@ Public Class ExifTextFileProcessTests
         Assert.Equal("Unicode", tk.GetTxtEncoding(F("u16.txt")))
         Assert.True(tk.TxtCodeConverter(F("u16.txt"), "gb2312", F("back.txt")))
         Assert.Equal(gb, File.ReadAllBytes(F("back.txt")))
+        ' Too short for a mark: plain text. A write that fails with prompting on ends with False.
+        File.WriteAllBytes(F("one.txt"), {&HFF})
+        Assert.Equal("Ansi", tk.GetTxtEncoding(F("one.txt")))
+        Assert.False(tk.TxtCodeConverter(F("gb.txt"), "utf8", "/dev/full", False))
         Assert.Equal(New Byte() {&HD6, &HD0}, tk.ConvertStrToByteArray("中"))
         Assert.Equal("中文 A", tk.WebStringToHanzi("\u4e2d\u6587 \u0041"))
     End Sub

@@ -52,6 +52,12 @@ Public Class ImagingJobsTests
                 AssertColor(Color.Lime, b.GetPixel(20, 2))
             End Using
         Next
+        ' A circle from a region taller than wide takes the width as its diameter.
+        Tk.CircleOvalCropImage(Pic("q.bmp"), 10, 0, 30, 40, 0, "none.lic", Out("circle.png"), IsCircle:=True)
+        Using b As Bitmap = Read(Out("circle.png"))
+            Assert.Equal(255, b.GetPixel(15, 15).A)
+            Assert.Equal(0, b.GetPixel(15, 35).A)
+        End Using
         Using b As Bitmap = Read(Out("corner.png"))
             Assert.Equal(0, b.GetPixel(10, 5).A)
             AssertColor(Color.Red, b.GetPixel(20, 15))
@@ -107,7 +113,9 @@ Public Class ImagingJobsTests
     <Fact>
     Public Sub CropsAndZonesCutFromTheWholePicture()
         Dim q As String = Pic("q.png")
-        Tk.DrawPicZone(q, 10, 5, 40, 30, Savepath:=Out("zone.png"))
+        Dim cut As Boolean
+        Tk.DrawPicZone(q, 10, 5, 40, 30, Savepath:=Out("zone.png"), Suc:=cut)
+        Assert.True(cut)
         Using b As Bitmap = Read(Out("zone.png"))
             AssertColor(Yellow, b.GetPixel(39, 29))
         End Using

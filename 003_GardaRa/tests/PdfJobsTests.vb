@@ -78,6 +78,7 @@ Public Class PdfJobsTests
 
         Assert.Equal(2, tk.DrawPdfPages(Four, Path.Combine(Dir, "draw.pdf"), Lic, StartPage:=2, EndPage:=4))
         Assert.Equal({"200x400", "400x300", "250x250"}, Pages(Path.Combine(Dir, "draw.pdf")))
+        Assert.Equal(0, tk.DrawPdfPages(Four, Path.Combine(Dir, "none", "draw.pdf"), Lic))
 
         Assert.Equal(3, tk.CropPdf(Four, Path.Combine(Dir, "crop.pdf"), Lic, 10, 10, 90, 90))
         Assert.Equal({"300x200 30,20,270,180", "200x400 20,40,180,360", "400x300 40,30,360,270", "250x250"}, Pages(Path.Combine(Dir, "crop.pdf")))
@@ -98,6 +99,16 @@ Public Class PdfJobsTests
 
         Assert.True(tk.ConverPdfToTiff(Four, Path.Combine(Dir, "all.tif"), Lic, CompressMode:=1))
         Using t As New Bitmap(Path.Combine(Dir, "all.tif"))
+            Assert.Equal(4, t.GetFrameCount(Imaging.FrameDimension.Page))
+        End Using
+        ' A copy opened only with its password converts the same when the password is given.
+        Dim locked As String = Path.Combine(Dir, "locked.pdf")
+        Using doc As PdfDocument = PdfReader.Open(Four, PdfDocumentOpenMode.Modify)
+            doc.SecuritySettings.UserPassword = "pw" : doc.SecuritySettings.OwnerPassword = "owner"
+            doc.Save(locked)
+        End Using
+        Assert.True(tk.ConverPdfToTiff(locked, Path.Combine(Dir, "locked.tif"), Lic, CompressMode:=1, Password:="pw"))
+        Using t As New Bitmap(Path.Combine(Dir, "locked.tif"))
             Assert.Equal(4, t.GetFrameCount(Imaging.FrameDimension.Page))
         End Using
     End Sub

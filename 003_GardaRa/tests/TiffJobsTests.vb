@@ -88,6 +88,11 @@ Public Class TiffJobsTests
         Dim tif As String = Tiff4(Color.Red, Color.Lime)
         Call New GardaRa.EvsaRexToolKits().CreateTiff(Nothing, Picture("3.png", 30, 30, Color.Blue), tif, CompressMode:=1)
         Assert.Equal({"40x30 LZW 8 FF0000", "50x20 LZW 8 FF00", "30x30 LZW 8 FF"}, Pages(tif, 1, 1))
+        ' Rebuilt without saving, then ended by a later call: the output gets both pictures.
+        Dim tk As New GardaRa.EvsaRexToolKits(), t As Image = Nothing
+        tk.CreateTiff(t, Picture("4.png", 30, 30, Color.Lime), tif, CompressMode:=1, SaveMe:=False)
+        tk.CreateTiff(t, Picture("5.png", 30, 30, Color.Red), tif, CompressMode:=1)
+        Assert.Equal({"30x30 LZW 8 FF00", "30x30 LZW 8 FF0000"}, Pages(tif, 1, 1).Skip(3).ToArray())
     End Sub
 
     ' CreateTiffFromFold makes a new file from a folder, then adds a second folder to it.

@@ -47,18 +47,24 @@ Namespace Global.Aspose.Pdf
             _fileName = filename
             Load(File.ReadAllBytes(filename))
         End Sub
+        ' A document opened with its password is held decrypted, so it is rendered, and saved, without the encryption.
+        Public Sub New(filename As String, password As String)
+            _fileName = filename
+            Load(File.ReadAllBytes(filename), password)
+            Decrypt()
+        End Sub
         Public Sub New(input As Stream)
             Dim ms As New MemoryStream()
             input.CopyTo(ms)
             Load(ms.ToArray())
         End Sub
-        Private Sub Load(bytes As Byte())
+        Private Sub Load(bytes As Byte(), Optional password As String = Nothing)
             Try
-                _pdf = PdfReader.Open(New MemoryStream(bytes), PdfDocumentOpenMode.Modify)
+                _pdf = PdfReader.Open(New MemoryStream(bytes), password, PdfDocumentOpenMode.Modify)
                 _bytes = bytes
             Catch ex As PdfReaderException When ex.Message.Contains("owner password")
                 ' PDFsharp changes a document locked by an owner password only through a copy of its pages.
-                Dim locked As PdfDocument = PdfReader.Open(New MemoryStream(bytes), PdfDocumentOpenMode.Import)
+                Dim locked As PdfDocument = PdfReader.Open(New MemoryStream(bytes), password, PdfDocumentOpenMode.Import)
                 _pdf = New PdfDocument()
                 For i As Integer = 0 To locked.PageCount - 1
                     _pdf.AddPage(locked.Pages(i))
