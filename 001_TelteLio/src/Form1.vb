@@ -552,7 +552,7 @@ Public Class Form1
         ExtType = ExtType.ToLower()
         If Contains Then
             Dim an As String
-            Dim files2() As String, times As Integer
+            Dim files2(-1) As String, times As Integer
             For Each file As String In Files
                 an = GetExtension(file).ToLower().Substring(1)
                 ' Matching is by substring of the lowered list: with "jpg,png", a file ending

@@ -73,6 +73,9 @@ Public Class CreateGifTests
         ' One extension without a dot takes the folder's files that have it.
         Assert.Equal(0, Run("4", gif, canvas, "1000", "", fold, "png", "0", "1", "0", "0"))
         Assert.Equal(2, ReadGif(gif, 0).Length)
+        ' A list that no file matches ends the run as one extension does.
+        Assert.Equal(0, Run("4", Path.Combine(d, "none.gif"), canvas, "1000", "", fold, "bmp,gif", "0", "1", "0", "0"))
+        Assert.Contains("Ok!", Said)
     End Sub
 
     ''' <summary>A picture of many more than 256 colours.</summary>
