@@ -571,7 +571,7 @@ Partial Public Class Form1
 
                                 End If
 
-                                If ChDrawAudios.Checked And (Not Cf Or Mf) Then
+                                If ChDrawAudios.Checked And (Cf Or Mf) Then
                                     If TypeOf ANC Is RichMediaAnnotation Then
                                         Dim RMA As RichMediaAnnotation = ANC
                                         Dim RRect As Aspose.Pdf.Rectangle = RMA.Rect
@@ -594,7 +594,7 @@ Partial Public Class Form1
                                         ' CreateNew refuses an existing file name; that error is
                                         ' skipped under On Error Resume Next.
                                         Dim RFS As New FileStream(F1, FileMode.CreateNew)
-                                        RMA.Content.CopyTo(RFS)
+                                        RMS.WriteTo(RFS)
                                         Do
                                             On Error Resume Next : RFS.Close()
                                             If Err.Number = 61 Then

@@ -142,7 +142,8 @@ Partial Public Class Form1
                 FileOpen.Filter = "图片|*.jpeg;*.jpg;*.png;*.gif;*.bmp;*.pdf" Else _
             FileOpen.Title = "添加待配对拼合的Pdf文件" : FileOpen.Filter = "Pdf|*.pdf"
         End If
-        FileOpen.Multiselect = True : FileOpen.ShowDialog() : SetControlsState(True) : CmdCPdf.Enabled = False
+        FileOpen.Multiselect = True : If FileOpen.ShowDialog() = Windows.Forms.DialogResult.Cancel Then Exit Sub
+        SetControlsState(True) : CmdCPdf.Enabled = False
         Dim PDFCount As Long
         For Each PDF As String In FileOpen.FileNames
             ' Keeps the first item selected. Tag holds the list size, shown on the button as
@@ -301,7 +302,7 @@ Partial Public Class Form1
         ' Mode 2 adds a folder and mode 3 adds files. Other modes do nothing.
         If CmbPdfMergeMode.SelectedIndex = 2 Then 'From Folders
             FO.Description = "请添加待合并Pdf的来源的主文件夹"
-            FO.ShowDialog()
+            If FO.ShowDialog() = Windows.Forms.DialogResult.Cancel Then Exit Sub
             If FO.SelectedPath <> "" Then CmbAPdfList.Items.Add(FO.SelectedPath) : CmbAPdfList.SelectedIndex = 0 : _
                 CmdAPdf.Tag = CmbAPdfList.Items.Count : CmdAPdf.Text = "+..." & CmdAPdf.Tag
         ElseIf CmbPdfMergeMode.SelectedIndex = 3 Then 'From Pdfs
@@ -313,7 +314,8 @@ Partial Public Class Form1
                         FileOpen.Filter = "图片|*.jpeg;*.jpg;*.png;*.gif;*.bmp;*.pdf" Else _
                     FileOpen.Title = "添加待配对拼合的Pdf文件" : FileOpen.Filter = "Pdf|*.pdf"
             End If
-            FileOpen.Multiselect = True : FileOpen.ShowDialog() : SetControlsState(True) : CmdAPdf.Enabled = False
+            FileOpen.Multiselect = True : If FileOpen.ShowDialog() = Windows.Forms.DialogResult.Cancel Then Exit Sub
+            SetControlsState(True) : CmdAPdf.Enabled = False
             Dim PDFCount As Long
             For Each PDF As String In FileOpen.FileNames
                 PDFCount += 1 : CmbAPdfList.Items.Add(PDF) : CmbAPdfList.SelectedIndex = 0
@@ -331,7 +333,8 @@ Partial Public Class Form1
                 FileOpen.Filter = "图片|*.jpeg;*.jpg;*.png;*.gif;*.bmp;*.pdf" Else _
             FileOpen.Title = "添加待配对拼合的Pdf文件" : FileOpen.Filter = "Pdf|*.pdf"
         End If
-        FileOpen.Multiselect = True : FileOpen.ShowDialog() : SetControlsState(True) : CmdBPdf.Enabled = False
+        FileOpen.Multiselect = True : If FileOpen.ShowDialog() = Windows.Forms.DialogResult.Cancel Then Exit Sub
+        SetControlsState(True) : CmdBPdf.Enabled = False
         Dim PDFCount As Long
         For Each PDF As String In FileOpen.FileNames
             PDFCount += 1 : CmbBPdfList.Items.Add(PDF) : CmbBPdfList.SelectedIndex = 0

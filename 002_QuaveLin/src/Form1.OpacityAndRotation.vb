@@ -191,7 +191,7 @@ Partial Public Class Form1
     End Sub
 
     Private Sub DG_CellDoubleClick(sender As Object, e As DataGridViewCellEventArgs) Handles PageGrid.CellDoubleClick
-        If e.ColumnIndex <> 0 Then
+        If e.ColumnIndex <> 0 And e.RowIndex >= 0 Then
             ' And here is bitwise: the Boolean is -1 or 0, so the result is nonzero only when
             ' there are rows and Tag is "1".
             If PageGrid.Rows.Count And MenuOpMergerMedia.Tag = "1" Then

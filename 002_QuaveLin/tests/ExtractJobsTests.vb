@@ -59,6 +59,27 @@ Public Class ExtractJobsTests
             Assert.Equal(2, Ctl(Of ListBox)(f, "ListBox1").Items.Count)
             Assert.Empty(Directory.GetFiles(Path.Combine(_out, "bad", "提取的音频集")))
         End Using
+        ' A sound behind a rich media annotation goes to the sounds too.
+        Tool("ffmpeg", "-v error -y -f lavfi -i sine=f=880:d=1 """ & Path.Combine(_dir, "c.mp3") & """")
+        Using pdf As New PdfDocument()
+            Dim page As PdfPage = pdf.AddPage()
+            Dim embedded As PdfDictionary = Add(pdf, "/Type", "/EmbeddedFile"), ef As New PdfDictionary(pdf)
+            embedded.CreateStream(File.ReadAllBytes(Path.Combine(_dir, "c.mp3")))
+            ef.Elements("/F") = embedded.Reference
+            Dim spec As PdfDictionary = Add(pdf, "/Type", "/Filespec")
+            spec.Elements("/F") = New PdfString("c.mp3") : spec.Elements("/EF") = ef
+            Dim assets As New PdfDictionary(pdf), content As New PdfDictionary(pdf)
+            assets.Elements("/Names") = New PdfArray(pdf, New PdfString("c.mp3"), spec.Reference) : content.Elements("/Assets") = assets
+            Dim media As PdfDictionary = Add(pdf, "/Type", "/Annot", "/Subtype", "/RichMedia")
+            media.Elements("/Rect") = New PdfRectangle(New XPoint(50, 400), New XPoint(90, 440)) : media.Elements("/RichMediaContent") = content
+            page.Elements("/Annots") = New PdfArray(pdf, media.Reference)
+            pdf.Save(Path.Combine(_dir, "rich.pdf"))
+        End Using
+        Using f As Form1 = Open()
+            Ctl(Of DataGridView)(f, "PageGrid").Rows.Add("√", "rich", "pdf", _dir)
+            Run(f)
+            Assert.Equal(File.ReadAllBytes(Path.Combine(_dir, "c.mp3")), File.ReadAllBytes(Path.Combine(_out, "rich", "提取的音频集", "c.mp3")))
+        End Using
     End Sub
 
     <Fact>
@@ -83,6 +104,8 @@ Public Class ExtractJobsTests
     Public Sub MergingTheExtractedSoundsWritesOneLongerFile()
         Using f As Form1 = Open()
             Run(f)
+            ' A double-click on a column header is no row's.
+            GetType(Form1).GetMethod("DG_CellDoubleClick", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(f, {Ctl(Of DataGridView)(f, "PageGrid"), New DataGridViewCellEventArgs(1, -1)})
             ' "Merge after" ticked once the sounds are out ticks "delete the source audio" with it; no pauses between.
             Check(f, "ChMergeAfter", True)
             Check(f, "ChInsertMute", False)

@@ -161,6 +161,10 @@ Public Class FileListAndMergeTests
             Merge(w, 2, NewFolder())
             w.Typed.Enqueue(main)
             w.Run("CmdAPdf_Click")
+            ' A cancelled folder dialog adds nothing.
+            w.Typed.Enqueue(Nothing)
+            w.Run("CmdAPdf_Click")
+            Assert.Equal(1, w.Ctl(Of ComboBox)("CmbAPdfList").Items.Count)
             w.Run("CmdPdfMerge_Click")
             Assert.Equal({300.0, 310, 315}, Widths(main & "/s1.pdf"))
             Assert.Equal({400.0, 410}, Widths(main & "/s2.pdf"))
@@ -215,6 +219,14 @@ Public Class FileListAndMergeTests
                 w.Run("Cmd" & l & "Pdf_Click")
             Next
             Assert.True({"A", "B", "C", "D"}.All(Function(l) w.Ctl(Of Button)("Cmd" & l & "Pdf").Enabled))
+            ' A cancelled file dialog adds nothing and says nothing.
+            Dim said As Integer = w.Said.Count
+            For Each l As String In {"A", "B", "C"}
+                w.Typed.Enqueue(Nothing)
+                w.Run("Cmd" & l & "Pdf_Click")
+                Assert.Equal(7, w.Ctl(Of ComboBox)("Cmb" & l & "PdfList").Items.Count)
+            Next
+            Assert.Equal(said, w.Said.Count)
             w.Run("CmdPdfMerge_Click")
             For i As Integer = 0 To 5
                 Assert.Equal({300.0 + i, 400 + i, 500 + i, 600 + i}, Widths(out & "/A" & i & "_B" & i & "_C" & i & "_D" & i & ".pdf"))

@@ -12,7 +12,7 @@ Imports PdfSharp.Pdf
 ''' QuaveLin's main window built in-process as the non-member start makes it, with a clock that answers the
 ''' modal boxes it opens the way a user would: message boxes (each text kept in Said), file dialogs (the next
 ''' name in Typed is typed in and Open/Save clicked) and the folder dialog (the next name in Typed, if any, is
-''' chosen, and OK clicked).
+''' chosen, and OK clicked); a Nothing next in Typed cancels either dialog.
 ''' </summary>
 Friend NotInheritable Class QuaveWindow
     Implements IDisposable
@@ -81,7 +81,9 @@ Friend NotInheritable Class QuaveWindow
                     open.DialogResult = Answer(text, CType(Field(open, "msgbox_buttons"), MessageBoxButtons))
                 Case "DialogForm"
                     Dim dialog As Object = Field(open, "owner")
-                    If TypeOf dialog Is FileDialog Then
+                    If Typed.Count > 0 AndAlso Typed.Peek() Is Nothing Then
+                        Typed.Dequeue() : CType(Field(dialog, "cancelButton"), Button).PerformClick()
+                    ElseIf TypeOf dialog Is FileDialog Then
                         CType(Field(dialog, "fileNameComboBox"), ComboBox).Text = Typed.Dequeue()
                         CType(Field(dialog, "openSaveButton"), Button).PerformClick()
                     ElseIf TypeOf dialog Is FolderBrowserDialog Then
