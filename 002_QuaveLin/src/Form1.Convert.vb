@@ -194,7 +194,7 @@ RWDoc:
                     ' Err is tested again here because the Cancel branch above sets Abort, and
                     ' only a retry should jump back.
                     If Err.Number = 61 And GetPrintingInfos.Abort = False Then GoTo RWDoc
-                    PageGrid.Rows(A).Cells(8).Value = "Ok!"
+                    PageGrid.Rows(A).Cells(8).Value = If(Err.Number = 0, "Ok!", Err.Description)
                     WDoc = Nothing
                 Case 4, 5 'MP4And插入页面分割
                     On Error Resume Next
@@ -384,14 +384,14 @@ RMp4:
                             PDFBuffer.Save(TOutputDir.Text & "/" & PageGrid.Rows(A).Cells(1).Value & ".pdf")
                             If Err.Number = 61 And GetPrintingInfos.Abort = False Then
                                 ResultCode = MsgBox(TOutputDir.Text.Substring(0, 1) & "盘空间不足，请释放磁盘空间之后重试保存！", vbExclamation + vbRetryCancel, "消息")
-                                If ResultCode = vbCancel Then GoTo RMp4End
+                                If ResultCode = vbCancel Then GetPrintingInfos.Abort = True : GoTo RMp4End
                             End If
                         Else
                             On Error Resume Next
                             PDFBuffer.Save(FName)
                             If Err.Number = 61 And GetPrintingInfos.Abort = False Then
                                 ResultCode = MsgBox(FName.Substring(0, 1) & "盘空间不足，请释放磁盘空间之后重试保存！", vbExclamation + vbRetryCancel, "消息")
-                                If ResultCode = vbCancel Then GoTo RMp4End
+                                If ResultCode = vbCancel Then GetPrintingInfos.Abort = True : GoTo RMp4End
                             End If
                         End If
                         If Err.Number = 61 And GetPrintingInfos.Abort = False Then GoTo RMp4
@@ -418,10 +418,11 @@ RMp4End:
                         Loop Until B1 = B2
                         PageGrid.Rows(A).Cells(8).Value = "Ok!" & Math.Round((FileLen(TOutputDir.Text & "/" & PageGrid.Rows(A).Cells(1).Value & ".mp4") / 1024 / 1024), 3) & "Mb"
                     End If
-                    PageGrid.Rows(A).Cells(8).Value = "Ok!"
+                    PageGrid.Rows(A).Cells(8).Value = If(Err.Number = 0, "Ok!", Err.Description)
             End Select
-            ' If error 61 is still set, the whole row is processed again from RPDF.
-            If Err.Number = 61 Then GoTo RPDF
+            ' If error 61 is still set and the run was not cancelled, the whole row is processed
+            ' again from RPDF.
+            If Err.Number = 61 And GetPrintingInfos.Abort = False Then GoTo RPDF
 RNext:
             ' Non-members stop after the row with index 3, so at most four documents are
             ' processed.

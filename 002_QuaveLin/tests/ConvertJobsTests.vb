@@ -143,9 +143,14 @@ Public Class ConvertJobsTests
         Dim dir As String = NewFolder(), out As String = NewFolder()
         Dim docx As String = MakeDocx(dir & "/letter.docx", "Dear reader", "Second paragraph")
         File.WriteAllText(dir & "/notes.txt", "First line" & vbCrLf & "第二行", New UTF8Encoding(False))
+        File.WriteAllText(dir & "/gone.docx", "")
         Using w As New QuaveWindow()
-            Prepare(w, 6, out, docx)
+            Prepare(w, 6, out, docx, dir & "/gone.docx")
+            File.Delete(dir & "/gone.docx")
             w.Run("MenuOpRun_Click")
+            ' A document that does not load is not reported done.
+            Assert.Equal("Ok!", w.Grid.Rows(0).Cells(8).Value)
+            Assert.NotEqual("Ok!", w.Grid.Rows(1).Cells(8).Value)
             Prepare(w, 7, out, dir & "/notes.txt")
             w.Run("MenuOpRun_Click")
         End Using
