@@ -20,6 +20,7 @@ Partial Public Class Form1
 
     Private Sub CmdBatPrints_Click(sender As Object, e As EventArgs) Handles CmdBatPrints.Click
         Dim AsTitleDoc As Aspose.Pdf.Document 'asp ose.pdf文件对象
+        Dim AsFileDoc As Aspose.Pdf.Document ' the document AsTitleDoc is opened as, released once its pass is sent
         Dim AsOutDoc As Aspose.Pdf.Document 'asp ose.pdf文件对象；用于插入打印时的过页符打印之用
         Dim AsInsertDoc As Aspose.Pdf.Document 'asp ose.pdf文件对象；用于插入打印时的过页符打印之用
         Dim AsDualDoc As Aspose.Pdf.Document 'asp ose.pdf文件对象；用于双面打印时的分拣打印之用
@@ -507,7 +508,7 @@ Partial Public Class Form1
                 ' number where the token was.
                 ' A file that does not open ends its row, its status cell saying why.
                 Err.Clear()
-                AsTitleDoc = New Aspose.Pdf.Document(DocSrcFileFullPath)
+                AsFileDoc = New Aspose.Pdf.Document(DocSrcFileFullPath) : AsTitleDoc = AsFileDoc
                 If Err.Number <> 0 Then PageGrid.Rows(RI).Cells(8).Value = Err.Description : GoTo NextDocFile
                 AsTitleDoc.Decrypt()
                 TTotalPage = AsTitleDoc.Pages.Count
@@ -926,7 +927,7 @@ Partial Public Class Form1
                 ' vpn was last pointed at the colour printer when the colour split is on, so
                 ' CanDuplex then describes that printer, not printerName.
                 If ChDualPage.Checked And vpn.CanDuplex = True Then
-                    psPrint.Duplex = Duplex.Default
+                    psPrint.Duplex = Duplex.Vertical
 
                 End If
 
@@ -967,7 +968,7 @@ Partial Public Class Form1
                     ' Duplex for the middle part depends only on vpn.CanDuplex, not on the duplex
                     ' check box; the trailing part is set back to simplex below.
                     If vpn.CanDuplex Then
-                        psPrint.Duplex = Duplex.Default
+                        psPrint.Duplex = Duplex.Vertical
 
                     End If
 
@@ -1047,6 +1048,7 @@ FileOpendAndPrintedLabel:
                     WhiteCopies = WhiteCopies + AsInsertDoc.Pages.Count * ThisCopies
 
                 End If
+                AsFileDoc.Dispose()
 
                 PrtIndexCount += 1
                 PrintProgressBar.Value = PrtIndexCount / PageGrid.Rows.Count * 100

@@ -274,6 +274,8 @@ Partial Public Class Form1
                             ' remain.
                             On Error Resume Next : Kill(OutFile)
                         End If
+                    Else
+                        img.Dispose() : img = Nothing
                     End If
                 End If
                 If Not IsValidated And PageOK > TotalPages / 2 Or GetPrintingInfos.Abort Then GoTo SaveResults
@@ -365,7 +367,7 @@ SaveResults:
             .Copies = Copies
             .Collate = True
             If DualPrint And .CanDuplex Then
-                .Duplex = Duplex.Default
+                .Duplex = Duplex.Vertical
                 ' Only the last of these assignments, AllPages, takes effect.
                 .PrintRange = PrintRange.SomePages
                 .PrintRange = PrintRange.CurrentPage
