@@ -497,7 +497,10 @@ Partial Public Class EvsaRexToolKits
             If IsKLOkText Then
                 ' This mode fills the glyphs white first, then outlines them in blue at width 1.
                 myBrush = New SolidBrush(Color.White)
+                ' The fill turns about x, y as the outline below does.
+                If Not RotateAngle = 0.0F Then g.TranslateTransform(x, y) : g.RotateTransform(RotateAngle) : g.TranslateTransform(-x, -y)
                 g.FillPath(myBrush, gp)
+                g.ResetTransform()
             End If
             Dim pen As Pen
             If IsKLOkText Then

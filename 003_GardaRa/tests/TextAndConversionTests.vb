@@ -19,7 +19,7 @@ Public Class TextAndConversionTests
     End Function
 
     ' PrintOpacityText measures the text on a picture passed as BackImg (no BackFile) and blends it at half opacity
-    ' inside x, y, TW, TH; PrintText's rotated cut-out outline turns about its own x, y.
+    ' inside x, y, TW, TH; PrintText's rotated cut-out outline, and outlined text's white fill, turn about its own x, y.
     <Fact>
     Public Sub PrintsOpacityAndRotatedCutOutText()
         Dim tk As New GardaRa.EvsaRexToolKits(), tw As Long, th As Long
@@ -30,6 +30,9 @@ Public Class TextAndConversionTests
         Dim cut As Bitmap = tk.PrintText("", "HI", 60, 10, "DejaVu Sans", 20, 255, 255, 0, 255, True, True, False, False, False, 0, 0, 0, 0, 0, False, 0, 0, 0, 0, 5.0F, Blue(200, 100))
         Dim outline = Find(cut, Color.Yellow)
         Assert.True(outline.Item1 > 5 AndAlso outline.Item2.Left >= 55 AndAlso outline.Item2.Left < 70 AndAlso outline.Item2.Top < 25)
+        ' Outlined white text turned 90 degrees: the fill turns with the outline, down and to the left of x, y.
+        Dim turned = Find(tk.PrintText("", "HI", 60, 10, "DejaVu Sans", 20, 0, 0, 0, 255, False, True, False, False, False, 0, 0, 0, 0, 0, False, 0, 0, 0, 0, 90.0F, Blue(200, 100), IsKLOkText:=True), Color.White)
+        Assert.True(turned.Item1 > 20 AndAlso turned.Item2.Right < 58 AndAlso turned.Item2.Bottom > 30)
         ' Text wider than the picture: the picture is enlarged to hold it and shrunk back, so the whole line shows, smaller.
         Dim wide As Bitmap = tk.PrintText("", "HELLO WORLD", 0, 0, "DejaVu Sans", 40, 255, 255, 0, 255, False, False, False, False, False, 0, 0, 0, 0, 0, False, 0, 0, 0, 0, 0.0F, Blue(100, 50))
         Dim lit = From x In Enumerable.Range(0, wide.Width) From y In Enumerable.Range(0, wide.Height) Where wide.GetPixel(x, y).R > 128 AndAlso wide.GetPixel(x, y).B < 128 Select x, y
