@@ -494,13 +494,13 @@ Partial Public Class EvsaRexToolKits
             gp.AddString(Text, New System.Drawing.FontFamily(FontName), nFont, FontSize, New System.Drawing.Point(x, y), System.Drawing.StringFormat.GenericDefault)
 
 
+            ' The fill and the outline turn about x, y as the plain text does. The path already
+            ' stands at x, y, so it is moved back after the turn.
+            If Not RotateAngle = 0.0F Then g.TranslateTransform(x, y) : g.RotateTransform(RotateAngle) : g.TranslateTransform(-x, -y)
             If IsKLOkText Then
                 ' This mode fills the glyphs white first, then outlines them in blue at width 1.
                 myBrush = New SolidBrush(Color.White)
-                ' The fill turns about x, y as the outline below does.
-                If Not RotateAngle = 0.0F Then g.TranslateTransform(x, y) : g.RotateTransform(RotateAngle) : g.TranslateTransform(-x, -y)
                 g.FillPath(myBrush, gp)
-                g.ResetTransform()
             End If
             Dim pen As Pen
             If IsKLOkText Then
@@ -509,16 +509,8 @@ Partial Public Class EvsaRexToolKits
                 pen = New System.Drawing.Pen(NewColor)
             End If
             If IsKLOkText Then pen.Width = 1 '初步获取文字轮廓
-            If Not RotateAngle = 0.0F Then
-                g.TranslateTransform(x, y)
-                g.RotateTransform(RotateAngle)
-                ' The path already stands at x, y, so it is moved back before drawing: it turns about x, y as the plain text does.
-                g.TranslateTransform(-x, -y)
-                g.DrawPath(pen, gp)
-                g.ResetTransform()
-            Else
-                g.DrawPath(pen, gp)
-            End If
+            g.DrawPath(pen, gp)
+            g.ResetTransform()
 
         Else
 
