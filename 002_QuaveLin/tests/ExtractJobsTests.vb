@@ -60,16 +60,10 @@ Public Class ExtractJobsTests
             Assert.Empty(Directory.GetFiles(Path.Combine(_out, "bad", "提取的音频集")))
         End Using
         ' A sound behind a rich media annotation goes to the sounds too.
-        Tool("ffmpeg", "-v error -y -f lavfi -i sine=f=880:d=1 """ & Path.Combine(_dir, "c.mp3") & """")
         Using pdf As New PdfDocument()
             Dim page As PdfPage = pdf.AddPage()
-            Dim embedded As PdfDictionary = Add(pdf, "/Type", "/EmbeddedFile"), ef As New PdfDictionary(pdf)
-            embedded.CreateStream(File.ReadAllBytes(Path.Combine(_dir, "c.mp3")))
-            ef.Elements("/F") = embedded.Reference
-            Dim spec As PdfDictionary = Add(pdf, "/Type", "/Filespec")
-            spec.Elements("/F") = New PdfString("c.mp3") : spec.Elements("/EF") = ef
             Dim assets As New PdfDictionary(pdf), content As New PdfDictionary(pdf)
-            assets.Elements("/Names") = New PdfArray(pdf, New PdfString("c.mp3"), spec.Reference) : content.Elements("/Assets") = assets
+            assets.Elements("/Names") = New PdfArray(pdf, New PdfString("a.mp3"), FileSpec(pdf, _dir, "a.mp3").Reference) : content.Elements("/Assets") = assets
             Dim media As PdfDictionary = Add(pdf, "/Type", "/Annot", "/Subtype", "/RichMedia")
             media.Elements("/Rect") = New PdfRectangle(New XPoint(50, 400), New XPoint(90, 440)) : media.Elements("/RichMediaContent") = content
             page.Elements("/Annots") = New PdfArray(pdf, media.Reference)
@@ -78,7 +72,7 @@ Public Class ExtractJobsTests
         Using f As Form1 = Open()
             Ctl(Of DataGridView)(f, "PageGrid").Rows.Add("√", "rich", "pdf", _dir)
             Run(f)
-            Assert.Equal(File.ReadAllBytes(Path.Combine(_dir, "c.mp3")), File.ReadAllBytes(Path.Combine(_out, "rich", "提取的音频集", "c.mp3")))
+            Assert.Equal(File.ReadAllBytes(Path.Combine(_dir, "a.mp3")), File.ReadAllBytes(Path.Combine(_out, "rich", "提取的音频集", "a.mp3")))
         End Using
     End Sub
 
@@ -229,13 +223,7 @@ Public Class ExtractJobsTests
             ' Each sound: a screen annotation whose rendition action plays a media clip of an embedded file.
             Dim x0 As Integer = 50
             For Each sound As String In {"a.mp3", "b.mp3"}
-                Dim bytes As Byte() = File.ReadAllBytes(Path.Combine(dir, sound))
-                Dim embedded As PdfDictionary = Add(pdf, "/Type", "/EmbeddedFile")
-                embedded.CreateStream(bytes)
-                Dim ef As New PdfDictionary(pdf)
-                ef.Elements("/F") = embedded.Reference
-                Dim spec As PdfDictionary = Add(pdf, "/Type", "/Filespec")
-                spec.Elements("/F") = New PdfString(sound) : spec.Elements("/UF") = New PdfString(sound) : spec.Elements("/EF") = ef
+                Dim spec As PdfDictionary = FileSpec(pdf, dir, sound)
                 Dim clip As PdfDictionary = Add(pdf, "/Type", "/MediaClip", "/S", "/MCD")
                 clip.Elements("/CT") = New PdfString("audio/mpeg") : clip.Elements("/D") = spec.Reference
                 Dim rendition As PdfDictionary = Add(pdf, "/Type", "/Rendition", "/S", "/MR")
@@ -253,6 +241,17 @@ Public Class ExtractJobsTests
             pdf.Save(target)
         End Using
         Return target
+    End Function
+
+    ''' <summary>The file specification of a file of dir, embedded in the PDF.</summary>
+    Private Shared Function FileSpec(pdf As PdfDocument, dir As String, name As String) As PdfDictionary
+        Dim embedded As PdfDictionary = Add(pdf, "/Type", "/EmbeddedFile")
+        embedded.CreateStream(File.ReadAllBytes(Path.Combine(dir, name)))
+        Dim ef As New PdfDictionary(pdf)
+        ef.Elements("/F") = embedded.Reference
+        Dim spec As PdfDictionary = Add(pdf, "/Type", "/Filespec")
+        spec.Elements("/F") = New PdfString(name) : spec.Elements("/UF") = New PdfString(name) : spec.Elements("/EF") = ef
+        Return spec
     End Function
 
     ''' <summary>An indirect dictionary holding the given name entries (key, value, key, value...).</summary>
