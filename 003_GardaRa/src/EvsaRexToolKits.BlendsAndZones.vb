@@ -352,8 +352,8 @@ Partial Public Class EvsaRexToolKits
         Dim Index As Integer
         Dim Ratio As Single
         Dim OffX, OffY, PicW, PicH As Integer
-        Dim PosX As Integer = Space
-        Dim PosY As Integer = Space
+        Dim PosX As Integer = BoarderWidth
+        Dim PosY As Integer = BoarderWidth
         Dim Files() As String = Split(ImgFiles, vbCrLf)
         ' FileCount is the upper bound, not the count, hence the <= test against Index.
         Dim FileCount As Integer = Files.GetUpperBound(0)
@@ -403,7 +403,7 @@ Partial Public Class EvsaRexToolKits
                 End If
                 Application.DoEvents()
             Next
-            PosX = Space
+            PosX = BoarderWidth
             PosY += CellH + Space
         Next
         If SaveToFile <> "" Then

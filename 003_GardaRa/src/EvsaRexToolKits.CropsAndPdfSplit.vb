@@ -353,8 +353,8 @@ Partial Public Class EvsaRexToolKits
 
         doc.Dispose()
         doc = Nothing
-        ' Any outcome other than a final error 61 gives True.
-        If Err.Number <> 61 Then [Error] = True
+        ' Only a save that ended without error gives True.
+        If Err.Number = 0 Then [Error] = True
         Return [Error]
     End Function
     '将PdfFile文件的指定页面逐页拆分保存到目标文件夹

@@ -93,9 +93,9 @@ Partial Public Class EvsaRexToolKits
         SrcImg.Dispose()
         SrcImg = Nothing
 
-        ' PropertyItem has no public constructor, so the image's first existing item is reused
-        ' as a template. An image with no property items fails at this index.
-        Dim OPT As Imaging.PropertyItem = OImg.PropertyItems(0)
+        ' PropertyItem has no public constructor, so an uninitialized one is made, as in
+        ' ModifyExifInfo; every field is set below.
+        Dim OPT As Imaging.PropertyItem = Runtime.Serialization.FormatterServices.GetUninitializedObject(GetType(Imaging.PropertyItem))
         OPT.Id = TagID
         Dim myByteArray As Byte() = Encoding.GetEncoding("GB2312").GetBytes(TagValue) 'to get byte stream
         OPT.Type = TagType
@@ -289,7 +289,9 @@ Partial Public Class EvsaRexToolKits
             ' separator.
             pts(3) = Replace(pts(3), PropValueSeparator, vbCrLf)
 
-            Dim bt = Encoding.GetEncoding("GB2312").GetBytes(pts(3))
+            ' The value is the listing functions' hex text, such as "53-6F-6E-79" for "Sony", and
+            ' is turned back into those bytes.
+            Dim bt = Runtime.Remoting.Metadata.W3cXsd2001.SoapHexBinary.Parse(pts(3).Replace("-", "")).Value
             OPt.Id = CInt(pts(0))
             OPt.Type = CShort(pts(1))
             OPt.Value = bt

@@ -301,9 +301,9 @@ Partial Public Class EvsaRexToolKits
         pdfDoc.Dispose()
         pdfDoc = Nothing
 
-        ' Returns the number of pages cropped unless the last save ended in error 61, in which
-        ' case the default 0 is returned. An invalid range returns -1.
-        If Err.Number <> 61 Then CropPdf = CropTotal
+        ' Returns the number of pages cropped when the save ended without error, and otherwise
+        ' the default 0. An invalid range returns -1.
+        If Err.Number = 0 Then CropPdf = CropTotal
     End Function
 
     Public Function PickFolder(ByVal Title As String, Optional ByVal SelPath As String = "", Optional ByVal NewFolder As Boolean = False) As String

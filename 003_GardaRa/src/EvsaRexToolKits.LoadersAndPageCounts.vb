@@ -219,9 +219,10 @@ Partial Public Class EvsaRexToolKits
     Public Function LoadPresentation(sFile As String, LicenseFile As String) As Aspose.Slides.Presentation
         Dim license As Aspose.Slides.License = New Aspose.Slides.License()
         ' Neither a failing SetLicense nor a failing constructor raises an error. If the
-        ' constructor fails, SlidePres keeps its previous value and that value is returned.
+        ' constructor fails, SlidePres is left Nothing and Nothing is returned.
         On Error Resume Next
         license.SetLicense(LicenseFile)
+        SlidePres = Nothing
         SlidePres = New Aspose.Slides.Presentation(sFile)
         Return SlidePres
     End Function
@@ -232,10 +233,11 @@ Partial Public Class EvsaRexToolKits
     ''' <returns>返回aspose Pdf控件对象</returns>
     Public Function LoadPdfDocument(sFile As String, LicenseFile As String) As Aspose.Pdf.Document
         Dim license As Aspose.Pdf.License = New Aspose.Pdf.License()
-        ' Errors do not raise here. If the constructor fails, PdfDocument keeps its previous value
-        ' and that value is returned.
+        ' Errors do not raise here. If the constructor fails, PdfDocument is left Nothing and
+        ' Nothing is returned.
         On Error Resume Next
         license.SetLicense(LicenseFile)
+        PdfDocument = Nothing
         PdfDocument = New Aspose.Pdf.Document(sFile)
         Return PdfDocument
     End Function
@@ -246,10 +248,11 @@ Partial Public Class EvsaRexToolKits
     ''' <returns>返回aspose Word控件对象</returns>
     Public Function LoadWordDocument(sFile As String, LicenseFile As String) As Aspose.Words.Document
         Dim license As Aspose.Words.License = New Aspose.Words.License()
-        ' Errors do not raise here. If the constructor fails, WordDocument keeps its previous
-        ' value and that value is returned.
+        ' Errors do not raise here. If the constructor fails, WordDocument is left Nothing and
+        ' Nothing is returned.
         On Error Resume Next
         license.SetLicense(LicenseFile)
+        WordDocument = Nothing
         WordDocument = New Aspose.Words.Document(sFile)
         Return WordDocument
     End Function
@@ -261,10 +264,11 @@ Partial Public Class EvsaRexToolKits
     ''' <returns>返回aspose Excel控件对象</returns>
     Public Function LoadExelWorkBook(sFile As String, LicenseFile As String) As Aspose.Cells.Workbook
         Dim license As Aspose.Cells.License = New Aspose.Cells.License()
-        ' Errors do not raise here. If the constructor fails, ExcelWorkBook keeps its previous
-        ' value and that value is returned.
+        ' Errors do not raise here. If the constructor fails, ExcelWorkBook is left Nothing and
+        ' Nothing is returned.
         On Error Resume Next
         license.SetLicense(LicenseFile)
+        ExcelWorkBook = Nothing
         ExcelWorkBook = New Aspose.Cells.Workbook(sFile)
         Return ExcelWorkBook
     End Function

@@ -195,8 +195,8 @@ Partial Public Class EvsaRexToolKits
         End If
 
 
-        ' An extension other than .png, .jp*, .gif, .tif* or .bmp matches no branch, and nothing
-        ' is written.
+        ' An extension other than .png, .jp*, .gif, .tif* or .bmp matches no branch: nothing is
+        ' written, and the raised error makes the function return False.
         Ext = System.IO.Path.GetExtension(OutFile).ToLower
 
         Do
@@ -224,6 +224,9 @@ Partial Public Class EvsaRexToolKits
                 Dim ImageOptions As New Aspose.PSD.ImageOptions.BmpOptions
                 On Error Resume Next
                 PsdImage1.Save(OutFile, ImageOptions)
+            Else
+                On Error Resume Next
+                Err.Raise(5)
             End If
             ' 61 is the Visual Basic disk-full error. Only this error is retried; any other ends
             ' the loop.

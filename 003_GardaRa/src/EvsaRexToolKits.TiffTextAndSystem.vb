@@ -294,11 +294,11 @@ Partial Public Class EvsaRexToolKits
         Else
             g = Graphics.FromImage(BackImg)
         End If
-        ' The bitmap is disposed here whether it was loaded or passed in, so a caller must not use
-        ' the passed bitmap afterwards.
+        TextLen = g.MeasureString(Text, myFont) '测量出日志文字的像素宽度
+        ' The bitmap is disposed once measured, whether it was loaded or passed in, so a caller
+        ' must not use the passed bitmap afterwards.
         BackImg.Dispose()
         BackImg = Nothing
-        TextLen = g.MeasureString(Text, myFont) '测量出日志文字的像素宽度
         ' The float size is rounded to Integer. For example, 120.4 by 24.6 returns "120*25".
         TextW = TextLen.Width
         TextH = TextLen.Height

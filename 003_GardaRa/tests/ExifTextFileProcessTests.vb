@@ -21,7 +21,9 @@ Public Class ExifTextFileProcessTests
         Using b As New Bitmap(32, 24)
             b.Save(F("plain.jpg"), Imaging.ImageFormat.Jpeg)
         End Using
-        tk.ModifyExifInfo(F("plain.jpg"), F("a.jpg"), "271" & vbTab & "2" & vbTab & "0" & vbTab & "Canon" & vbCrLf & "306" & vbTab & "2" & vbTab & "0" & vbTab & "2020:01:02 03:04:05")
+        ' Values are written as the listing functions show them, in hex.
+        Dim hex = Function(s As String) BitConverter.ToString(Text.Encoding.ASCII.GetBytes(s))
+        tk.ModifyExifInfo(F("plain.jpg"), F("a.jpg"), "271" & vbTab & "2" & vbTab & "0" & vbTab & hex("Canon") & vbCrLf & "306" & vbTab & "2" & vbTab & "0" & vbTab & hex("2020:01:02 03:04:05"))
         tk.GetSetExifTag(F("a.jpg"), EvsaRexToolKits.EXIF_TAG.Model, 2, 0, "EOS", 80, Nothing, F("b.jpg"))
         Assert.True(tk.ModifyPhotoProperties(F("b.jpg"), "2021-05-06 07:08:09", "Sony", OutFile:=F("c.jpg")))
         tk.GetExifsAndSetExifFromSource(F("plain.jpg"), F("d.jpg"), F("c.jpg"))
@@ -31,7 +33,16 @@ Public Class ExifTextFileProcessTests
         Assert.Equal({2, 4, "53-6F-6E-79"}, New Object() {tagType, tagLen, value})
         tk.GetSetExifTag(F("d.jpg"), EvsaRexToolKits.EXIF_TAG.Model, tagType, tagLen, value)
         Assert.Equal("45-4F-53", value)
-        Assert.Contains("306" & vbTab & "2" & vbTab & "19" & vbTab & BitConverter.ToString(Text.Encoding.ASCII.GetBytes("2021:05:06 07:08:09")), tk.GetPhotsExifs(F("d.jpg")))
+        Assert.Contains("306" & vbTab & "2" & vbTab & "19" & vbTab & hex("2021:05:06 07:08:09"), tk.GetPhotsExifs(F("d.jpg")))
+        ' The listing fed back gives the same tags; a picture with no tags at all takes one too.
+        tk.ModifyExifInfo(F("plain.jpg"), F("e.jpg"), tk.GetPhotsExifs(F("d.jpg")))
+        Assert.Contains("271" & vbTab & "2" & vbTab & "4" & vbTab & "53-6F-6E-79" & vbCrLf, tk.GetPhotsExifs(F("e.jpg")))
+        Using b As New Bitmap(32, 24)
+            b.Save(F("plain.bmp"), Imaging.ImageFormat.Bmp)
+        End Using
+        tk.GetSetExifTag(F("plain.bmp"), EvsaRexToolKits.EXIF_TAG.Model, 2, 0, "EOS", 80, Nothing, F("f.jpg"))
+        tk.GetSetExifTag(F("f.jpg"), EvsaRexToolKits.EXIF_TAG.Model, tagType, tagLen, value)
+        Assert.Equal("45-4F-53", value)
     End Sub
 
     ' A GB2312 (ANSI) text goes to UTF-16 and back byte for byte; its encoding is told by the mark.

@@ -215,5 +215,11 @@ Public Class ImagingJobsTests
             AssertColor(Yellow, b.GetPixel(40, 40))
             AssertColor(Color.FromArgb(100, 60, 128), b.GetPixel(75, 30))
         End Using
+        ' A border of 10 is kept round the grid on every side: cells 40 wide start at 10 and 50.
+        Tk.CoupleImages(Out("cv.png"), q & vbCrLf & pf, 100, 60, 1, 2, BoarderWidth:=10, SaveToFile:=Out("framed.png"))
+        Using b As Bitmap = Read(Out("framed.png"))
+            AssertColor(Color.White, b.GetPixel(5, 20))
+            AssertColor(Color.FromArgb(100, 60, 128), b.GetPixel(75, 30))
+        End Using
     End Sub
 End Class

@@ -122,6 +122,8 @@ Public Class OfficeTests
     <Fact>
     Public Sub LoadPresentationLoadsWithoutALicence()
         Assert.Equal(3, Tk.LoadPresentation(Files.FilePath("three.pptx"), "Aspose.Total.lic").Slides.Count)
+        ' A file that does not open gives Nothing, not the presentation loaded before.
+        Assert.Null(Tk.LoadPresentation(Files.FilePath("none.pptx"), "Aspose.Total.lic"))
     End Sub
 
     ' Each of the four formats is written and read back: the first sheet as text, and all five pages otherwise.

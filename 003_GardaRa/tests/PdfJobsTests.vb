@@ -68,7 +68,8 @@ Public Class PdfJobsTests
 
     ' J3: SplitPdf writes one PDF a page into the folder, DrawPdfPages copies a range, CropPdf sets the crop boxes
     ' (percent mode, W and H as the upper-right corner) and returns the pages cropped. The trial lets half the pages
-    ' and one more through SplitPdf and CropPdf, and caps DrawPdfPages' count (not its pages) at half.
+    ' and one more through SplitPdf and CropPdf, and caps DrawPdfPages' count (not its pages) at half. A copy that
+    ' can't be saved gives 0.
     <Fact>
     Public Sub SplitDrawAndCropPages()
         Dim tk As New GardaRa.EvsaRexToolKits()
@@ -81,11 +82,13 @@ Public Class PdfJobsTests
         Assert.Equal(0, tk.DrawPdfPages(Four, Path.Combine(Dir, "none", "draw.pdf"), Lic))
 
         Assert.Equal(3, tk.CropPdf(Four, Path.Combine(Dir, "crop.pdf"), Lic, 10, 10, 90, 90))
+        Assert.Equal(0, tk.CropPdf(Four, Path.Combine(Dir, "none", "crop.pdf"), Lic, 10, 10, 90, 90))
         Assert.Equal({"300x200 30,20,270,180", "200x400 20,40,180,360", "400x300 40,30,360,270", "250x250"}, Pages(Path.Combine(Dir, "crop.pdf")))
     End Sub
 
     ' J4: ConvertPdfToImages writes the first half of the pages as pictures of each page's size in points, in the format
-    ' SaveExt names; GetPdfPageImage saves one page as JPEG; ConverPdfToTiff writes the pages as a multi-page TIFF.
+    ' SaveExt names; GetPdfPageImage saves one page as JPEG; ConverPdfToTiff writes the pages as a multi-page TIFF, or
+    ' gives False when it can't.
     <Fact>
     Public Sub PagesToPictures()
         Dim tk As New GardaRa.EvsaRexToolKits()
@@ -98,6 +101,7 @@ Public Class PdfJobsTests
         AssertPicture(Path.Combine(Dir, "p3.jpg"), Imaging.ImageFormat.Jpeg, 2)
 
         Assert.True(tk.ConverPdfToTiff(Four, Path.Combine(Dir, "all.tif"), Lic, CompressMode:=1))
+        Assert.False(tk.ConverPdfToTiff(Four, Path.Combine(Dir, "none", "all.tif"), Lic, CompressMode:=1))
         Using t As New Bitmap(Path.Combine(Dir, "all.tif"))
             Assert.Equal(4, t.GetFrameCount(Imaging.FrameDimension.Page))
         End Using
