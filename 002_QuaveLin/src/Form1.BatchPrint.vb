@@ -599,8 +599,9 @@ Partial Public Class Form1
 
                 End If
 
-                ' FPNum and EndPageNum live outside both loops, so values clamped to this file's
-                ' page count carry over to later files and passes.
+                ' FPNum and EndPageNum are taken from the dual range again for each file, then
+                ' clamped to its page count.
+                FPNum = Val(TFrontPage(0)) : EndPageNum = If(TFrontPage.Length > 1, Val(TFrontPage(1)), 0)
                 If FPNum < 1 Or FPNum > TTotalPage Then FPNum = TTotalPage
                 If EndPageNum < 1 Or EndPageNum > TTotalPage Then EndPageNum = TTotalPage
 

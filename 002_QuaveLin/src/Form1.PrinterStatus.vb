@@ -129,6 +129,8 @@ Partial Public Class Form1
                         End Select
 
                         ''检测作业内纸张是否被打印及是否所有纸张均已被输出到打印机耗材
+                        ' I is pcReturned when no queued job matched, and that slot holds no job.
+                        If I < pcReturned Then
                         If JobsDesc(I).PagesPrinted = JobsDescAPI(I).TotalPages Then
                             SamePagesPrinted += 1
                             System.Threading.Thread.Sleep(500)
@@ -151,6 +153,7 @@ Partial Public Class Form1
                         ' example, PrintSum 200 with 3 pages printed at 50 gives (200 + 4 × 50) /
                         ' 100 = 4元.
                         If PrintSumLabel IsNot Nothing Then PrintSumLabel.Text = "共" & Math.Round(((PrintSum + (JobsDesc(I).PagesPrinted + 1) * PrintPrice) / 100), 2) & "元"
+                        End If
 
                         Dim Printer_Info_2_fromFunction As New PRINTER_INFO_2
                         Printer_Info_2_fromFunction = Marshal.PtrToStructure(pPrinter, GetType(PRINTER_INFO_2))
